@@ -1,0 +1,130 @@
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.Geometry
+
+Namespace Support
+Friend Module MapHelpers
+
+
+#Region "Class Members"
+
+    ''' <summary>
+    ''' Nothing is skipped and any release error is swallowed, so cleanup never throws into the
+    ''' caller.
+    ''' </summary>
+    Public Sub ETReleaseObject(ByRef o As Object)
+        Try
+            If Not o Is Nothing Then
+                Dim lng As Integer
+                lng = Runtime.InteropServices.Marshal.ReleaseComObject(o)
+            End If
+        Catch
+        Finally
+        End Try
+    End Sub
+
+
+    Public Sub ET_ZoomInOutPan(ByVal pCenter As IPoint, ByVal sMode As String)
+
+        Dim pMxDoc As IMxDocument = Nothing
+        Dim pView As IActiveView = Nothing
+        Dim pTrans As ESRI.ArcGIS.Display.IDisplayTransformation = Nothing
+        Dim o As Object
+
+        Try
+            Dim oApp As IApplication = CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.IApplication)
+            pMxDoc = CType(oApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
+            pView = CType(pMxDoc.FocusMap, ESRI.ArcGIS.Carto.IActiveView)
+            pTrans = pView.ScreenDisplay.DisplayTransformation
+
+            Dim pEnv As IEnvelope = pTrans.VisibleBounds
+
+            ' Move the envelope to the new center:
+            pEnv.CenterAt(pCenter)
+
+            ' Zoom runs after centring, and Expand with True scales around the centre, so pCenter
+            ' stays in the middle: a view 1000 units wide becomes 800 on zoom in and 1200 on zoom
+            ' out. STR_PAN and any other mode only recentre.
+            Select Case sMode
+
+                Case STR_ZOOM_IN
+                    pEnv.Expand(0.8, 0.8, True)
+                Case STR_ZOOM_OUT
+                    pEnv.Expand(1.2, 1.2, True)
+                Case STR_PAN
+
+            End Select
+
+            pTrans.VisibleBounds = pEnv
+
+            pView.Refresh()
+
+        Catch
+        Finally
+            ' Releases run in Finally so they happen even after a failure; references never
+            ' assigned are still Nothing and are skipped.
+            o = pMxDoc
+            ETReleaseObject(o)
+            o = pView
+            ETReleaseObject(o)
+            o = pTrans
+            ETReleaseObject(o)
+        End Try
+    End Sub
+
+
+    Public Sub transfer95to100()
+        ' Einmalige Kopie der Gewichtungen in ein neues (anderes) Verzeichnis 
+        ' Ab 10.0 Start: Gewichtungen (Attribute factors) unter CommonAppData legen
+        ' Die vorher im Programmverzeichnis liegen
+        Dim mfrom As String
+        Dim mTo As String
+
+        mfrom = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
+
+        ' This is plain concatenation, so gsAttributeFactorsOnServerFolder must start with a path
+        ' separator, because GetFolderPath returns no trailing one.
+        mTo = mfrom & gsAttributeFactorsOnServerFolder
+
+        Dim f As New System.IO.FileInfo(mTo)
+
+        Try
+
+            ' The path is checked as a file, so a directory at mTo does not count as already
+            ' copied.
+            If f.Exists Then  ' schon kopiert, also alles erledigt
+                Exit Sub
+            End If
+
+            Dim msource1, msource2 As String
+
+
+            Dim mauftrag As String = ConfigUtilities.ea(-2147483646, "Deckgleich", "FremdeGewichtungen", NO_BTEXT_NAME)
+            ' If both lookups return NO_BTEXT_NAME, nothing is copied.
+            If mauftrag = NO_BTEXT_NAME Then
+                mauftrag = ConfigUtilities.ea(-2147483647, "Alte Gewichtungen bernehmen", "FremdeGewichtungen", NO_BTEXT_NAME)
+                If mauftrag <> NO_BTEXT_NAME Then
+                    msource1 = ConfigUtilities.ea(-2147483647, "Gewichtungen_gemeinsam.mdb", "FremdeGewichtungen1", NO_BTEXT_NAME)
+                    msource2 = ConfigUtilities.ea(-2147483647, "Gewichtungen_gemeinsam.mdb", "FremdeGewichtungen2", NO_BTEXT_NAME)
+                    Call ConfigUtilities.eb(mauftrag, msource1, msource2)
+
+                End If
+            Else
+
+                msource1 = ConfigUtilities.ea(-2147483646, "Gewichtungen_Allplan.mdb", "FremdeGewichtungen1", NO_BTEXT_NAME)
+                msource2 = ConfigUtilities.ea(-2147483646, "Gewichtungen_Allplan.mdb", "FremdeGewichtungen2", NO_BTEXT_NAME)
+                Call ConfigUtilities.eb(mauftrag, msource1, msource2)
+
+            End If
+
+
+        Catch
+        End Try
+    End Sub
+
+#End Region
+
+End Module
+End Namespace

@@ -1,0 +1,99 @@
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Catalog
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.CatalogUI
+Imports System.Math
+
+Namespace Support
+''' <summary>
+''' Modal dialog that returns one number. A blank or non-numeric entry comes back as 0.
+''' </summary>
+Friend Class NumericInputForm
+
+#Region "Shared Variable"
+    Private bIsOK As Boolean
+    Private sInputType As String
+    Private bIsInputMinus As Boolean
+#End Region
+
+    Public Sub New()
+
+        MyBase.New()
+
+        ' この呼び出しは、Windows フォーム デザイナで必要です。
+        InitializeComponent()
+
+        AddHandler Me.KeyDown, AddressOf OnKeyDown
+        AddHandler Me.FormClosed, AddressOf OnFormClosed
+
+    End Sub
+
+
+    Public Function getModalResult(ByVal sTitle As String, ByVal sDefault As String, ByVal sType As String, ByVal bMinus As Boolean, ByVal pEnv As ESRI.ArcGIS.Geometry.IEnvelope) As Double
+        Dim ix As Integer
+        Dim iy As Integer
+
+        Dim iwidth As Integer
+        iwidth = Me.Width
+        Dim iheigth As Integer
+        iheigth = Me.Height
+
+        'ウィンドウが重ならないようフォームの位置を調整する
+        Dim pAtClick As New EvdaTo.RensaVex()
+        Dim bGetPos As Boolean
+        Dim pPoint As IPoint
+
+        If Not pEnv Is Nothing Then
+            pPoint = pEnv.UpperLeft
+            ' ix and iy are used only when this returns True. Otherwise the form keeps its default
+            ' position.
+            bGetPos = pAtClick.TryComputeScreenPosition(pPoint, ix, iy, iwidth, iheigth)
+
+            If bGetPos Then
+                Me.Left = ix
+                Me.Top = iy
+            End If
+        End If
+
+        Me.Text = sTitle
+        ValueTextBox.Text = sDefault
+        sInputType = sType
+        bIsInputMinus = bMinus
+
+        '全般的なモーダルフォーム表示処理
+        Dim pApp As IApplication
+        Dim hApp As Integer
+
+        pApp = MapSession.MxApplication
+        hApp = pApp.hWnd
+
+        Dim hMe As IntPtr
+        ' Reading Handle creates the window, so the handle exists for SetWindowLong, which must
+        ' run before ShowDialog.
+        hMe = Me.Handle
+        MapSession.SetWindowLong(hMe.ToInt32, -8, hApp)       'テキストボックスの結果を返した後にこのメソッド使用時にはこっちを
+
+        Dim iMyresult As DialogResult
+        iMyresult = Me.ShowDialog()
+        Dim dRes As Double
+
+        ' The text is read however the dialog was closed. Example: "12.5" gives 12.5, while "" or
+        ' "abc" gives 0, the same as a typed 0.
+        If Not IsNumeric(ValueTextBox.Text) Then
+            dRes = 0
+        Else
+            dRes = CDbl(ValueTextBox.Text)
+        End If
+        Me.Close()
+        Return dRes
+
+    End Function
+
+
+End Class
+End Namespace
