@@ -9,8 +9,7 @@ Imports ESRI.ArcGIS.Framework
 Imports Support
 
 Namespace EvdaTo
-<ClassInterface(ClassInterfaceType.None), _
-    ComClass(ETBoundingCircleGraphics.ClassId, ETBoundingCircleGraphics.InterfaceId, ETBoundingCircleGraphics.EventsId), _
+<ComClass(ETBoundingCircleGraphics.ClassId, ETBoundingCircleGraphics.InterfaceId, ETBoundingCircleGraphics.EventsId), _
     ProgId("RenveTia10.ETBoundingCircleGraphics")> _
 Public NotInheritable Class ETBoundingCircleGraphics
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

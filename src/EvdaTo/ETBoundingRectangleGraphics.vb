@@ -20,10 +20,8 @@ Namespace EvdaTo
 ''' <summary>
 ''' 矩形显示范围
 ''' </summary>
-<Guid("c6463637-a621-4c56-9e26-f68229fe8c04"), _
-ProgId("RenveTia10.ETBoundingRectangleGraphics"), _
-    ComClass(ETBoundingRectangleGraphics.ClassId, ETBoundingRectangleGraphics.InterfaceId, ETBoundingRectangleGraphics.EventsId), _
-    ClassInterface(ClassInterfaceType.None)> _
+<ProgId("RenveTia10.ETBoundingRectangleGraphics"), _
+    ComClass(ETBoundingRectangleGraphics.ClassId, ETBoundingRectangleGraphics.InterfaceId, ETBoundingRectangleGraphics.EventsId)> _
 Public NotInheritable Class ETBoundingRectangleGraphics
     Inherits BaseTool
 

@@ -21,8 +21,6 @@ Namespace EvdaTo
 ''' this CLSID and ProgId.
 ''' </summary>
 <ComClass(ETBufferGraphics.ClassId, ETBufferGraphics.InterfaceId, ETBufferGraphics.EventsId), _
-Guid("4c4641b2-7a78-4fd1-a4f8-58fe75f7c0b8"), _
-ClassInterface(ClassInterfaceType.None), _
 ProgId("RenveTia10.ETBufferGraphics")> _
 Public NotInheritable Class ETBufferGraphics
     Inherits BaseTool

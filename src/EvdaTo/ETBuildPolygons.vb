@@ -21,7 +21,7 @@ Namespace EvdaTo
 ''' by this CLSID and ProgId.
 ''' </summary>
 <ComClass(ETBuildPolygons.ClassId, ETBuildPolygons.InterfaceId, ETBuildPolygons.EventsId), _
-Guid("72e040b1-5ecc-4845-993d-4dd08b542324"), ClassInterface(ClassInterfaceType.None), ProgId("RenveTia10.ETBuildPolygons")> _
+ProgId("RenveTia10.ETBuildPolygons")> _
 Public NotInheritable Class ETBuildPolygons
     Inherits BaseCommand
 

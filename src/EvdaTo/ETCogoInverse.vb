@@ -30,8 +30,7 @@ Namespace EvdaTo
     ' NOTE:  Any class IDs generated should be unique for each object
     '          created.
     '
-    <Guid("d27addf8-53d6-4e92-aa88-c85baa1ce866"), _
-    ProgId("RenveTia10.ETCogoInverse"), _
+    <ProgId("RenveTia10.ETCogoInverse"), _
     ComClass("d27addf8-53d6-4e92-aa88-c85baa1ce866", "aa490ffe-c6c8-41d8-a8eb-f541974e7554", "bcb27587-0bb8-4efc-a9f7-6834e5f4c79a")> _
     Public NotInheritable Class ETCogoInverse
         Inherits BaseTool

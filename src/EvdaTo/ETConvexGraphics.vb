@@ -19,9 +19,7 @@ Imports Support
 
 Namespace EvdaTo
 <ComClass(ETConvexGraphics.ClassId, ETConvexGraphics.InterfaceId, ETConvexGraphics.EventsId), _
-Guid("852bf4d6-e7ba-4c05-a1b3-8b22a9d05abb"), _
-ProgId("RenveTia10.ETConvexGraphics"), _
-ClassInterface(ClassInterfaceType.None)> _
+ProgId("RenveTia10.ETConvexGraphics")> _
 Public NotInheritable Class ETConvexGraphics
 	Inherits BaseTool
 

@@ -19,9 +19,7 @@ Namespace EvdaTo
 ''' <summary>
 ''' Command that works in ArcMap/Map/PageLayout
 ''' </summary>
-<Guid("bcdc04a4-43be-4a74-986b-67eec9a9cc3f"), _
- ClassInterface(ClassInterfaceType.None), _
- ProgId("RenveTia10.ETCopyFromLayerCommand"), _
+<ProgId("RenveTia10.ETCopyFromLayerCommand"), _
  ComClass(ETCopyFromLayerCommand.ClassId, ETCopyFromLayerCommand.InterfaceId, ETCopyFromLayerCommand.EventsId)> _
 Public NotInheritable Class ETCopyFromLayerCommand
     Inherits BaseCommand

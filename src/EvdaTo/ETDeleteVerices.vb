@@ -18,9 +18,7 @@ Namespace EvdaTo
 ''' 
 ''' <remarks></remarks>
 ''' -------------------------------------------------------------------------
-<Guid(ETDeleteVerices.ClassId), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ETDeleteVerices.ClassId, _
+<ComClass(ETDeleteVerices.ClassId, _
             ETDeleteVerices.InterfaceId, _
             ETDeleteVerices.EventsId), _
         ProgId("RenveTia10.ETDeleteVerices")> _

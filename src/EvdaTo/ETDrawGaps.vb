@@ -16,9 +16,7 @@ Imports ESRI.ArcGIS.Editor
 Imports Support
 
 Namespace EvdaTo
-<Guid("3c16f6a2-53d2-4df1-9104-b02f7dff668f"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("3c16f6a2-53d2-4df1-9104-b02f7dff668f", "f71cdb14-098b-4335-a80f-0ef090b436a0", "d03c7c60-4e0a-4d1c-a863-d61358bcb2e1"), _
+<ComClass("3c16f6a2-53d2-4df1-9104-b02f7dff668f", "f71cdb14-098b-4335-a80f-0ef090b436a0", "d03c7c60-4e0a-4d1c-a863-d61358bcb2e1"), _
 ProgId("RenveTia10.ETDrawGaps")> _
 Public NotInheritable Class ETDrawGaps
     Inherits BaseTool

@@ -16,9 +16,7 @@ Imports ESRI.ArcGIS.CatalogUI
 Imports ESRI.ArcGIS.Editor
 
 Namespace EvdaTo
-<Guid("74370697-53b9-4886-9cd4-95ab11d38183"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass(ETDrawNodes.ClassId, ETDrawNodes.InterfaceId, ETDrawNodes.EventsId), _
+<ComClass(ETDrawNodes.ClassId, ETDrawNodes.InterfaceId, ETDrawNodes.EventsId), _
      ProgId("RenveTia10.ETDrawNodes")> _
 Public NotInheritable Class ETDrawNodes
     Inherits BaseCommand

@@ -16,9 +16,7 @@ Imports Support
 Namespace EvdaTo
 
 <ComClass(ETDrawPointA.ClassId, ETDrawPointA.InterfaceId, ETDrawPointA.EventsId), _
-ProgId("RenveTia10.ETDrawPointA"), _
-Guid("97dfde12-28d4-4b16-9d1a-3b514b88b6b5"), _
-ClassInterface(ClassInterfaceType.None)> _
+ProgId("RenveTia10.ETDrawPointA")> _
 Public NotInheritable Class ETDrawPointA
     Inherits BaseTool
 

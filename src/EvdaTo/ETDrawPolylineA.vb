@@ -18,7 +18,7 @@ Imports Support
 
 
 Namespace EvdaTo
-<Guid("21b8a576-fdf6-4b19-83d8-ac34f2d76231"), ClassInterface(ClassInterfaceType.None), ComClass(ETDrawPolylineA.ClassId, ETDrawPolylineA.InterfaceId, ETDrawPolylineA.EventsId), ProgId("RenveTia10.ETDrawPolylineA")> _
+<ComClass(ETDrawPolylineA.ClassId, ETDrawPolylineA.InterfaceId, ETDrawPolylineA.EventsId), ProgId("RenveTia10.ETDrawPolylineA")> _
 Public NotInheritable Class ETDrawPolylineA
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 

@@ -19,8 +19,6 @@ Imports Support
 Namespace EvdaTo
 <ComClass(ETEACircleGraphics.ClassId, ETEACircleGraphics.InterfaceId, ETEACircleGraphics.EventsId)>
 <ProgId("RenveTia10.ETEACircleGraphics")>
-<ClassInterface(ClassInterfaceType.None)>
-<Guid("705c8b61-bfe9-4895-83ef-d8f2f25abbe1")>
 Public NotInheritable Class ETEACircleGraphics
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 

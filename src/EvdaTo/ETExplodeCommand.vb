@@ -24,7 +24,7 @@ Namespace EvdaTo
 ''' The Guid here must stay equal to ClassId, since both identify the same COM class that the
 ''' registration functions write under.
 ''' </summary>
-<Guid("7834c053-d7c9-466e-9d9a-0df7f0f7286b"), ClassInterface(ClassInterfaceType.None), ComClass(ETExplodeCommand.ClassId, ETExplodeCommand.InterfaceId, ETExplodeCommand.EventsId), ProgId("RenveTia10.ETExplodeCommand")> _
+<ComClass(ETExplodeCommand.ClassId, ETExplodeCommand.InterfaceId, ETExplodeCommand.EventsId), ProgId("RenveTia10.ETExplodeCommand")> _
 Public NotInheritable Class ETExplodeCommand
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 #Region "COM GUIDs"

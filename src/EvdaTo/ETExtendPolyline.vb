@@ -18,8 +18,6 @@ Imports Support
 
 Namespace EvdaTo
 <ComClass(ETExtendPolyline.ClassId, ETExtendPolyline.InterfaceId, ETExtendPolyline.EventsId), _
-ClassInterface(ClassInterfaceType.None), _
-Guid("a95099cf-2bea-4a1c-a6af-9d9ee513d2db"), _
 ProgId("RenveTia10.ETExtendPolyline")> _
 Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
     Public Const ClassId As String = "a95099cf-2bea-4a1c-a6af-9d9ee513d2db"

@@ -22,8 +22,6 @@ Imports GenFunRuntime
 Namespace EvdaTo
 <ComClass(ETFeaturesToGraphics.ClassId, ETFeaturesToGraphics.InterfaceId, ETFeaturesToGraphics.EventsId)> _
 <ProgId("RenveTia10.ETFeaturesToGraphics")> _
-<Guid("150cc523-a020-4c93-aee2-3f7ed584a983")> _
-<ClassInterface(ClassInterfaceType.None)> _
  Public NotInheritable Class ETFeaturesToGraphics
     Inherits BaseTool
 

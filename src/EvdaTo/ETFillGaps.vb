@@ -15,7 +15,7 @@ Namespace EvdaTo
 ''' ArcMap editing tool, registered as a COM command. The Guid attribute and ClassId must stay
 ''' identical, or registration and existing toolbar placements stop finding the tool.
 ''' </summary>
-<Guid("c84ec29a-edf9-4f95-bc13-8849d6fb22af"), ClassInterface(ClassInterfaceType.None), ComClass(ETFillGaps.ClassId, ETFillGaps.InterfaceId, ETFillGaps.EventsId), ProgId("RenveTia10.ETFillGaps")> Public NotInheritable Class ETFillGaps
+<ComClass(ETFillGaps.ClassId, ETFillGaps.InterfaceId, ETFillGaps.EventsId), ProgId("RenveTia10.ETFillGaps")> Public NotInheritable Class ETFillGaps
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 
 #Region "COM GUIDs"

@@ -13,7 +13,7 @@ Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.esriSystem
 Imports Support
 Namespace EvdaTo
-<ClassInterface(ClassInterfaceType.None)> <ComClass(ETGRLayerCombo.ClassId, ETGRLayerCombo.InterfaceId, ETGRLayerCombo.EventsId), ProgId("RenveTia10.ETGRLayerCombo")> _
+<ComClass(ETGRLayerCombo.ClassId, ETGRLayerCombo.InterfaceId, ETGRLayerCombo.EventsId), ProgId("RenveTia10.ETGRLayerCombo")> _
 Partial Public NotInheritable Class ETGRLayerCombo
     Inherits BaseTool
     Implements ESRI.ArcGIS.SystemUI.IToolControl '--> handles hwnd

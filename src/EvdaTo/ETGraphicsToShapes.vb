@@ -23,7 +23,7 @@ Namespace EvdaTo
 ''' opens a dialog for the current edit layer. The COM and ProgId attributes plus the registration
 ''' functions below are what let ArcMap list it.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> <ComClass(ETGraphicsToShapes.ClassId, ETGraphicsToShapes.InterfaceId, ETGraphicsToShapes.EventsId), ProgId("RenveTia10.ETGraphicsToShapes")> _
+<ComClass(ETGraphicsToShapes.ClassId, ETGraphicsToShapes.InterfaceId, ETGraphicsToShapes.EventsId), ProgId("RenveTia10.ETGraphicsToShapes")> _
 Public NotInheritable Class ETGraphicsToShapes
     Inherits BaseCommand
 

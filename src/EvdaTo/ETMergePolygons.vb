@@ -22,9 +22,7 @@ Namespace EvdaTo
 ''' on the current edit layer, and on release the merge runs as a single undoable edit operation.
 ''' </summary>
 <ComClass(ETMergePolygons.ClassId, ETMergePolygons.InterfaceId, ETMergePolygons.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("RenveTia10.ETMergePolygons")> _
-<Guid("877cd1f3-7161-46ff-9a2c-c77ac5622939")> _
 Public NotInheritable Class ETMergePolygons
     Inherits BaseTool
 

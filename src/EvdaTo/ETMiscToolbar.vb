@@ -12,10 +12,8 @@ Namespace EvdaTo
 ''' Toolbar registered in the command-bar category. Its contents are the commands named in the
 ''' constructor.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("RenveTia10.ETMiscToolbar")> _
 <ComClass(ETMiscToolbar.ClassId, ETMiscToolbar.InterfaceId, ETMiscToolbar.EventsId)> _
-<Guid("98d45f8b-0a33-4a15-b11f-840f93de865f")> _
 Public NotInheritable Class ETMiscToolbar
     Inherits BaseToolbar
 

@@ -22,9 +22,7 @@ Namespace EvdaTo
 ''' The class GUID is what ArcMap stores for this tool. Changing it unregisters existing
 ''' installations and drops the tool from saved toolbars.
 ''' </summary>
-<Guid("d46bc5d9-b6f8-4d4b-a3da-bf577978ec27"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass(ETMoveShapes.ClassId, "b6817f35-9562-448c-bd1e-0c6586a5f2b0", _
+<ComClass(ETMoveShapes.ClassId, "b6817f35-9562-448c-bd1e-0c6586a5f2b0", _
  ETMoveShapes.EventsId), _
  ProgId("RenveTia10.ETMoveShapes")> _
 Public NotInheritable Class ETMoveShapes

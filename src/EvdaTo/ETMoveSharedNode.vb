@@ -23,9 +23,7 @@ Namespace EvdaTo
 ''' A map tool that drags a node shared by several polylines or polygon boundaries and moves it in
 ''' every feature at once. The GUIDs here must match the constants below for COM registration.
 ''' </summary>
-<Guid("fc51e677-7f69-4548-9347-fbe29b4eeb22"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("fc51e677-7f69-4548-9347-fbe29b4eeb22", "9d7f27f7-af9f-4810-b5be-c98eea7b7c1f", "eb6ab4ce-bc48-4e37-ae3a-ecb330840e2d"), _
+<ComClass("fc51e677-7f69-4548-9347-fbe29b4eeb22", "9d7f27f7-af9f-4810-b5be-c98eea7b7c1f", "eb6ab4ce-bc48-4e37-ae3a-ecb330840e2d"), _
 ProgId("RenveTia10.ETMoveSharedNode")>
 Public NotInheritable Class ETMoveSharedNode
     Inherits BaseTool

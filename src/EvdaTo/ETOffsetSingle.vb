@@ -17,9 +17,7 @@ Imports Support
 
 Namespace EvdaTo
 <ComClass(ETOffsetSingle.ClassId, ETOffsetSingle.InterfaceId, ETOffsetSingle.EventsId), _
- Guid("0acf9a9c-2ecc-4221-b46c-21ddba93a7eb"), _
- ProgId("RenveTia10.ETOffsetSingle"), _
- ClassInterface(ClassInterfaceType.None)> _
+ ProgId("RenveTia10.ETOffsetSingle")> _
 Public NotInheritable Class ETOffsetSingle
     Inherits BaseTool
 

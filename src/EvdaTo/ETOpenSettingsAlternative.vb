@@ -9,8 +9,6 @@ Imports Support
 
 Namespace EvdaTo
 <ComClass(ETOpenSettingsAlternative.ClassId, ETOpenSettingsAlternative.InterfaceId, ETOpenSettingsAlternative.EventsId), _
- Guid("1654db8e-aed2-4342-8881-786bd4825944"), _
- ClassInterface(ClassInterfaceType.None), _
  ProgId("EvdaTo.ETOpenSettingsAlternative")> _
 Public NotInheritable Class ETOpenSettingsAlternative
     Inherits BaseCommand

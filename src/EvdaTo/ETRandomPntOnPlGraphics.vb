@@ -25,9 +25,7 @@ Namespace EvdaTo
 ''' The Guid and ComClass ids must stay equal to the constants below. The host finds the tool by
 ''' these ids and the ProgId, so changing any of them orphans existing registrations.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
- Guid("c0954752-d760-4e16-9b69-33b30ad771b6"), _
- ComClass("c0954752-d760-4e16-9b69-33b30ad771b6", "b7be7e8c-da58-4441-a05a-5c70814b89a2", "9998adf8-6c11-4ca1-bed9-34b79ea93a0c"), _
+<ComClass("c0954752-d760-4e16-9b69-33b30ad771b6", "b7be7e8c-da58-4441-a05a-5c70814b89a2", "9998adf8-6c11-4ca1-bed9-34b79ea93a0c"), _
  ProgId("RenveTia10.ETRandomPntOnPlGraphics")> _
 Public NotInheritable Class ETRandomPntOnPlGraphics
     Inherits BaseTool

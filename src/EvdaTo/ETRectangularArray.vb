@@ -22,9 +22,7 @@ Namespace EvdaTo
 ''' The Guid and ComClass ids must match the constants below and stay stable, or existing
 ''' registrations no longer find the command.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
- Guid("364b7652-e7a1-4bde-9845-79267848c15e"), _
- ComClass("364b7652-e7a1-4bde-9845-79267848c15e", "d968d7fe-20bd-42d2-9af3-9c01075e2add", "0f06eaf4-cd65-431f-8262-0472da7d10c6"), _
+<ComClass("364b7652-e7a1-4bde-9845-79267848c15e", "d968d7fe-20bd-42d2-9af3-9c01075e2add", "0f06eaf4-cd65-431f-8262-0472da7d10c6"), _
  ProgId("RenveTia10.ETRectangularArray")> _
 Public NotInheritable Class ETRectangularArray
 	Inherits BaseCommand

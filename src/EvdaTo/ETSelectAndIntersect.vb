@@ -22,9 +22,7 @@ Namespace EvdaTo
 ''' The Guid and the three ComClass IDs must stay equal to ClassId, InterfaceId and EventsId below,
 ''' because COM registration and the ProgId resolve the tool through them.
 ''' </summary>
-<Guid("0db6cc66-b35b-4ebe-8aba-6d361b8f4254"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("0db6cc66-b35b-4ebe-8aba-6d361b8f4254", "5b73237b-e506-4f93-a496-1043019a88c6", "7d7cb9a4-2e4e-431f-ab75-31bf98bd39fa"), _
+<ComClass("0db6cc66-b35b-4ebe-8aba-6d361b8f4254", "5b73237b-e506-4f93-a496-1043019a88c6", "7d7cb9a4-2e4e-431f-ab75-31bf98bd39fa"), _
 ProgId("RenveTia10.ETSelectAndIntersect")> _
 Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
 

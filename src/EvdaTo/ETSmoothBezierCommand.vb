@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports Support
 
 Namespace EvdaTo
-<Guid("3af5daea-9bf8-4cdb-afa3-ee9f856add38"), ClassInterface(ClassInterfaceType.None), ComClass(ETSmoothBezierCommand.ClassId, ETSmoothBezierCommand.InterfaceId, ETSmoothBezierCommand.EventsId), ProgId("RenveTia10.ETSmoothBezierCommand")>  _
+<ComClass(ETSmoothBezierCommand.ClassId, ETSmoothBezierCommand.InterfaceId, ETSmoothBezierCommand.EventsId), ProgId("RenveTia10.ETSmoothBezierCommand")>  _
 Public NotInheritable Class ETSmoothBezierCommand
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

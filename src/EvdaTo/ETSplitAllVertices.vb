@@ -19,7 +19,6 @@ Namespace EvdaTo
     ''' already hold the tool.
     ''' </summary>
     <ComClass(ETSplitAllVertices.ClassId, ETSplitAllVertices.InterfaceId, ETSplitAllVertices.EventsId)> _
-    <Guid("b393528a-5211-45df-bc49-df57d4a4d5ef")> _
     <ProgId("RenveTia10.ETSplitAllVertices")> _
     Public NotInheritable Class ETSplitAllVertices
         Inherits BaseTool

@@ -25,8 +25,7 @@ Namespace EvdaTo
 ''' ArcMap tool that squares the corners of the polygon clicked on the current edit layer, using the
 ''' saved angle tolerance. Pressing S while the tool is active edits that tolerance.
 ''' </summary>
-<Guid("d7659091-8ca4-4c8c-96b1-5720ce7d6676"), _
-ComClass(ETSquarePgCorners.ClassId, ETSquarePgCorners.InterfaceId, ETSquarePgCorners.EventsId), _
+<ComClass(ETSquarePgCorners.ClassId, ETSquarePgCorners.InterfaceId, ETSquarePgCorners.EventsId), _
 ProgId("RenveTia10.ETSquarePgCorners")> _
 Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 

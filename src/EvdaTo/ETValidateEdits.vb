@@ -25,8 +25,7 @@ Namespace EvdaTo
 ''' Command that validates edits across the whole feature class of the current edit layer, as one
 ''' undoable operation.
 ''' </summary>
-<Guid("c2affcd5-ed6e-4520-b8fb-aa5541e90d7d"), _
-  ComClass(ETValidateEdits.ClassId, ETValidateEdits.InterfaceId, ETValidateEdits.EventsId), _
+<ComClass(ETValidateEdits.ClassId, ETValidateEdits.InterfaceId, ETValidateEdits.EventsId), _
   ProgId("RenveTia10.ETValidateEdits")> _
 Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

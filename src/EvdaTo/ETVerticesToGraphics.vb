@@ -19,9 +19,7 @@ Namespace EvdaTo
 ''' <summary>
 ''' Summary description for ETVerticesToGraphics.
 ''' </summary>
-<Guid("9edd9267-3aa8-467d-8956-83afda23a26b"),
-ClassInterface(ClassInterfaceType.None),
-ComClass(ETVerticesToGraphics.ClassId, ETVerticesToGraphics.InterfaceId, ETVerticesToGraphics.EventsId),
+<ComClass(ETVerticesToGraphics.ClassId, ETVerticesToGraphics.InterfaceId, ETVerticesToGraphics.EventsId),
 ProgId("RenveTia10.ETVerticesToGraphics")>
 Public NotInheritable Class ETVerticesToGraphics
     Inherits BaseTool

@@ -20,9 +20,7 @@ Namespace EvdaTo
 ''' among the selected features of the current edit layer as one undoable edit operation. The Guid
 ''' must equal ClassId.
 ''' </summary>
-<Guid("718c6b92-46a7-451f-846f-fd01db5dc349"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ETRemoveSelectedDupPolylines.ClassId, ETRemoveSelectedDupPolylines.InterfaceId, ETRemoveSelectedDupPolylines.EventsId), _
+<ComClass(ETRemoveSelectedDupPolylines.ClassId, ETRemoveSelectedDupPolylines.InterfaceId, ETRemoveSelectedDupPolylines.EventsId), _
 ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
  > Public NotInheritable Class ETRemoveSelectedDupPolylines
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand

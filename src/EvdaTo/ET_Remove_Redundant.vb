@@ -20,9 +20,7 @@ Namespace EvdaTo
 ''' from features of the current edit layer inside it, all as one undoable edit operation. The Guid
 ''' must equal ClassId.
 ''' </summary>
-<Guid("87a8b83b-09d9-418a-8782-7deb24fdc7d7"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ETRemoveRedundant.ClassId, ETRemoveRedundant.InterfaceId, ETRemoveRedundant.EventsId), _
+<ComClass(ETRemoveRedundant.ClassId, ETRemoveRedundant.InterfaceId, ETRemoveRedundant.EventsId), _
 ProgId("RenveTia10.ETRemoveRedundant") _
  > Public NotInheritable Class ETRemoveRedundant
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

@@ -15,9 +15,7 @@ Namespace EvdaTo
 ''' can be composed of objects that allow users to interact with ArcMap through 
 ''' menus and toolbars. 
 ''' </summary>
-<Guid("2888ede8-b687-403f-b8ca-763c0e175ffb"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(GDSMenu.ClassId, GDSMenu.InterfaceId, GDSMenu.EventsId), _
+<ComClass(GDSMenu.ClassId, GDSMenu.InterfaceId, GDSMenu.EventsId), _
 ProgId("RenveTia10.GDSMenu")> _
 Public NotInheritable Class GDSMenu
     Inherits BaseMenu

@@ -11,9 +11,7 @@ Namespace EvdaTo
 ''' COM-visible menu that the tool commands locate on the "EvdaTo" toolbar through the ProgID
 ''' string "EvdaTo.SketchMenu". They use its index as their insertion point.
 ''' </summary>
-<Guid("2a36de5d-4428-4a89-8cf9-16d3bf60dc02"), _
-ClassInterfaceAttribute(ClassInterfaceType.None), _
-ComClass("2a36de5d-4428-4a89-8cf9-16d3bf60dc02", "b38a6ac3-006d-4303-a3bd-3864e95522da", "982f4824-5f87-4ccd-a66e-fd92e7bd6ea9"), _
+<ComClass("2a36de5d-4428-4a89-8cf9-16d3bf60dc02", "b38a6ac3-006d-4303-a3bd-3864e95522da", "982f4824-5f87-4ccd-a66e-fd92e7bd6ea9"), _
 ProgId("RenveTia10.SketchMenu")> _
 Public NotInheritable Class SketchMenu
     Inherits BaseMenu

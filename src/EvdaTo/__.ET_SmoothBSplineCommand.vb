@@ -17,7 +17,6 @@ Imports Support
 
 
 Namespace EvdaTo
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("RenveTia10.ETSmoothBSplineCommand")> _
 <ComClass(ETSmoothBSplineCommand.ClassId, ETSmoothBSplineCommand.InterfaceId, ETSmoothBSplineCommand.EventsId)> _
 Public NotInheritable Class ETSmoothBSplineCommand

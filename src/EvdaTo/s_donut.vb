@@ -20,9 +20,7 @@ Namespace EvdaTo
     ''' Command that puts the donut tool on the add-in toolbar in place of the other drawing tools
     ''' and makes it the active tool.
     ''' </summary>
-    <Guid("9b1171da-628c-495e-a034-789c9947157f")> _
     <ProgId("RenveTia10.s_donut")> _
-    <ClassInterface(ClassInterfaceType.None)> _
     <ComClass(s_donut.ClassId, s_donut.InterfaceId, s_donut.EventsId)> _
     Public NotInheritable Class s_donut
         Inherits BaseCommand

@@ -21,9 +21,7 @@ Namespace EvdaTo
     ''' tools and makes it the active tool.
     ''' </summary>
     <ComClass(s_pie.ClassId, s_pie.InterfaceId, s_pie.EventsId), _
-     ProgId("RenveTia10.s_pie"), _
-     Guid("5bcc3fc1-6ed6-40dc-a5b0-9c982ecfcab6"), _
-     ClassInterface(ClassInterfaceType.None)> _
+     ProgId("RenveTia10.s_pie")> _
     Public NotInheritable Class s_pie
         Inherits BaseCommand
 

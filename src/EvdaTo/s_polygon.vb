@@ -20,9 +20,7 @@ Namespace EvdaTo
     ''' Command that puts the polygon tool on the add-in toolbar in place of the other drawing tools
     ''' and makes it the active tool.
     ''' </summary>
-    <Guid("027adea1-8132-48e0-970f-fab9cfe27d60")> _
     <ProgId("RenveTia10.s_polygon")> _
-    <ClassInterface(ClassInterfaceType.None)> _
         <ComClass(s_polygon.ClassId, s_polygon.InterfaceId, s_polygon.EventsId)> _
     Public NotInheritable Class s_polygon
         Inherits BaseCommand

@@ -20,9 +20,7 @@ Namespace EvdaTo
     ''' Command that puts the polyline tool on the add-in toolbar in place of the other drawing
     ''' tools and makes it the active tool.
     ''' </summary>
-    <Guid("43e7e35d-176a-4ee1-be45-96e53c2767df")> _
     <ProgId("RenveTia10.s_polyline")> _
-    <ClassInterface(ClassInterfaceType.None)> _
     <ComClass(s_polyline.ClassId, s_polyline.InterfaceId, s_polyline.EventsId)> _
     Public NotInheritable Class s_polyline
         Inherits BaseCommand

@@ -20,9 +20,7 @@ Namespace EvdaTo
 ''' "EvdaTo" toolbar and activates it. The Guid here, ClassId and the first ComClass argument must
 ''' stay equal.
 ''' </summary>
-<Guid("5db5ba64-790f-48dd-88fc-ac33b8207450"), _
-ClassInterfaceAttribute(ClassInterfaceType.None), _
-ComClass("5db5ba64-790f-48dd-88fc-ac33b8207450", "c4bf9580-dac9-4229-b480-7523833dcaca", "4fb60372-f0b1-41e2-9012-05426bc1e0f0"), _
+<ComClass("5db5ba64-790f-48dd-88fc-ac33b8207450", "c4bf9580-dac9-4229-b480-7523833dcaca", "4fb60372-f0b1-41e2-9012-05426bc1e0f0"), _
 ProgId("RenveTia10.selPolygon")> _
 Public NotInheritable Class selPolygon
     Inherits BaseCommand

@@ -19,9 +19,7 @@ Namespace EvdaTo
 ''' COM-visible ArcMap command that puts a tool in front of the sketch menu on the "EvdaTo"
 ''' toolbar and activates it. The Guid, ClassId and the first ComClass argument must stay equal.
 ''' </summary>
-<Guid("0024f68c-deff-405f-9ab4-ec1f56ca0479"), _
-ClassInterfaceAttribute(ClassInterfaceType.None), _
-ComClass("0024f68c-deff-405f-9ab4-ec1f56ca0479", "78bcc630-ed81-401b-bfdd-368c3c29170a", "bab4b26f-2f0d-4866-8f16-430e8e0266d6"), _
+<ComClass("0024f68c-deff-405f-9ab4-ec1f56ca0479", "78bcc630-ed81-401b-bfdd-368c3c29170a", "bab4b26f-2f0d-4866-8f16-430e8e0266d6"), _
 ProgId("RenveTia10.selPolyline")> _
 Public NotInheritable Class selPolyline
     Inherits BaseCommand

@@ -20,9 +20,7 @@ Namespace EvdaTo
 ''' "EvdaTo" toolbar and activates it. The Guid, ClassId and the first ComClass argument must stay
 ''' equal.
 ''' </summary>
-<Guid("0c85c2dc-6b72-4121-b8c4-02646df33f75"), _
-ClassInterfaceAttribute(ClassInterfaceType.None), _
-ComClass("0c85c2dc-6b72-4121-b8c4-02646df33f75", "20bf3e6a-3ae2-4705-ba89-427fc5876f80", "e5508be1-f150-4db5-b182-936c9a327097"), _
+<ComClass("0c85c2dc-6b72-4121-b8c4-02646df33f75", "20bf3e6a-3ae2-4705-ba89-427fc5876f80", "e5508be1-f150-4db5-b182-936c9a327097"), _
 ProgId("RenveTia10.smootBezier")> _
 Public NotInheritable Class smootBezier
     Inherits BaseCommand

@@ -15,10 +15,8 @@ Namespace EvdaTo
 ''' puts this command back beside the large-vertices tool and makes it the current tool. The Guid
 ''' here must equal ClassId below.
 ''' </summary>
-<Guid("a2327204-9899-418e-8656-1c5c5505eea4")> _
 <ProgId("RenveTia10.smoothB")> _
 <ComClass(smoothB.ClassId, smoothB.InterfaceId, smoothB.EventsId)> _
-<System.Runtime.InteropServices.ClassInterface(ClassInterfaceType.None)> _
 Public NotInheritable Class smoothB
     Inherits BaseCommand
 

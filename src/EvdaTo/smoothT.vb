@@ -15,10 +15,8 @@ Namespace EvdaTo
 ''' puts this command back beside the large-vertices tool and makes it the current tool. The Guid
 ''' here must equal ClassId below.
 ''' </summary>
-<Guid("6d4e8be6-84cf-4a68-9514-012842781125")> _
 <ProgId("RenveTia10.smoothT")> _
 <ComClass(smoothT.ClassId, smoothT.InterfaceId, smoothT.EventsId)> _
-<System.Runtime.InteropServices.ClassInterface(ClassInterfaceType.None)> _
 Public NotInheritable Class smoothT
     Inherits BaseCommand
 

@@ -15,10 +15,8 @@ Namespace EvdaTo
 ''' inserts the pTarget1 command beside the large-vertices tool and makes it the current tool. The
 ''' Guid here must equal ClassId below.
 ''' </summary>
-<Guid("ee044ded-75ff-4729-b873-92fa2ece9606")> _
 <ProgId("RenveTia10.splitAllVertices")> _
 <ComClass(splitAllVertices.ClassId, splitAllVertices.InterfaceId, splitAllVertices.EventsId)> _
-<System.Runtime.InteropServices.ClassInterface(ClassInterfaceType.None)> _
 Public NotInheritable Class splitAllVertices
     Inherits BaseCommand
 

@@ -15,10 +15,8 @@ Namespace EvdaTo
 ''' inserts the pTarget3 command beside the large-vertices tool and makes it the current tool. The
 ''' Guid here must equal ClassId below.
 ''' </summary>
-<Guid("da3c202b-88ab-41e0-8621-e3c1d4103525")> _
 <ProgId("RenveTia10.splitDistance")> _
 <ComClass(splitDistance.ClassId, splitDistance.InterfaceId, splitDistance.EventsId)> _
-<System.Runtime.InteropServices.ClassInterface(ClassInterfaceType.None)> _
 Public NotInheritable Class splitDistance
     Inherits BaseCommand
 
