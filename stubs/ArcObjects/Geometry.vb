@@ -1,0 +1,150 @@
+' Stand-in for ArcObjects: ESRI.ArcGIS.Geometry interfaces and enums, as far as the project uses them.
+Namespace ESRI.ArcGIS.Geometry
+
+    Public Enum esriGeometryType
+        esriGeometryNull = 0
+        esriGeometryPoint = 1
+        esriGeometryMultipoint = 2
+        esriGeometryPolyline = 3
+        esriGeometryPolygon = 4
+        esriGeometryEnvelope = 5
+        esriGeometryPath = 6
+        esriGeometryRing = 11
+        esriGeometryLine = 13
+        esriGeometryCircularArc = 14
+    End Enum
+
+    Public Interface IGeometry
+        ReadOnly Property GeometryType As esriGeometryType
+        ReadOnly Property Envelope As IEnvelope
+        ReadOnly Property IsEmpty As Boolean
+        Property SpatialReference As ISpatialReference
+        Sub Project(ByVal newReferenceSystem As ISpatialReference)
+    End Interface
+
+    Public Interface IPoint
+        Inherits IGeometry
+        Property X As Double
+        Property Y As Double
+        Property ID As Integer
+        Sub PutCoords(ByVal X As Double, ByVal Y As Double)
+    End Interface
+
+    Public Interface IEnvelope
+        Inherits IGeometry
+        ReadOnly Property Width As Double
+        ReadOnly Property Height As Double
+        ReadOnly Property UpperLeft As IPoint
+        Sub Expand(ByVal dx As Double, ByVal dy As Double, ByVal asRatio As Boolean)
+        Sub CenterAt(ByVal p As IPoint)
+        Sub Union(ByVal inEnvelope As IEnvelope)
+    End Interface
+
+    Public Interface IArea
+        ReadOnly Property Area As Double
+        ReadOnly Property Centroid As IPoint
+    End Interface
+
+    Public Interface ICurve
+        Inherits IGeometry
+        ReadOnly Property Length As Double
+        Property FromPoint As IPoint
+        Property ToPoint As IPoint
+    End Interface
+
+    Public Interface ISegment
+        Inherits ICurve
+    End Interface
+
+    Public Interface ILine
+        Inherits ISegment
+        Sub PutCoords(ByVal from As IPoint, ByVal [to] As IPoint)
+    End Interface
+
+    Public Interface ICircularArc
+        Inherits ISegment
+        ReadOnly Property CenterPoint As IPoint
+        ReadOnly Property Radius As Double
+    End Interface
+
+    Public Interface IConstructCircularArc
+        Sub ConstructCircle(ByVal center As IPoint, ByVal radius As Double, ByVal isCCW As Boolean)
+    End Interface
+
+    Public Interface IPolycurve
+        Inherits ICurve
+        Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double)
+    End Interface
+
+    Public Interface IPolycurve2
+        Inherits IPolycurve
+    End Interface
+
+    Public Interface IPolyline
+        Inherits IPolycurve
+    End Interface
+
+    Public Interface IPolygon
+        Inherits IPolycurve
+    End Interface
+
+    Public Interface IRing
+        Inherits ICurve
+    End Interface
+
+    Public Interface IPath
+        Inherits ICurve
+    End Interface
+
+    Public Interface IMultipoint
+        Inherits IGeometry
+    End Interface
+
+    Public Interface IPointCollection
+        ReadOnly Property PointCount As Integer
+        ReadOnly Property Point(ByVal i As Integer) As IPoint
+        Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+    End Interface
+
+    Public Interface ISegmentCollection
+        Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+    End Interface
+
+    Public Interface IGeometryCollection
+        ReadOnly Property GeometryCount As Integer
+        ReadOnly Property Geometry(ByVal index As Integer) As IGeometry
+        Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+    End Interface
+
+    Public Interface ITopologicalOperator
+        ReadOnly Property Boundary As IGeometry
+        Function Buffer(ByVal distance As Double) As IGeometry
+        Sub Simplify()
+    End Interface
+
+    Public Interface ITopologicalOperator2
+        Inherits ITopologicalOperator
+        Property IsKnownSimple As Boolean
+    End Interface
+
+    Public Interface IRelationalOperator
+        Function Contains(ByVal other As IGeometry) As Boolean
+    End Interface
+
+    Public Interface IProximityOperator
+        Function ReturnDistance(ByVal other As IGeometry) As Double
+    End Interface
+
+    Public Interface ISpatialReference
+        ReadOnly Property Name As String
+    End Interface
+
+    Public Interface IGeographicCoordinateSystem
+        Inherits ISpatialReference
+    End Interface
+
+    Public Interface IProjectedCoordinateSystem
+        Inherits ISpatialReference
+    End Interface
+
+End Namespace

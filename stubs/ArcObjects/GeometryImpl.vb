@@ -1,0 +1,970 @@
+' Stand-in for ArcObjects: the ESRI.ArcGIS.Geometry classes. Vertices are held as plain
+' coordinates; topological, relational and proximity operators are handed on to NetTopologySuite.
+Imports NG = NetTopologySuite.Geometries
+
+Namespace ESRI.ArcGIS.Geometry
+
+    ''' <summary>What every stand-in geometry shares: its spatial reference, projection and the
+    ''' operators computed by NetTopologySuite.</summary>
+    Public MustInherit Class GeometryBase
+        Implements IGeometry, ITopologicalOperator2, IRelationalOperator, IProximityOperator
+
+        Friend Shared ReadOnly Factory As New NG.GeometryFactory()
+        Private m_sr As ISpatialReference
+        Private m_knownSimple As Boolean
+
+        Public MustOverride ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
+        Public MustOverride ReadOnly Property IsEmpty As Boolean Implements IGeometry.IsEmpty
+        ''' <summary>The shape as a NetTopologySuite geometry (rings closed, holes found by nesting).</summary>
+        Public MustOverride Function ToNts() As NG.Geometry
+        ''' <summary>Replaces every vertex by what f makes of it.</summary>
+        Friend MustOverride Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+        ''' <summary>A deep copy with the same spatial reference.</summary>
+        Public MustOverride Function Copy() As GeometryBase
+
+        Public Overridable ReadOnly Property Envelope As IEnvelope Implements IGeometry.Envelope
+            Get
+                Dim env As New EnvelopeClass()
+                If Not IsEmpty Then
+                    Dim e = ToNts().EnvelopeInternal
+                    env.PutCoords(e.MinX, e.MinY, e.MaxX, e.MaxY)
+                End If
+                env.SpatialReference = m_sr
+                Return env
+            End Get
+        End Property
+
+        Public Property SpatialReference As ISpatialReference Implements IGeometry.SpatialReference
+            Get
+                Return m_sr
+            End Get
+            Set(ByVal value As ISpatialReference)
+                m_sr = value
+            End Set
+        End Property
+
+        Public Sub Project(ByVal newReferenceSystem As ISpatialReference) Implements IGeometry.Project
+            Dim t = SpatialReferences.Transformation(m_sr, newReferenceSystem)
+            If t IsNot Nothing AndAlso Not IsEmpty Then MapCoordinates(t)
+            m_sr = newReferenceSystem
+        End Sub
+
+        Public Overridable ReadOnly Property Boundary As IGeometry Implements ITopologicalOperator.Boundary
+            Get
+                Return FromNts(ToNts().Boundary, esriGeometryType.esriGeometryPolyline, m_sr)
+            End Get
+        End Property
+
+        Public Function Buffer(ByVal distance As Double) As IGeometry Implements ITopologicalOperator.Buffer
+            Return FromNts(ToNts().Buffer(distance), esriGeometryType.esriGeometryPolygon, m_sr)
+        End Function
+
+        Public Overridable Sub Simplify() Implements ITopologicalOperator.Simplify
+            m_knownSimple = True
+        End Sub
+
+        Public Property IsKnownSimple As Boolean Implements ITopologicalOperator2.IsKnownSimple
+            Get
+                Return m_knownSimple
+            End Get
+            Set(ByVal value As Boolean)
+                m_knownSimple = value
+            End Set
+        End Property
+
+        Public Function Contains(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Contains
+            If IsEmpty OrElse other Is Nothing OrElse other.IsEmpty Then Return False
+            Return ToNts().Covers(NtsOf(other))
+        End Function
+
+        Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
+            Return ToNts().Distance(NtsOf(other))
+        End Function
+
+        ''' <summary>The NetTopologySuite form of any stand-in geometry.</summary>
+        Public Shared Function NtsOf(ByVal g As IGeometry) As NG.Geometry
+            Return DirectCast(g, GeometryBase).ToNts()
+        End Function
+
+        ''' <summary>Builds a stand-in geometry of the given kind from a NetTopologySuite result.</summary>
+        Public Shared Function FromNts(ByVal g As NG.Geometry, ByVal kind As esriGeometryType, ByVal sr As ISpatialReference) As GeometryBase
+            Dim result As GeometryBase
+            Select Case kind
+                Case esriGeometryType.esriGeometryPoint
+                    Dim p As New Point()
+                    If g IsNot Nothing AndAlso Not g.IsEmpty Then p.PutCoords(g.Coordinate.X, g.Coordinate.Y)
+                    result = p
+                Case esriGeometryType.esriGeometryMultipoint
+                    Dim mp As New Multipoint()
+                    If g IsNot Nothing Then
+                        For Each c In g.Coordinates
+                            mp.Coords.Add(c.Copy())
+                        Next
+                    End If
+                    result = mp
+                Case esriGeometryType.esriGeometryPolygon
+                    Dim pg As New Polygon()
+                    For Each poly In Components(Of NG.Polygon)(g)
+                        pg.Parts.Add(New Ring(Oriented(poly.ExteriorRing.Coordinates, False)))
+                        For Each hole In poly.InteriorRings
+                            pg.Parts.Add(New Ring(Oriented(hole.Coordinates, True)))
+                        Next
+                    Next
+                    result = pg
+                Case Else
+                    Dim pl As New Polyline()
+                    If g IsNot Nothing Then
+                        For Each line In Components(Of NG.LineString)(g)
+                            If line.NumPoints > 1 Then pl.Parts.Add(New Path(line.Coordinates))
+                        Next
+                        For Each poly In Components(Of NG.Polygon)(g)
+                            pl.Parts.Add(New Path(poly.ExteriorRing.Coordinates))
+                            For Each hole In poly.InteriorRings
+                                pl.Parts.Add(New Path(hole.Coordinates))
+                            Next
+                        Next
+                    End If
+                    result = pl
+            End Select
+            result.SpatialReference = sr
+            Return result
+        End Function
+
+        Private Shared Function Components(Of T As NG.Geometry)(ByVal g As NG.Geometry) As List(Of T)
+            Dim list As New List(Of T)
+            If g Is Nothing Then Return list
+            For i = 0 To g.NumGeometries - 1
+                Dim part = g.GetGeometryN(i)
+                If TypeOf part Is T Then
+                    If Not part.IsEmpty Then list.Add(DirectCast(part, T))
+                ElseIf TypeOf part Is NG.GeometryCollection AndAlso part IsNot g Then
+                    list.AddRange(Components(Of T)(part))
+                End If
+            Next
+            Return list
+        End Function
+
+        ''' <summary>Ring vertices turned clockwise (exterior) or counter-clockwise (hole).</summary>
+        Friend Shared Function Oriented(ByVal coords As NG.Coordinate(), ByVal ccw As Boolean) As NG.Coordinate()
+            If NetTopologySuite.Algorithm.Orientation.IsCCW(coords) <> ccw Then
+                Dim r = CType(coords.Clone(), NG.Coordinate())
+                Array.Reverse(r)
+                Return r
+            End If
+            Return coords
+        End Function
+    End Class
+
+    Public Class Point
+        Inherits GeometryBase
+        Implements IPoint
+
+        Private m_x As Double = Double.NaN
+        Private m_y As Double = Double.NaN
+        Private m_id As Integer
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryPoint
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Double.IsNaN(m_x) OrElse Double.IsNaN(m_y)
+            End Get
+        End Property
+
+        Public Property X As Double Implements IPoint.X
+            Get
+                Return m_x
+            End Get
+            Set(ByVal value As Double)
+                m_x = value
+            End Set
+        End Property
+
+        Public Property Y As Double Implements IPoint.Y
+            Get
+                Return m_y
+            End Get
+            Set(ByVal value As Double)
+                m_y = value
+            End Set
+        End Property
+
+        Public Property ID As Integer Implements IPoint.ID
+            Get
+                Return m_id
+            End Get
+            Set(ByVal value As Integer)
+                m_id = value
+            End Set
+        End Property
+
+        Public Sub PutCoords(ByVal X As Double, ByVal Y As Double) Implements IPoint.PutCoords
+            m_x = X
+            m_y = Y
+        End Sub
+
+        Public Overrides Function ToNts() As NG.Geometry
+            If IsEmpty Then Return Factory.CreatePoint()
+            Return Factory.CreatePoint(New NG.Coordinate(m_x, m_y))
+        End Function
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            Dim c = f(New NG.Coordinate(m_x, m_y))
+            PutCoords(c.X, c.Y)
+        End Sub
+
+        Public Overrides Function Copy() As GeometryBase
+            Dim p As New Point()
+            p.PutCoords(m_x, m_y)
+            p.ID = m_id
+            p.SpatialReference = SpatialReference
+            Return p
+        End Function
+
+        Friend Shared Function At(ByVal c As NG.Coordinate, ByVal sr As ISpatialReference) As Point
+            Dim p As New Point()
+            p.PutCoords(c.X, c.Y)
+            p.SpatialReference = sr
+            Return p
+        End Function
+    End Class
+
+    Public Class PointClass
+        Inherits Point
+    End Class
+
+    Public Class EnvelopeClass
+        Inherits GeometryBase
+        Implements IEnvelope, IArea
+
+        Private m_xmin As Double = Double.NaN, m_ymin As Double = Double.NaN
+        Private m_xmax As Double = Double.NaN, m_ymax As Double = Double.NaN
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryEnvelope
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Double.IsNaN(m_xmin)
+            End Get
+        End Property
+
+        Public ReadOnly Property XMin As Double
+            Get
+                Return m_xmin
+            End Get
+        End Property
+        Public ReadOnly Property YMin As Double
+            Get
+                Return m_ymin
+            End Get
+        End Property
+        Public ReadOnly Property XMax As Double
+            Get
+                Return m_xmax
+            End Get
+        End Property
+        Public ReadOnly Property YMax As Double
+            Get
+                Return m_ymax
+            End Get
+        End Property
+
+        Public Sub PutCoords(ByVal xmin As Double, ByVal ymin As Double, ByVal xmax As Double, ByVal ymax As Double)
+            m_xmin = Math.Min(xmin, xmax) : m_xmax = Math.Max(xmin, xmax)
+            m_ymin = Math.Min(ymin, ymax) : m_ymax = Math.Max(ymin, ymax)
+        End Sub
+
+        Public ReadOnly Property Width As Double Implements IEnvelope.Width
+            Get
+                Return If(IsEmpty, 0, m_xmax - m_xmin)
+            End Get
+        End Property
+
+        Public ReadOnly Property Height As Double Implements IEnvelope.Height
+            Get
+                Return If(IsEmpty, 0, m_ymax - m_ymin)
+            End Get
+        End Property
+
+        Public ReadOnly Property UpperLeft As IPoint Implements IEnvelope.UpperLeft
+            Get
+                Return Point.At(New NG.Coordinate(m_xmin, m_ymax), SpatialReference)
+            End Get
+        End Property
+
+        Public Sub Expand(ByVal dx As Double, ByVal dy As Double, ByVal asRatio As Boolean) Implements IEnvelope.Expand
+            If IsEmpty Then Exit Sub
+            If asRatio Then
+                Dim cx = (m_xmin + m_xmax) / 2, cy = (m_ymin + m_ymax) / 2
+                Dim hw = Width * dx / 2, hh = Height * dy / 2
+                PutCoords(cx - hw, cy - hh, cx + hw, cy + hh)
+            Else
+                PutCoords(m_xmin - dx, m_ymin - dy, m_xmax + dx, m_ymax + dy)
+            End If
+        End Sub
+
+        Public Sub CenterAt(ByVal p As IPoint) Implements IEnvelope.CenterAt
+            Dim hw = Width / 2, hh = Height / 2
+            PutCoords(p.X - hw, p.Y - hh, p.X + hw, p.Y + hh)
+        End Sub
+
+        Public Sub Union(ByVal inEnvelope As IEnvelope) Implements IEnvelope.Union
+            Dim o = DirectCast(inEnvelope, EnvelopeClass)
+            If o.IsEmpty Then Exit Sub
+            If IsEmpty Then
+                PutCoords(o.XMin, o.YMin, o.XMax, o.YMax)
+            Else
+                PutCoords(Math.Min(m_xmin, o.XMin), Math.Min(m_ymin, o.YMin), Math.Max(m_xmax, o.XMax), Math.Max(m_ymax, o.YMax))
+            End If
+        End Sub
+
+        Public ReadOnly Property Area As Double Implements IArea.Area
+            Get
+                Return Width * Height
+            End Get
+        End Property
+
+        Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
+            Get
+                Return Point.At(New NG.Coordinate((m_xmin + m_xmax) / 2, (m_ymin + m_ymax) / 2), SpatialReference)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property Envelope As IEnvelope
+            Get
+                Return DirectCast(Copy(), IEnvelope)
+            End Get
+        End Property
+
+        Public Overrides Function ToNts() As NG.Geometry
+            If IsEmpty Then Return Factory.CreatePolygon()
+            Return Factory.ToGeometry(New NG.Envelope(m_xmin, m_xmax, m_ymin, m_ymax))
+        End Function
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            Dim a = f(New NG.Coordinate(m_xmin, m_ymin)), b = f(New NG.Coordinate(m_xmax, m_ymax))
+            PutCoords(a.X, a.Y, b.X, b.Y)
+        End Sub
+
+        Public Overrides Function Copy() As GeometryBase
+            Dim e As New EnvelopeClass()
+            If Not IsEmpty Then e.PutCoords(m_xmin, m_ymin, m_xmax, m_ymax)
+            e.SpatialReference = SpatialReference
+            Return e
+        End Function
+    End Class
+
+    Public Class Multipoint
+        Inherits GeometryBase
+        Implements IMultipoint, IPointCollection
+
+        Friend ReadOnly Coords As New List(Of NG.Coordinate)
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryMultipoint
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Coords.Count = 0
+            End Get
+        End Property
+
+        Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
+            Get
+                Return Coords.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Point(ByVal i As Integer) As IPoint Implements IPointCollection.Point
+            Get
+                Return ESRI.ArcGIS.Geometry.Point.At(Coords(i), SpatialReference)
+            End Get
+        End Property
+
+        Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
+            Coords.Insert(InsertIndex(Coords.Count, before, after), New NG.Coordinate(inPoint.X, inPoint.Y))
+        End Sub
+
+        Public Overrides Function ToNts() As NG.Geometry
+            Return Factory.CreateMultiPointFromCoords(Coords.ToArray())
+        End Function
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            For i = 0 To Coords.Count - 1
+                Coords(i) = f(Coords(i))
+            Next
+        End Sub
+
+        Public Overrides Function Copy() As GeometryBase
+            Dim m As New Multipoint()
+            For Each c In Coords
+                m.Coords.Add(c.Copy())
+            Next
+            m.SpatialReference = SpatialReference
+            Return m
+        End Function
+
+        ''' <summary>Where AddPoint/AddSegment/AddGeometry put an item among count items.</summary>
+        Friend Shared Function InsertIndex(ByVal count As Integer, ByVal before As Object, ByVal after As Object) As Integer
+            If before IsNot Nothing AndAlso Not TypeOf before Is Reflection.Missing Then Return CInt(before)
+            If after IsNot Nothing AndAlso Not TypeOf after Is Reflection.Missing Then Return CInt(after) + 1
+            Return count
+        End Function
+    End Class
+
+    ''' <summary>A path or a ring: one run of vertices, joined by straight segments.</summary>
+    Public MustInherit Class PartBase
+        Inherits GeometryBase
+        Implements ICurve, IPointCollection, ISegmentCollection
+
+        Friend Coords As List(Of NG.Coordinate)
+
+        Protected Sub New(ByVal coords As IEnumerable(Of NG.Coordinate))
+            Me.Coords = New List(Of NG.Coordinate)
+            If coords IsNot Nothing Then
+                For Each c In coords
+                    Me.Coords.Add(New NG.Coordinate(c.X, c.Y))
+                Next
+            End If
+        End Sub
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Coords.Count = 0
+            End Get
+        End Property
+
+        Public ReadOnly Property Length As Double Implements ICurve.Length
+            Get
+                Dim sum As Double = 0
+                For i = 1 To Coords.Count - 1
+                    sum += Coords(i - 1).Distance(Coords(i))
+                Next
+                Return sum
+            End Get
+        End Property
+
+        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+            Get
+                Return If(Coords.Count = 0, New Point(), ESRI.ArcGIS.Geometry.Point.At(Coords(0), SpatialReference))
+            End Get
+            Set(ByVal value As IPoint)
+                Dim c As New NG.Coordinate(value.X, value.Y)
+                If Coords.Count = 0 Then Coords.Add(c) Else Coords(0) = c
+            End Set
+        End Property
+
+        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+            Get
+                Return If(Coords.Count = 0, New Point(), ESRI.ArcGIS.Geometry.Point.At(Coords(Coords.Count - 1), SpatialReference))
+            End Get
+            Set(ByVal value As IPoint)
+                Dim c As New NG.Coordinate(value.X, value.Y)
+                If Coords.Count < 2 Then Coords.Add(c) Else Coords(Coords.Count - 1) = c
+            End Set
+        End Property
+
+        Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
+            Get
+                Return Coords.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Point(ByVal i As Integer) As IPoint Implements IPointCollection.Point
+            Get
+                Return ESRI.ArcGIS.Geometry.Point.At(Coords(i), SpatialReference)
+            End Get
+        End Property
+
+        Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
+            Coords.Insert(Multipoint.InsertIndex(Coords.Count, before, after), New NG.Coordinate(inPoint.X, inPoint.Y))
+        End Sub
+
+        Public Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements ISegmentCollection.AddSegment
+            Dim pts = SegmentCoords(inSegment)
+            If Coords.Count > 0 AndAlso pts.Count > 0 AndAlso Coords(Coords.Count - 1).Equals2D(pts(0)) Then pts.RemoveAt(0)
+            Coords.AddRange(pts)
+        End Sub
+
+        ''' <summary>The vertices a segment stands for (a circular arc densified).</summary>
+        Friend Shared Function SegmentCoords(ByVal seg As ISegment) As List(Of NG.Coordinate)
+            If TypeOf seg Is CircularArc Then Return DirectCast(seg, CircularArc).Densified()
+            Return New List(Of NG.Coordinate) From {New NG.Coordinate(seg.FromPoint.X, seg.FromPoint.Y), New NG.Coordinate(seg.ToPoint.X, seg.ToPoint.Y)}
+        End Function
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            For i = 0 To Coords.Count - 1
+                Coords(i) = f(Coords(i))
+            Next
+        End Sub
+    End Class
+
+    Public Class Path
+        Inherits PartBase
+        Implements IPath
+
+        Public Sub New()
+            MyBase.New(Nothing)
+        End Sub
+
+        Friend Sub New(ByVal coords As IEnumerable(Of NG.Coordinate))
+            MyBase.New(coords)
+        End Sub
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryPath
+            End Get
+        End Property
+
+        Public Overrides Function ToNts() As NG.Geometry
+            If Coords.Count < 2 Then Return Factory.CreateLineString()
+            Return Factory.CreateLineString(Coords.ToArray())
+        End Function
+
+        Public Overrides Function Copy() As GeometryBase
+            Return New Path(Coords) With {.SpatialReference = SpatialReference}
+        End Function
+    End Class
+
+    Public Class Ring
+        Inherits PartBase
+        Implements IRing, IArea
+
+        Public Sub New()
+            MyBase.New(Nothing)
+        End Sub
+
+        Friend Sub New(ByVal coords As IEnumerable(Of NG.Coordinate))
+            MyBase.New(coords)
+        End Sub
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryRing
+            End Get
+        End Property
+
+        ''' <summary>The vertices with the ring closed.</summary>
+        Friend Function Closed() As NG.Coordinate()
+            Dim list As New List(Of NG.Coordinate)(Coords)
+            If list.Count > 0 AndAlso Not list(0).Equals2D(list(list.Count - 1)) Then list.Add(list(0).Copy())
+            Return list.ToArray()
+        End Function
+
+        Public Overrides Function ToNts() As NG.Geometry
+            Dim c = Closed()
+            If c.Length < 4 Then Return Factory.CreatePolygon()
+            Return Factory.CreatePolygon(c)
+        End Function
+
+        Public ReadOnly Property Area As Double Implements IArea.Area
+            Get
+                Return ToNts().Area
+            End Get
+        End Property
+
+        Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
+            Get
+                Return DirectCast(FromNts(ToNts().Centroid, esriGeometryType.esriGeometryPoint, SpatialReference), IPoint)
+            End Get
+        End Property
+
+        Public Overrides Function Copy() As GeometryBase
+            Return New Ring(Coords) With {.SpatialReference = SpatialReference}
+        End Function
+    End Class
+
+    ''' <summary>Polylines and polygons: a list of parts (paths or rings).</summary>
+    Public MustInherit Class Polycurve
+        Inherits GeometryBase
+        Implements IPolycurve2, IPointCollection, ISegmentCollection, IGeometryCollection
+
+        Friend ReadOnly Parts As New List(Of PartBase)
+
+        Protected MustOverride Function NewPart() As PartBase
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Parts.All(Function(p) p.Coords.Count = 0)
+            End Get
+        End Property
+
+        Public ReadOnly Property Length As Double Implements ICurve.Length
+            Get
+                Return Parts.Sum(Function(p) If(TypeOf p Is Ring, New Path(DirectCast(p, Ring).Closed()).Length, p.Length))
+            End Get
+        End Property
+
+        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+            Get
+                Return If(Parts.Count = 0, New Point(), Parts(0).FromPoint)
+            End Get
+            Set(ByVal value As IPoint)
+                If Parts.Count = 0 Then Parts.Add(NewPart())
+                Parts(0).FromPoint = value
+            End Set
+        End Property
+
+        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+            Get
+                Return If(Parts.Count = 0, New Point(), Parts(Parts.Count - 1).ToPoint)
+            End Get
+            Set(ByVal value As IPoint)
+                If Parts.Count = 0 Then Parts.Add(NewPart())
+                Parts(Parts.Count - 1).ToPoint = value
+            End Set
+        End Property
+
+        Public Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double) Implements IPolycurve.Densify
+            If maxSegmentLength <= 0 Then Exit Sub
+            For Each part In Parts
+                Dim dense As New List(Of NG.Coordinate)
+                For i = 0 To part.Coords.Count - 1
+                    If i > 0 Then
+                        Dim a = part.Coords(i - 1), b = part.Coords(i)
+                        Dim n = CInt(Math.Ceiling(a.Distance(b) / maxSegmentLength))
+                        For k = 1 To n - 1
+                            dense.Add(New NG.Coordinate(a.X + (b.X - a.X) * k / n, a.Y + (b.Y - a.Y) * k / n))
+                        Next
+                    End If
+                    dense.Add(part.Coords(i))
+                Next
+                part.Coords = dense
+            Next
+        End Sub
+
+        Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
+            Get
+                Return Parts.Sum(Function(p) p.Coords.Count)
+            End Get
+        End Property
+
+        Public ReadOnly Property Point(ByVal i As Integer) As IPoint Implements IPointCollection.Point
+            Get
+                For Each part In Parts
+                    If i < part.Coords.Count Then Return ESRI.ArcGIS.Geometry.Point.At(part.Coords(i), SpatialReference)
+                    i -= part.Coords.Count
+                Next
+                Throw New ArgumentOutOfRangeException(NameOf(i))
+            End Get
+        End Property
+
+        Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
+            If Parts.Count = 0 Then Parts.Add(NewPart())
+            Parts(Parts.Count - 1).AddPoint(inPoint, before, after)
+        End Sub
+
+        Public Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements ISegmentCollection.AddSegment
+            Dim pts = PartBase.SegmentCoords(inSegment)
+            If Parts.Count = 0 OrElse (Parts(Parts.Count - 1).Coords.Count > 0 AndAlso Not Parts(Parts.Count - 1).Coords.Last().Equals2D(pts(0))) Then Parts.Add(NewPart())
+            Parts(Parts.Count - 1).AddSegment(inSegment)
+        End Sub
+
+        Public ReadOnly Property GeometryCount As Integer Implements IGeometryCollection.GeometryCount
+            Get
+                Return Parts.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Geometry(ByVal index As Integer) As IGeometry Implements IGeometryCollection.Geometry
+            Get
+                Return Parts(index)
+            End Get
+        End Property
+
+        Public Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IGeometryCollection.AddGeometry
+            Dim part = NewPart()
+            part.Coords.AddRange(DirectCast(inGeometry, PartBase).Coords.Select(Function(c) c.Copy()))
+            part.SpatialReference = SpatialReference
+            Parts.Insert(Multipoint.InsertIndex(Parts.Count, before, after), part)
+        End Sub
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            For Each part In Parts
+                part.MapCoordinates(f)
+            Next
+        End Sub
+
+        Protected Function CopyPartsTo(Of T As Polycurve)(ByVal target As T) As T
+            For Each part In Parts
+                Dim p = target.NewPart()
+                p.Coords.AddRange(part.Coords.Select(Function(c) c.Copy()))
+                target.Parts.Add(p)
+            Next
+            target.SpatialReference = SpatialReference
+            Return target
+        End Function
+    End Class
+
+    Public Class Polyline
+        Inherits Polycurve
+        Implements IPolyline
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryPolyline
+            End Get
+        End Property
+
+        Protected Overrides Function NewPart() As PartBase
+            Return New Path()
+        End Function
+
+        Public Overrides Function ToNts() As NG.Geometry
+            Dim lines = Parts.Where(Function(p) p.Coords.Count > 1).Select(Function(p) Factory.CreateLineString(p.Coords.ToArray())).ToArray()
+            If lines.Length = 1 Then Return lines(0)
+            Return Factory.CreateMultiLineString(lines)
+        End Function
+
+        ''' <summary>Drops repeated vertices and parts that hold no segment.</summary>
+        Public Overrides Sub Simplify()
+            For Each part In Parts
+                Dim kept As New List(Of NG.Coordinate)
+                For Each c In part.Coords
+                    If kept.Count = 0 OrElse Not kept(kept.Count - 1).Equals2D(c) Then kept.Add(c)
+                Next
+                part.Coords = kept
+            Next
+            Parts.RemoveAll(Function(p) p.Coords.Count < 2)
+            MyBase.Simplify()
+        End Sub
+
+        Public Overrides Function Copy() As GeometryBase
+            Return CopyPartsTo(New Polyline())
+        End Function
+    End Class
+
+    Public Class Polygon
+        Inherits Polycurve
+        Implements IPolygon, IArea
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryPolygon
+            End Get
+        End Property
+
+        Protected Overrides Function NewPart() As PartBase
+            Return New Ring()
+        End Function
+
+        ''' <summary>Rings nest by containment: a ring inside a shell is its hole, a ring inside a
+        ''' hole is a new shell.</summary>
+        Public Overrides Function ToNts() As NG.Geometry
+            Dim rings = Parts.Select(Function(p) DirectCast(p, Ring).Closed()).Where(Function(c) c.Length >= 4).
+                Select(Function(c) Factory.CreateLinearRing(c)).OrderByDescending(Function(r) Math.Abs(NetTopologySuite.Algorithm.Area.OfRingSigned(r.Coordinates))).ToList()
+            Dim isShell As New List(Of Boolean), holes As New List(Of List(Of NG.LinearRing))
+            For i = 0 To rings.Count - 1
+                Dim container = -1
+                For j = i - 1 To 0 Step -1
+                    If NetTopologySuite.Algorithm.PointLocation.IsInRing(rings(i).Coordinates(0), rings(j).Coordinates) Then container = j : Exit For
+                Next
+                Dim shell = container < 0 OrElse Not isShell(container)
+                isShell.Add(shell)
+                holes.Add(New List(Of NG.LinearRing))
+                If Not shell Then holes(container).Add(rings(i))
+            Next
+            Dim polys As New List(Of NG.Polygon)
+            For i = 0 To rings.Count - 1
+                If isShell(i) Then polys.Add(Factory.CreatePolygon(rings(i), holes(i).ToArray()))
+            Next
+            If polys.Count = 1 Then Return polys(0)
+            Return Factory.CreateMultiPolygon(polys.ToArray())
+        End Function
+
+        ''' <summary>Makes the rings a valid area: closed, not crossing, exteriors clockwise.</summary>
+        Public Overrides Sub Simplify()
+            Dim fixedShape = NetTopologySuite.Geometries.Utilities.GeometryFixer.Fix(ToNts())
+            Dim simple = DirectCast(FromNts(fixedShape, esriGeometryType.esriGeometryPolygon, SpatialReference), Polygon)
+            Parts.Clear()
+            Parts.AddRange(simple.Parts)
+            MyBase.Simplify()
+        End Sub
+
+        Public ReadOnly Property Area As Double Implements IArea.Area
+            Get
+                Return ToNts().Area
+            End Get
+        End Property
+
+        Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
+            Get
+                Return DirectCast(FromNts(ToNts().Centroid, esriGeometryType.esriGeometryPoint, SpatialReference), IPoint)
+            End Get
+        End Property
+
+        Public Overrides Function Copy() As GeometryBase
+            Return CopyPartsTo(New Polygon())
+        End Function
+    End Class
+
+    Public Class Line
+        Inherits GeometryBase
+        Implements ILine
+
+        Private m_from As New Point(), m_to As New Point()
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryLine
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return m_from.IsEmpty OrElse m_to.IsEmpty
+            End Get
+        End Property
+
+        Public ReadOnly Property Length As Double Implements ICurve.Length
+            Get
+                Return Math.Sqrt((m_to.X - m_from.X) ^ 2 + (m_to.Y - m_from.Y) ^ 2)
+            End Get
+        End Property
+
+        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+            Get
+                Return DirectCast(m_from.Copy(), IPoint)
+            End Get
+            Set(ByVal value As IPoint)
+                m_from.PutCoords(value.X, value.Y)
+            End Set
+        End Property
+
+        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+            Get
+                Return DirectCast(m_to.Copy(), IPoint)
+            End Get
+            Set(ByVal value As IPoint)
+                m_to.PutCoords(value.X, value.Y)
+            End Set
+        End Property
+
+        Public Sub PutCoords(ByVal from As IPoint, ByVal [to] As IPoint) Implements ILine.PutCoords
+            FromPoint = from
+            ToPoint = [to]
+        End Sub
+
+        Public Overrides Function ToNts() As NG.Geometry
+            Return Factory.CreateLineString(New NG.Coordinate() {New NG.Coordinate(m_from.X, m_from.Y), New NG.Coordinate(m_to.X, m_to.Y)})
+        End Function
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            m_from.MapCoordinates(f)
+            m_to.MapCoordinates(f)
+        End Sub
+
+        Public Overrides Function Copy() As GeometryBase
+            Dim l As New Line()
+            l.PutCoords(m_from, m_to)
+            l.SpatialReference = SpatialReference
+            Return l
+        End Function
+    End Class
+
+    ''' <summary>A circular arc; here only whole circles are constructed. It is densified into
+    ''' straight segments when added to a path, ring or polycurve.</summary>
+    Public Class CircularArc
+        Inherits GeometryBase
+        Implements ICircularArc, IConstructCircularArc
+
+        Friend Const SegmentsPerCircle As Integer = 128
+        Private m_center As New Point()
+        Private m_radius As Double
+        Private m_ccw As Boolean
+
+        Public Overrides ReadOnly Property GeometryType As esriGeometryType
+            Get
+                Return esriGeometryType.esriGeometryCircularArc
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property IsEmpty As Boolean
+            Get
+                Return m_center.IsEmpty
+            End Get
+        End Property
+
+        Public Sub ConstructCircle(ByVal center As IPoint, ByVal radius As Double, ByVal isCCW As Boolean) Implements IConstructCircularArc.ConstructCircle
+            m_center.PutCoords(center.X, center.Y)
+            m_radius = radius
+            m_ccw = isCCW
+            SpatialReference = center.SpatialReference
+        End Sub
+
+        Public ReadOnly Property CenterPoint As IPoint Implements ICircularArc.CenterPoint
+            Get
+                Return DirectCast(m_center.Copy(), IPoint)
+            End Get
+        End Property
+
+        Public ReadOnly Property Radius As Double Implements ICircularArc.Radius
+            Get
+                Return m_radius
+            End Get
+        End Property
+
+        Public ReadOnly Property Length As Double Implements ICurve.Length
+            Get
+                Return 2 * Math.PI * m_radius
+            End Get
+        End Property
+
+        ''' <summary>A whole circle starts and ends due east of its centre.</summary>
+        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+            Get
+                Return Point.At(New NG.Coordinate(m_center.X + m_radius, m_center.Y), SpatialReference)
+            End Get
+            Set(ByVal value As IPoint)
+                m_radius = Math.Sqrt((value.X - m_center.X) ^ 2 + (value.Y - m_center.Y) ^ 2)
+            End Set
+        End Property
+
+        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+            Get
+                Return FromPoint
+            End Get
+            Set(ByVal value As IPoint)
+                FromPoint = value
+            End Set
+        End Property
+
+        Friend Function Densified() As List(Of NG.Coordinate)
+            Dim pts As New List(Of NG.Coordinate)
+            Dim sign = If(m_ccw, 1, -1)
+            For k = 0 To SegmentsPerCircle
+                Dim a = sign * 2 * Math.PI * k / SegmentsPerCircle
+                pts.Add(New NG.Coordinate(m_center.X + m_radius * Math.Cos(a), m_center.Y + m_radius * Math.Sin(a)))
+            Next
+            Return pts
+        End Function
+
+        Public Overrides Function ToNts() As NG.Geometry
+            Return Factory.CreateLineString(Densified().ToArray())
+        End Function
+
+        Friend Overrides Sub MapCoordinates(ByVal f As Func(Of NG.Coordinate, NG.Coordinate))
+            m_center.MapCoordinates(f)
+        End Sub
+
+        Public Overrides Function Copy() As GeometryBase
+            Dim a As New CircularArc()
+            a.ConstructCircle(m_center, m_radius, m_ccw)
+            a.SpatialReference = SpatialReference
+            Return a
+        End Function
+    End Class
+
+End Namespace
