@@ -93,8 +93,15 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property SpatialReference As ISpatialReference
     End Interface
 
+    Public Enum esriWorkspaceType
+        esriFileSystemWorkspace = 0
+        esriLocalDatabaseWorkspace = 1
+        esriRemoteDatabaseWorkspace = 2
+    End Enum
+
     Public Interface IWorkspace
         ReadOnly Property PathName As String
+        ReadOnly Property Type As esriWorkspaceType
     End Interface
 
     Public Interface IDataset

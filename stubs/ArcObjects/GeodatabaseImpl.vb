@@ -525,6 +525,13 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
+        ''' <summary>A folder of shapefiles, or classes in memory of the same kind.</summary>
+        Public ReadOnly Property Type As esriWorkspaceType Implements IWorkspace.Type
+            Get
+                Return esriWorkspaceType.esriFileSystemWorkspace
+            End Get
+        End Property
+
         Public Sub Add(ByVal fc As FeatureClass)
             fc.m_workspace = Me
             Classes.Add(fc)

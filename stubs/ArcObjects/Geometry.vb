@@ -131,6 +131,10 @@ Namespace ESRI.ArcGIS.Geometry
         Function Contains(ByVal other As IGeometry) As Boolean
     End Interface
 
+    Public Interface ITransform2D
+        Sub Move(ByVal dx As Double, ByVal dy As Double)
+    End Interface
+
     Public Interface IProximityOperator
         Function ReturnDistance(ByVal other As IGeometry) As Double
     End Interface

@@ -8,6 +8,7 @@ Namespace ESRI.ArcGIS.Geometry
     ''' operators computed by NetTopologySuite.</summary>
     Public MustInherit Class GeometryBase
         Implements IGeometry, ITopologicalOperator2, IRelationalOperator, IProximityOperator
+        Implements ITransform2D
 
         Friend Shared ReadOnly Factory As New NG.GeometryFactory()
         Private m_sr As ISpatialReference
@@ -80,6 +81,10 @@ Namespace ESRI.ArcGIS.Geometry
         Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
             Return ToNts().Distance(NtsOf(other))
         End Function
+
+        Public Sub Move(ByVal dx As Double, ByVal dy As Double) Implements ITransform2D.Move
+            MapCoordinates(Function(c) New NG.Coordinate(c.X + dx, c.Y + dy))
+        End Sub
 
         ''' <summary>The NetTopologySuite form of any stand-in geometry.</summary>
         Public Shared Function NtsOf(ByVal g As IGeometry) As NG.Geometry
