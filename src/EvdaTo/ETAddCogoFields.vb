@@ -192,7 +192,7 @@ Public NotInheritable Class ETAddCogoFields
             End If
 
             ' Get the new feature layer
-            pFeatureLayer = GeoHelper.openFC(File_FC)
+            pFeatureLayer = GeoHelper.ETGetLayerByName(File_FC)
             ' If the path cannot be opened as a feature layer, the user is told and nothing is
             ' changed.
             If pFeatureLayer Is Nothing Then

@@ -132,14 +132,14 @@ Public NotInheritable Class ETBoundingCircleGraphics
 
             If Len(Trim(MapSession.Session.cmbSearchLayer.Text)) > 0 Then
                 strLayerName = Trim(MapSession.Session.cmbSearchLayer.Text)
-                pFLayer = GeoHelper.ET_GetLayerFromName(strLayerName)
+                pFLayer = GeoHelper.ETGetLayerByName(strLayerName)
                 If pFLayer Is Nothing Then
                     m_bEnabled = False
                     ' Exit Property leaves Enabled unassigned, so it returns False, matching
                     ' m_bEnabled.
                     Exit Property
                 Else
-                    m_bEnabled = GeoHelper.ET_IsFeatureWithShapeLyr(ETGeneral_ETSelectedFeatures, pFLayer)
+                    m_bEnabled = GeoHelper.CheckLicense(ETGeneral_ETSelectedFeatures, pFLayer)
                 End If
             Else
                 m_bEnabled = False
@@ -255,7 +255,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
             strLayerName = MapSession.Session.lblSearchLayer.Text
 
             'Return the feature layer of the search layer and its feature class
-            pFLayer = GeoHelper.ET_GetLayerFromName(strETSearchID)
+            pFLayer = GeoHelper.ETGetLayerByName(strETSearchID)
             If pFLayer Is Nothing Then Exit Sub
             pFeatureClass = pFLayer.FeatureClass
             If pFeatureClass Is Nothing Then Exit Sub
@@ -274,7 +274,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
             pEnv.Project(pSpaRef)
 
             'Count the features of the fc inside the tracked extent
-            iCountSelectedFeatures = GeoHelper.ET_FeatureCountInExtent(pEnv, pFeatureClass, pSpaRef, ET_INTERSECT)
+            iCountSelectedFeatures = GeoHelper.CountFeatures(pEnv, pFeatureClass, pSpaRef, ET_INTERSECT)
             ' An empty rectangle ends the click here, before any cursor is opened or the library
             ' is called.
             If iCountSelectedFeatures <= 0 Then Exit Sub
@@ -289,7 +289,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
                 bGetRecordsFromSelect = True
             End If
 
-            pFeatCur = GeoHelper.ET_SpatialQuery_Find_In(pEnv, pFeatureClass, pSpaRef, ET_INTERSECT, "")
+            pFeatCur = GeoHelper.GetFeatureCursor(pEnv, pFeatureClass, pSpaRef, ET_INTERSECT, "")
 
             'Set the mouse cursor
             m_pMouseCursor = New MouseCursor

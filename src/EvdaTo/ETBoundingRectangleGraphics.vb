@@ -151,12 +151,12 @@ Public NotInheritable Class ETBoundingRectangleGraphics
             If Len(Trim(MapSession.Session.ET_Search_Centre.Text)) > 0 Then
 
                 Dim ET_Path As String = Trim(MapSession.Session.ET_Search_Centre.Text)
-                Dim pFeatureLayer As IFeatureLayer = GeoHelper.ETGeoWorkspaceLayer(ET_Path)
+                Dim pFeatureLayer As IFeatureLayer = GeoHelper.ETGetLayerByName(ET_Path)
                 If pFeatureLayer Is Nothing Then
                     m_enabled = False
                     Exit Property
                 End If
-                m_enabled = GeoHelper.ETLayerHasSelectedFeatures(ResourceStrings.GetString(4537), pFeatureLayer)
+                m_enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537), pFeatureLayer)
             Else
                 m_enabled = False
             End If
@@ -277,7 +277,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
             ' This text names the output that receives the rectangle graphics. It is passed on
             ' without being checked here.
             ET_Path_Buffer = MapSession.Session.ET_Search_Data.Text '取得目标缓冲图层的地理处理缓存数据
-            plFeatureLayer = GeoHelper.ETGeoWorkspaceLayer(ET_Path)
+            plFeatureLayer = GeoHelper.ETGetLayerByName(ET_Path)
 
             If plFeatureLayer Is Nothing Then
                 Exit Sub
@@ -307,7 +307,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
             ' A result of zero or less ends the click before any selection is made. A positive
             ' value is passed unchanged to ET_BoundingRectangleGraphics.
-            i_Meters = GeoHelper.ETGeoFieldNames(pBoundEnvelope, pFeatureClass, pSpaRef, ResourceStrings.GetString(266))
+            i_Meters = GeoHelper.CountFeatures(pBoundEnvelope, pFeatureClass, pSpaRef, ResourceStrings.GetString(266))
             If i_Meters <= 0 Then
                 Exit Sub
             End If
@@ -316,7 +316,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
             pArea = pBoundEnvelope
 
 
-            pFeatureCursor = GeoHelper.ETGeoSelectFromGeometryAreaAnyFeature(pBoundEnvelope, pFeatureClass, pSpaRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pFeatureCursor = GeoHelper.GetFeatureCursor(pBoundEnvelope, pFeatureClass, pSpaRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
 
 
             pcursor2 = New MouseCursor

@@ -123,7 +123,7 @@ Public NotInheritable Class ETBufferGraphics
                     ' Leaving before the final assignment returns the Boolean default, False.
                     Exit Property
                 Else
-                    m_bEnabled = GeoHelper.FindField(cConst.ch_ShapeField, FCpEChsFeatureLayer)
+                    m_bEnabled = GeoHelper.LayerHasField(cConst.ch_ShapeField, FCpEChsFeatureLayer)
                 End If
             Else
                 m_bEnabled = False
@@ -277,7 +277,7 @@ Public NotInheritable Class ETBufferGraphics
             pEnvelope.SpatialReference = pEditMap.SpatialReference ''Input the Spatial Reference
             pEnvelope.Project(pGraphicsDataSpatialRef)
 
-            lGraphicsBufferSelID = GeoHelper.ETOutputSeledFeatureIDsInArea(pEnvelope, pDataFeatureClass,
+            lGraphicsBufferSelID = GeoHelper.CountFeatures(pEnvelope, pDataFeatureClass,
                                                                                 pGraphicsDataSpatialRef, cConst.ET_csFeatureClass)
             ' A result of zero or less ends the drag silently, without buffering.
             If lGraphicsBufferSelID <= 0 Then
@@ -286,7 +286,7 @@ Public NotInheritable Class ETBufferGraphics
 
             ''Input the spatial reference of the graphics data and the geometry
             piaEnvelope = CType(pEnvelope, IArea)
-            pFeatureCursor = GeoHelper.ETOutputSelectedFeatures(pEnvelope, pDataFeatureClass, pGraphicsDataSpatialRef,
+            pFeatureCursor = GeoHelper.GetFeatureCursor(pEnvelope, pDataFeatureClass, pGraphicsDataSpatialRef,
                                                               cConst.ET_csFeatureClass, cConst.csET_Area)
 
             pMouseCursor = New MouseCursor

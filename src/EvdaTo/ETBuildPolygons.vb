@@ -106,7 +106,7 @@ Public NotInheritable Class ETBuildPolygons
     End Property
     Private Sub ETchangedDataSetting()
         Try
-            m_bEnabled = GeoHelper.ETReturnOutLinkerData(cConst.csOutLinkerActivatedIsSet, False, False)
+            m_bEnabled = GeoHelper.CheckLicense(cConst.csOutLinkerActivatedIsSet, False, False)
         Catch
             m_bEnabled = False
             MsgBox(cConst.csErr & Err.Number & cConst.csErrDes & Err.Description & cConst.csErrSours & Err.Source & cConst.csFailOutLinkerData)
@@ -116,7 +116,7 @@ Public NotInheritable Class ETBuildPolygons
 
     Private Sub ETchangedDataStart()
         Try
-            m_bEnabled = GeoHelper.ETReturnOutLinkerData(cConst.csOutLinkerActivatedIsSet, False, False)
+            m_bEnabled = GeoHelper.CheckLicense(cConst.csOutLinkerActivatedIsSet, False, False)
         Catch ex As Exception
             MsgBox(cConst.csErr & Err.Number & cConst.csErrDes & Err.Description & cConst.csErrSours & Err.Source & cConst.csFailOutLinkerDataStart)
             Exit Sub

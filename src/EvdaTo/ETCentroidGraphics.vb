@@ -134,7 +134,7 @@ Public NotInheritable Class ETCentroidGraphics
             Dim sLayer As String
             If Len(Trim(MapSession.Session.cboLayer.Text)) > 0 Then
                 sLayer = Trim(MapSession.Session.cboLayer.Text)
-                pFL = GeoHelper.ETFindFeatureLayer(sLayer)
+                pFL = GeoHelper.ETGetLayerByName(sLayer)
                 If pFL Is Nothing Then
                     bLayerOK = False
                     ' Leaving here before Enabled is assigned returns False, the default for a
@@ -142,7 +142,7 @@ Public NotInheritable Class ETCentroidGraphics
                     Exit Property
                 Else
                     ' bLayerOK is kept as a field so OnCreate can reuse the last result.
-                    bLayerOK = GeoHelper.ETisTableEditor(ResourceStrings.GetString(2053), pFL)
+                    bLayerOK = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), pFL)
                 End If
             Else
                 bLayerOK = False
@@ -228,7 +228,7 @@ Public NotInheritable Class ETCentroidGraphics
             ' passed on to the drawing routine.
             Dim pLayer As String = MapSession.Session.cboLayer.Text
             Dim sLayer As String = MapSession.Session.cboTarget.Text
-            pFL = GeoHelper.ETFindFeatureLayer(pLayer)
+            pFL = GeoHelper.ETGetLayerByName(pLayer)
             If pFL Is Nothing Then Exit Sub
             pFeatCls = pFL.FeatureClass
             If pFeatCls Is Nothing Then
@@ -250,7 +250,7 @@ Public NotInheritable Class ETCentroidGraphics
             pEnv.Project(pSpacRef)
             ' The count and the cursor request below get the same envelope, feature class,
             ' reference and resource 266, so both work from the same filter inputs.
-            Dim iCnt As Integer = GeoHelper.ETGetFeatureCount(pEnv, pFeatCls, pSpacRef, ResourceStrings.GetString(266))
+            Dim iCnt As Integer = GeoHelper.CountFeatures(pEnv, pFeatCls, pSpacRef, ResourceStrings.GetString(266))
 
             ' A zero or negative count stops here, before a cursor is opened or the drawing
             ' routine is called.
@@ -258,7 +258,7 @@ Public NotInheritable Class ETCentroidGraphics
 
             Dim pArea As IArea = pEnv
 
-            eCur = GeoHelper.ETGetFeatureCursorID(pEnv, pFeatCls, pSpacRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            eCur = GeoHelper.GetFeatureCursor(pEnv, pFeatCls, pSpacRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             pCursor = New MouseCursor
             pCursor.SetCursor(2)
 

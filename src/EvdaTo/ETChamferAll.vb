@@ -264,7 +264,7 @@ Public NotInheritable Class ETChamferAll
             pbSearchGeom.SpatialReference = prjSR1
             pbSearchGeom.Project(pbSR)
 
-            pMatchedFC = GeoHelper.dd(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266))
+            pMatchedFC = GeoHelper.CountFeatures(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266))
 
             ' Only a result of exactly 1 goes on. Any other value beeps and exits before an edit
             ' operation is started.
@@ -281,7 +281,7 @@ Public NotInheritable Class ETChamferAll
 
             strAddressOver = SettingsAccessor.Settings.AddressOver
 
-            pFeatCur = GeoHelper.de(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266), ResourceStrings.atr(287))
+            pFeatCur = GeoHelper.GetFeatureCursor(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266), ResourceStrings.atr(287))
             ' The first feature and the open cursor are both passed to the chamfer run.
             pFeat = pFeatCur.NextFeature()
             If pFeat Is Nothing Then

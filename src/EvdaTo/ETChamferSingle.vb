@@ -337,7 +337,7 @@ Public NotInheritable Class ETChamferSingle
             pEnv.Project(pFeatSpatialRef)
 
 
-            SelectCount = GeoHelper.ETSelectSet(pEnv, pFeatClass, pFeatSpatialRef, ResourceStrings.GetString(266))
+            SelectCount = GeoHelper.CountFeatures(pEnv, pFeatClass, pFeatSpatialRef, ResourceStrings.GetString(266))
 
 
             ' Zero hits or several overlapping features are ambiguous, so the click is refused
@@ -363,7 +363,7 @@ Public NotInheritable Class ETChamferSingle
             Dim SelectFeature As IFeature
             ' This uses the same envelope and filter as the count above, so the first feature here
             ' is the single feature that was counted.
-            pFeatCursor = GeoHelper.ETGetFeatureCursor(pEnv, pFeatClass, pFeatSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            pFeatCursor = GeoHelper.GetFeatureCursor(pEnv, pFeatClass, pFeatSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
             SelectFeature = pFeatCursor.NextFeature
 
             If SelectFeature Is Nothing Then

@@ -171,7 +171,7 @@ Public NotInheritable Class ETCleanDangles
     ''' </summary>
     Private Sub evaluateEnabled()
         Try
-            m_pActiveViewEvents_Enabled = GeoHelper.CheckToolEnabled(ResourceStrings.GetString(3078))
+            m_pActiveViewEvents_Enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
         Catch ex As Exception
             m_pActiveViewEvents_Enabled = False
             Dim result As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546), , Nothing)
@@ -179,7 +179,7 @@ Public NotInheritable Class ETCleanDangles
     End Sub
     Private Sub updateEnabled()
         Try
-            m_pActiveViewEvents_Enabled = GeoHelper.CheckToolEnabled(ResourceStrings.GetString(3078))
+            m_pActiveViewEvents_Enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
         Catch ex As Exception
             Dim result As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629), , Nothing)
         End Try
@@ -314,7 +314,7 @@ Public NotInheritable Class ETCleanDangles
             pInvalidArea = New InvalidArea
 
             pInvalidArea.Display = pEditor.Display
-            pCursor = GeoHelper.SearchFeaturesInEnvelope(pEnv, pFC, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pCursor = GeoHelper.GetFeatureCursor(pEnv, pFC, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
 

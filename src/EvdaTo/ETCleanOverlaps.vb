@@ -259,7 +259,7 @@ Namespace EvdaTo
                 ' like coordinates even when the map and data use different systems.
                 pEnv.SpatialReference = mp_Map.SpatialReference
                 pEnv.Project(pSPRef)
-                iSelCount = GeoHelper.ETGetSelectFeaturesCountSR(pEnv, pFeatCls, pSPRef, ResourceStrings.GetString(266))
+                iSelCount = GeoHelper.CountFeatures(pEnv, pFeatCls, pSPRef, ResourceStrings.GetString(266))
                 ' Zero or a negative count ends here without starting an edit operation, so no
                 ' empty undo entry is created.
                 If iSelCount <= 0 Then
@@ -272,7 +272,7 @@ Namespace EvdaTo
                     ' undo step named by the resource string.
                     pEditor.StartOperation()
 
-                    pSFeatCur = GeoHelper.ETGetFeatureLayerSelectionCursor(pEnv, pFeatCls, pSPRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+                    pSFeatCur = GeoHelper.GetFeatureCursor(pEnv, pFeatCls, pSPRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
                     pMouseCursor = New MouseCursor
                     pMouseCursor.SetCursor(2)
                     ' The precomputed count and projected envelope limit the runner to the

@@ -112,7 +112,7 @@ Namespace EvdaTo
         Private Sub CheckIfEditingStarted()
             Try
                 ' On error the command is disabled before the message is shown.
-                m_IsEnabled = GeoHelper.ETGetRegistryBool(ResourceStrings.GetString(2053))
+                m_IsEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053))
             Catch ex As Exception
                 m_IsEnabled = False
                 Dim Reply As MsgBoxResult

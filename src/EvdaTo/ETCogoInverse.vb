@@ -145,7 +145,7 @@ Namespace EvdaTo
                     If TypeOf hook Is IMxApplication Then
                         MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
 
-                        Me.m_editor = EditorAccess.g_Editor
+                        Me.m_editor = EditorAccess.GetEditor
                         Me.m_pEditorEvents = CType(m_editor, Editor)
 
                         ' This copies the flag as it is at creation time, which is False unless a
@@ -177,7 +177,7 @@ Namespace EvdaTo
         ''' </summary>
         Private Sub copydata()
             Try
-                m_pEnabled = GeoHelper.CheckRegister(ResourceStrings.ReadString(3078))
+                m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 
             Catch
                 m_pEnabled = False
@@ -192,7 +192,7 @@ Namespace EvdaTo
         ''' </summary>
         Private Sub SDECopyData()
             Try
-                m_pEnabled = GeoHelper.CheckRegister(ResourceStrings.ReadString(3078))
+                m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 
             Catch
                 MsgBox(ResourceStrings.ReadString(339) & Err.Number & ResourceStrings.ReadString(352) & _
@@ -264,7 +264,7 @@ Namespace EvdaTo
                 pEnvelope.SpatialReference = p_Map.SpatialReference
                 pEnvelope.Project(pModelFeatureSpatialReference)
 
-                iStatus = GeoHelper.ET_SelectFeatureUsingEnvelope(pEnvelope, pCurrentFeatureClass, pModelFeatureSpatialReference, ResourceStrings.ReadString(266))
+                iStatus = GeoHelper.CountFeatures(pEnvelope, pCurrentFeatureClass, pModelFeatureSpatialReference, ResourceStrings.ReadString(266))
                 ' A zero status ends the click before any edit operation is started.
                 If iStatus = 0 Then Exit Sub
                 myInvalidArea = New InvalidArea
@@ -279,7 +279,7 @@ Namespace EvdaTo
                 points = MapHelpers.ET_CheckPrec(iNumberOfFeatures) - 1
 
                 'Return selected features in an interator
-                FeatureCursor = GeoHelper.ET_GetSelectedFeatureCursor(pEnvelope, pCurrentFeatureClass, pModelFeatureSpatialReference, ResourceStrings.ReadString(266), ResourceStrings.ReadString(474))
+                FeatureCursor = GeoHelper.GetFeatureCursor(pEnvelope, pCurrentFeatureClass, pModelFeatureSpatialReference, ResourceStrings.ReadString(266), ResourceStrings.ReadString(474))
                 ' This exits before StartOperation, so no edit operation is left open.
                 If FeatureCursor Is Nothing Then
                     MsgBox(ResourceStrings.ReadString(5219))

@@ -234,7 +234,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
             ' system and the box lands in the feature class's coordinates.
             pEnv.SpatialReference = m_pSpatialRef
             pEnv.Project(pSR)
-            Dim result As Integer = GeoHelper.GetFeatures(pEnv, pRecLayer, pSR, ResourceStrings.GetETString(266))
+            Dim result As Integer = GeoHelper.CountFeatures(pEnv, pRecLayer, pSR, ResourceStrings.GetETString(266))
             ' Exactly one feature must be hit; zero or several give a beep and leave the form
             ' unchanged.
             If result <> 1 Then
@@ -258,7 +258,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
             Else
                 txtMeasCol = 2
             End If
-            pRecCursor = GeoHelper.SearchPointContainedFeatures(pEnv, pRecLayer, pSR, ResourceStrings.GetETString(266), ResourceStrings.GetETString(474))
+            pRecCursor = GeoHelper.GetFeatureCursor(pEnv, pRecLayer, pSR, ResourceStrings.GetETString(266), ResourceStrings.GetETString(474))
             Dim pRecordFeature1 As IFeature
             pRecordFeature1 = pRecCursor.NextFeature
 

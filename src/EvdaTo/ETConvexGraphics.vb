@@ -130,7 +130,7 @@ Public NotInheritable Class ETConvexGraphics
 				Dim pTestFCLayer As IFeatureLayer
 
 				Dim sLayerName As String = Trim(MapSession.Session.TextBox_TileLayerName.Text)
-				pTestFCLayer = GeoHelper.GetFeatureLayerFromLayerName(sLayerName)
+				pTestFCLayer = GeoHelper.ETGetLayerByName(sLayerName)
 
 				If pTestFCLayer Is Nothing Then
 					bEnable = False
@@ -236,7 +236,7 @@ Public NotInheritable Class ETConvexGraphics
 			Dim pArea As IArea
 
 
-			pFLayer = GeoHelper.GetFeatureLayerFromLayerName(strLayerName)
+			pFLayer = GeoHelper.ETGetLayerByName(strLayerName)
 
 
 			If pFLayer Is Nothing Then
@@ -271,7 +271,7 @@ Public NotInheritable Class ETConvexGraphics
 			Dim Result As Integer
 
 			'... get features in envelope
-			Result = GeoHelper.GetSelectFeatureIDSet(pEnv, pFClass, pSpaRef, Constant_PolygonIndex)
+			Result = GeoHelper.CountFeatures(pEnv, pFClass, pSpaRef, Constant_PolygonIndex)
 
 			' A result of zero or less ends the click without calling the convex routine. A
 			' positive result is passed on to the routine with the cursor.
@@ -293,7 +293,7 @@ Public NotInheritable Class ETConvexGraphics
 				IsPartWhole = True 'Collect full part for all features in envelope
 			End If
 
-			pCursor = GeoHelper.GetSelectCursorFromEnv(pEnv, pFClass, pSpaRef, Constant_PolygonIndex, Constant_FullPart)
+			pCursor = GeoHelper.GetFeatureCursor(pEnv, pFClass, pSpaRef, Constant_PolygonIndex, Constant_FullPart)
 
 			pCursors = New MouseCursor
 			pCursors.SetCursor(2)

@@ -132,7 +132,7 @@ Public NotInheritable Class ETCopyAttributes
                     ' This parses as (EditState = esriStateEditing) = True, so m_bEnabled is
                     ' assigned only when editing is already active at creation. The Enabled
                     ' property overwrites it on every poll anyway.
-                    If m_pEditor.EditState = esriEditState.esriStateEditing = True Then m_bEnabled = GeoHelper.GetMapUnits(ResourceStrings.GetString(64))
+                    If m_pEditor.EditState = esriEditState.esriStateEditing = True Then m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(64))
                 Else
                     MyBase.m_enabled = False
                 End If
@@ -356,7 +356,7 @@ Public NotInheritable Class ETCopyAttributes
 
             ' The source layer is resolved by the text in the combo box. If no layer has that
             ' name, the user is alerted and nothing else runs.
-            psFeatureLayer2 = GeoHelper.GetLayerByName(MapSession.ExtentHandler.SourceComboBox.Text)
+            psFeatureLayer2 = GeoHelper.ETGetLayerByName(MapSession.ExtentHandler.SourceComboBox.Text)
 
 
             If psFeatureLayer2 Is Nothing Then
@@ -369,7 +369,7 @@ Public NotInheritable Class ETCopyAttributes
             pGSet = psFeatureLayer2
             pSpatialRefFuente = pGSet.SpatialReference
 
-            psFeatureLayer1 = GeoHelper.GetLayerByName(MapSession.ExtentHandler.TargetComboBox.Text)
+            psFeatureLayer1 = GeoHelper.ETGetLayerByName(MapSession.ExtentHandler.TargetComboBox.Text)
             If psFeatureLayer1 Is Nothing Then
                 Dim valorAlert As MsgBoxResult
                 valorAlert = MsgBox(ResourceStrings.GetString(166), , Nothing)
@@ -401,7 +401,7 @@ Public NotInheritable Class ETCopyAttributes
                 'valida si la capa tiene elementos en su interior
 
                 Dim bmasFeat As Integer
-                bmasFeat = GeoHelper.ExisteMasFeatures(penv, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
+                bmasFeat = GeoHelper.CountFeatures(penv, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
 
                 ' No candidate features gives a beep and an exit, with no edit operation started.
                 If bmasFeat = 0 Then
@@ -409,7 +409,7 @@ Public NotInheritable Class ETCopyAttributes
                     Exit Sub
                 End If
                 'traer un row cursor con el feature actual. el último parámetro es un nombre para identificarlo
-                pFMapas = GeoHelper.FeatCursor_Within(penv, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266), "Mapas")
+                pFMapas = GeoHelper.GetFeatureCursor(penv, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266), "Mapas")
 
 
                 Dim pWorkspaceEdit As IEditor = EditorAccess.FindExtension()
@@ -555,7 +555,7 @@ Public NotInheritable Class ETCopyAttributes
             Dim camp As Integer
             Dim j As Integer
 
-            pFCables = GeoHelper.FeatCursor_Within(env, pFuente, psref, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pFCables = GeoHelper.GetFeatureCursor(env, pFuente, psref, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             pFeat_Cables = pFCables.NextFeature
 
             If Not pFeat_Cables Is Nothing Then

@@ -125,7 +125,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
 
     Private Sub SetButtonEnable()
         Try
-            m_bEnable = GeoHelper.CheckExtensionIsLicensed(ResourceStrings.GetString(4537))
+            m_bEnable = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
         Catch ex As Exception
             m_bEnable = False
             Dim mymes As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546))
@@ -135,7 +135,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             'Here we know user clicked "Start Editing" button in Editing Toolbar of ArcMap
-            m_bEnable = GeoHelper.CheckExtensionIsLicensed(ResourceStrings.GetString(4537))
+            m_bEnable = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
 
         Catch ex As Exception
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629))
@@ -209,7 +209,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
 
             sFeatureLayer = pGeoDialogWS.getModalResult(ResourceStrings.GetString(11898), ResourceStrings.GetString(9625), sFeatureLayer, pEnvelope, ResourceStrings.GetString(4084), False, True)
             If Len(sFeatureLayer) > 0 Then
-                pFromFeatureLayer = GeoHelper.FindLayerObjectFromName(sFeatureLayer)
+                pFromFeatureLayer = GeoHelper.ETGetLayerByName(sFeatureLayer)
                 ' If the typed name matches no layer, the command quits before the setting is
                 ' changed or saved.
                 If pFromFeatureLayer Is Nothing Then Exit Sub
@@ -230,7 +230,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
 
             ' The layer is looked up again by the saved name, which also covers the empty-input
             ' branch that stored a fixed value.
-            pFromFeatureLayer = GeoHelper.FindLayerObjectFromName(sSourceLayer)
+            pFromFeatureLayer = GeoHelper.ETGetLayerByName(sSourceLayer)
             If pFromFeatureLayer Is Nothing Then
                 Dim sres As MsgBoxResult = MsgBox(ResourceStrings.GetString(4093))
                 Exit Sub

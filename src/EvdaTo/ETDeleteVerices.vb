@@ -182,7 +182,7 @@ Public NotInheritable Class ETDeleteVerices
 
 
             'Edit
-            m_toolEnabled = GeoHelper.CheckCurrentLayer(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
+            m_toolEnabled = GeoHelper.CheckLicense(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
 
         Catch ex As Exception
             ' Any failure in the check disables the tool before the message is shown.
@@ -206,7 +206,7 @@ Public NotInheritable Class ETDeleteVerices
         Try
 
             'Edit
-            m_toolEnabled = GeoHelper.CheckCurrentLayer(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
+            m_toolEnabled = GeoHelper.CheckLicense(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
 
         Catch ex As Exception
 
@@ -338,7 +338,7 @@ Public NotInheritable Class ETDeleteVerices
             ' feature class's coordinates.
             pDataEnv.Project(pSpatialReference)
 
-            lGeoType = GeoHelper.GetFeatureLayerShpType(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"))
+            lGeoType = GeoHelper.CountFeatures(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"))
 
             ' A geometry type of 0 ends the click without touching any data.
             If lGeoType = 0 Then
@@ -355,7 +355,7 @@ Public NotInheritable Class ETDeleteVerices
             ' and StopOperation becomes a single undo step.
             pEditor.StartOperation()
             '获取选中的要素
-            pTilteFeatureCursor = GeoHelper.GetInsectFeatures(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"), "")
+            pTilteFeatureCursor = GeoHelper.GetFeatureCursor(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"), "")
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)

@@ -763,7 +763,7 @@ Public NotInheritable Class ETDrawCircle
             pTopOp.IsKnownSimple = False
             pTopOp.Simplify()
 
-            intGeomCode = GeoHelper.CheckGeometry(pPolygon, pFeatureClass, pSpatialRef, ResourceStrings.GetString(266))
+            intGeomCode = GeoHelper.CountFeatures(pPolygon, pFeatureClass, pSpatialRef, ResourceStrings.GetString(266))
 
             ' StartOperation and StopOperation wrap the single add so it forms one edit operation
             ' for undo and redo.

@@ -739,7 +739,7 @@ Public NotInheritable Class ETDrawCircleDonut
             Dim bUseTrueArcs As Boolean
             ' The circle keeps its true arcs only when the field check matches this resource
             ' string and True_Arcs is on. Otherwise it is densified.
-            If GeoHelper.ETFieldExists(pFC) = ResourceStrings.GetString(19909) Then
+            If GeoHelper.GetDataSourceType(pFC) = ResourceStrings.GetString(19909) Then
                 If bTrueArcs Then
                     bUseTrueArcs = False
                 Else
@@ -775,7 +775,7 @@ Public NotInheritable Class ETDrawCircleDonut
             Dim iArcNum As Integer
             ' Computed before the edit operation starts, from the simplified polygon in the
             ' layer's spatial reference.
-            iArcNum = GeoHelper.ETGetArcNum(pPolygon, pFC, pSpatRef, _gc_ArcNum)
+            iArcNum = GeoHelper.CountFeatures(pPolygon, pFC, pSpatRef, _gc_ArcNum)
 
             ' The add runs inside one edit operation, so Undo removes the whole shape in a single
             ' step.

@@ -118,7 +118,7 @@ Public NotInheritable Class ETDrawGaps
     End Property
     Private Sub Check_RenveTia10_Registered()
         Try
-            blnEnable = GeoHelper.ETGenReadINI(ResourceStrings.GetString(2053), False, False)
+            blnEnable = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
             ' On a read failure the tool is disabled. ET_Register_RenveTia10 instead keeps the
             ' previous value.
@@ -128,7 +128,7 @@ Public NotInheritable Class ETDrawGaps
     End Sub
     Private Sub ET_Register_RenveTia10()
         Try
-            blnEnable = GeoHelper.ETGenReadINI(ResourceStrings.GetString(2053), False, False)
+            blnEnable = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As System.Exception
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629))
         End Try
@@ -219,7 +219,7 @@ Public NotInheritable Class ETDrawGaps
             pGeom.Project(pSpatialRef)
 
             'If there is overlaping, then prompt the message.
-            P_V_Return = GeoHelper.ETBooleanReturn(pGeom, pFeatClass, pSpatialRef, ResourceStrings.GetString(266))
+            P_V_Return = GeoHelper.CountFeatures(pGeom, pFeatClass, pSpatialRef, ResourceStrings.GetString(266))
             ' Only a positive result stops here. Zero or less goes on to the gap search.
             If P_V_Return > 0 Then
                 Exit Sub

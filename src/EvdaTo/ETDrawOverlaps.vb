@@ -143,7 +143,7 @@ Public NotInheritable Class ETDrawOverlaps
     ''' </summary>
     Private Sub RefreshEnabled()
         Try
-            m_enabled = GeoHelper.IsFunctionEnabled(ResourceStrings.GetString(2053), False, False)
+            m_enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
             m_enabled = False
             Dim result = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546))
@@ -155,7 +155,7 @@ Public NotInheritable Class ETDrawOverlaps
     ''' </summary>
     Private Sub RecheckEnabled()
         Try
-            m_enabled = GeoHelper.IsFunctionEnabled(ResourceStrings.GetString(2053), False, False)
+            m_enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
             Dim result = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629))
         End Try
@@ -262,7 +262,7 @@ Public NotInheritable Class ETDrawOverlaps
             pEnvelope.SpatialReference = m_pMap.SpatialReference
             pEnvelope.Project(mSpaRefTarget)
 
-            lgFieldid = GeoHelper.GetFeatureFieldId(pEnvelope, mFeatureClass, mSpaRefTarget, ResourceStrings.GetString(266))
+            lgFieldid = GeoHelper.CountFeatures(pEnvelope, mFeatureClass, mSpaRefTarget, ResourceStrings.GetString(266))
             ' A field id of zero or below ends the tool silently with nothing drawn.
             If lgFieldid <= 0 Then
                 Return

@@ -567,7 +567,7 @@ Public NotInheritable Class ETDrawPieSegment
             pTopo.Simplify()
 
             ' Computed before the edit operation starts and passed only to the polyline run.
-            PolygonTest = GeoHelper.AttributeDefaultValue(pCurve, pFeatureClass, pSpatialRef, ResourceStrings.GetResourceString(266))
+            PolygonTest = GeoHelper.CountFeatures(pCurve, pFeatureClass, pSpatialRef, ResourceStrings.GetResourceString(266))
 
             ' Both run calls sit in one edit operation, so a single undo removes the whole pie
             ' segment.

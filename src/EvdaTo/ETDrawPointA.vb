@@ -456,7 +456,7 @@ Public NotInheritable Class ETDrawPointA
 
         Try
 
-            Dim featureCursor As IFeatureCursor = GeoHelper.FindSpecialFeatureByEnvelope(searchEnvelope, featureClass, spatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            Dim featureCursor As IFeatureCursor = GeoHelper.GetFeatureCursor(searchEnvelope, featureClass, spatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             ' Only the first feature from the cursor is used, even if several points lie in the
             ' envelope.
             Dim foundFeature As IFeature = featureCursor.NextFeature

@@ -462,7 +462,7 @@ Namespace EvdaTo
 
                     ' The count is taken after projection and simplifying, so it reflects the
                     ' stored shape. Only the polyline path below uses it.
-                    Dim lNumOfPoint As Integer = GeoHelper.CountPolygonPoints(pPolygon, pFeatureClass, pSpatial, ResourceStrings.GetString(266))
+                    Dim lNumOfPoint As Integer = GeoHelper.CountFeatures(pPolygon, pFeatureClass, pSpatial, ResourceStrings.GetString(266))
                     ' Grouping the runner's edits between StartOperation and StopOperation makes
                     ' them one undo step in the editor.
                     pEditor.StartOperation()

@@ -464,7 +464,7 @@ Public NotInheritable Class ETDrawPolygonA
                     topoOper.IsKnownSimple = False
                     topoOper.Simplify()
 
-                    lSearchResult = GeoHelper.ET_SearchAndCreateFeature(pPolygon, pFC, pSpatialReferece, ResourceStrings.GetString(266))
+                    lSearchResult = GeoHelper.CountFeatures(pPolygon, pFC, pSpatialReferece, ResourceStrings.GetString(266))
 
                     Dim arrInfo As Object = CreateAndFillArrayFeatureFields()
                     ' The add is wrapped in one edit operation, so it appears as a single undo
@@ -556,7 +556,7 @@ Public NotInheritable Class ETDrawPolygonA
             Dim pFeature As IFeature
             Dim lRetVal As Boolean
 
-            Dim pCursor As IFeatureCursor = GeoHelper.ET_Intersect_FeatureByPoint(pInputEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            Dim pCursor As IFeatureCursor = GeoHelper.GetFeatureCursor(pInputEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             pFeature = pCursor.NextFeature
             If Not pFeature Is Nothing Then
                 ' RefreshEdit makes a cell in edit mode show its stored value, so an open editor

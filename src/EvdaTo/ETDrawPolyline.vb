@@ -547,7 +547,7 @@ Public NotInheritable Class ETDrawPolyline
                                 Exit Sub
                             End If
                             Dim DLNum As Integer
-                            DLNum = GeoHelper.CountCrossedFeatures(tpCurve, pFC, pSpaRef, ResourceStrings.GetString(266))
+                            DLNum = GeoHelper.CountFeatures(tpCurve, pFC, pSpaRef, ResourceStrings.GetString(266))
                             ' The split runs only when the line crosses at least one feature of
                             ' the current layer. Otherwise no edit operation is opened and nothing
                             ' changes.
@@ -563,7 +563,7 @@ Public NotInheritable Class ETDrawPolyline
                         Dim DLNum As Integer
                         ' Unlike the split path, a polyline is added even when it crosses nothing;
                         ' the crossing count is passed on with it.
-                        DLNum = GeoHelper.CountCrossedFeatures(tpCurve, pFC, pSpaRef, ResourceStrings.GetString(266))
+                        DLNum = GeoHelper.CountFeatures(tpCurve, pFC, pSpaRef, ResourceStrings.GetString(266))
                         pEditor.StartOperation()
                         bDone = MapSession.GenFunRunner.ET_AddPolyline(pFLayer, CType(tpCurve, ESRI.ArcGIS.Geometry.IPolyline), pInvalidArea, DLNum, AddressOver, maskingName, Editable, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
                         pEditor.StopOperation(ResourceStrings.GetString(3117))

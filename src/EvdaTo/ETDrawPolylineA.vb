@@ -476,7 +476,7 @@ Public NotInheritable Class ETDrawPolylineA
                         m_pLine = pPolycurve
 
                         fnCfgFIATT = SettingsAccessor.Settings.AddressOver
-                        nDefNumber = GeoHelper.ET_GetAttIfPt(pPolycurve, m_pFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
+                        nDefNumber = GeoHelper.CountFeatures(pPolycurve, m_pFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
                         li_defaultvlaue = GetETCreateArcDefaultValues()
 
                         ' Start and Stop wrap the add so it becomes one undo step in the editor.
@@ -550,7 +550,7 @@ Public NotInheritable Class ETDrawPolylineA
             Dim pCheckCells As DataGridViewCheckBoxCell
             Dim updFIDPos As Integer
             Dim updRowBuffer As IFeature
-            Dim pSearchCursor As IFeatureCursor = GeoHelper.ETGetFeatures(mEnvelope, pInFCls, pInSR, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            Dim pSearchCursor As IFeatureCursor = GeoHelper.GetFeatureCursor(mEnvelope, pInFCls, pInSR, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             updRowBuffer = pSearchCursor.NextFeature()
             Dim Attcomer As String
             Dim pCheckoutAttValue As String

@@ -679,7 +679,7 @@ Namespace EvdaTo
                             bAddressOverlap = SettingsAccessor.Settings.AddressOver
                             ' The id of the polygon that the new line overlaps is looked up before
                             ' the line is added and passed to ET_AddPolyline.
-                            iPolyId = GeoHelper.FindPolyId(pMGeometry, pFeatureClass, pSRS, ResourceStrings.GetString(266)) 'find id of overlapping polygon
+                            iPolyId = GeoHelper.CountFeatures(pMGeometry, pFeatureClass, pSRS, ResourceStrings.GetString(266)) 'find id of overlapping polygon
                             pPolyline = CType(pMGeometry, IPolyline)
                             pAppRef = CType(MapSession.MxApplication, AppRef)
                             bSuccess = MapSession.GenFunRunner.ET_AddPolyline(pFLayer, pPolyline, pInvalidArea, iPolyId, bPolyline, sOpName, bAddressOverlap, pAppRef)

@@ -124,7 +124,7 @@ Inherits BaseCommand
         Try
             ' The licence flag is re-read on every refresh, and it is cleared if anything in this
             ' method throws.
-            m_bLicenceInitialised = GeoHelper.ETCheckLicense(ResourceStrings.GetString(3078))
+            m_bLicenceInitialised = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 
             If m_bDrawVertices = True Then
                 Dim pApp As IApplication
@@ -156,7 +156,7 @@ Inherits BaseCommand
         Try
             'validates for license
             'set the module level license validation flag...used thru'out
-            m_bLicenceInitialised = GeoHelper.ETCheckLicense(ResourceStrings.GetString(3078))
+            m_bLicenceInitialised = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
         Catch ex As Exception
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629), , Nothing)
         End Try

@@ -125,7 +125,7 @@ Public NotInheritable Class ETEACircleGraphics
 
     ''' <summary>
     ''' Polled by the framework. The tool is enabled only when the layer name is non-blank, the
-    ''' layer is found and GeoHelper.IfDigitizing accepts it. The result is cached in mb_Enable.
+    ''' layer is found and GeoHelper.CheckLicense accepts it. The result is cached in mb_Enable.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
@@ -138,7 +138,7 @@ Public NotInheritable Class ETEACircleGraphics
                     Return mb_Enable
                 End If
 
-                mb_Enable = GeoHelper.IfDigitizing(ResourceStrings.g_StringTable(2053), pLy)
+                mb_Enable = GeoHelper.CheckLicense(ResourceStrings.g_StringTable(2053), pLy)
             Else
                 mb_Enable = False
 
@@ -273,7 +273,7 @@ Public NotInheritable Class ETEACircleGraphics
 
             ' Count the touched features first. With zero or fewer the tool exits before opening
             ' an update cursor or calling the external routine.
-            iRowCount = GeoHelper.ET_SelectbyGeomUtilwitSpatialReference(pEnv, pFeaCls, pSpaRef, ResourceStrings.g_StringTable(266))
+            iRowCount = GeoHelper.CountFeatures(pEnv, pFeaCls, pSpaRef, ResourceStrings.g_StringTable(266))
 
             If iRowCount <= 0 Then
                 Exit Sub
@@ -282,7 +282,7 @@ Public NotInheritable Class ETEACircleGraphics
 
             ' This update cursor walks the same features that were counted. The external routine
             ' consumes it, and the Finally block releases it.
-            pFCursor = GeoHelper.ET_GetUpdateCursorbyGeomUtilwitSpatialReference(pEnv, pFeaCls, pSpaRef, ResourceStrings.g_StringTable(266), ResourceStrings.g_StringTable(474))
+            pFCursor = GeoHelper.GetFeatureCursor(pEnv, pFeaCls, pSpaRef, ResourceStrings.g_StringTable(266), ResourceStrings.g_StringTable(474))
             pMyCursor = New ESRI.ArcGIS.Framework.MouseCursor
             pMyCursor.SetCursor(2)
 

@@ -228,7 +228,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
                 '
                 sLn = Trim(MapSession.Session.axTextBoxLayer.Text)
                 ' A layer name that is not found disables the tool.
-                pLayer = GeoHelper.ET_LayerExist(sLn)
+                pLayer = GeoHelper.ETGetLayerByName(sLn)
                 '
                 If pLayer Is Nothing Then
                     '
@@ -239,7 +239,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
                     '
                 End If
                 '
-                m_BAvailable = GeoHelper.ET_CheckLayerEdit(ResourceStrings.ET_Msg102(64), pLayer)
+                m_BAvailable = GeoHelper.CheckLicense(ResourceStrings.ET_Msg102(64), pLayer)
                 '
             Else
                 '
@@ -406,7 +406,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
             ' The log path is passed on as typed; it is not checked here.
             sLogFile = MapSession.Session.axTextBoxLogFile.Text
             '
-            pFeatLayer = GeoHelper.ET_LayerExist(sLayer)
+            pFeatLayer = GeoHelper.ETGetLayerByName(sLayer)
             ' A missing layer or feature class ends the click silently, with no message.
             If pFeatLayer Is Nothing Then Exit Sub
             '
@@ -432,7 +432,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
             '
             Dim pAreaAfter As IArea
             '
-            lInputCount = GeoHelper.ET_GetFeaturesCount(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266))
+            lInputCount = GeoHelper.CountFeatures(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266))
             '
             If lInputCount <= 0 Then Exit Sub
             '
@@ -446,7 +446,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
                 bHaveSelection = True
             End If
             '
-            pFeatCursor = GeoHelper.ET_GetFeatureCursor(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266), ResourceStrings.ET_Msg102(474))
+            pFeatCursor = GeoHelper.GetFeatureCursor(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266), ResourceStrings.ET_Msg102(474))
             '
             'ET wait cursor on
             '

@@ -190,7 +190,7 @@ Namespace EvdaTo
 
             ' On error the flag is forced False before the message, so a failed check disables the
             ' tool.
-            blnExplodeGeometry = GeoHelper.ET_IsETCommandEnabled(ResourceStrings.ET_Msg102(4537))
+            blnExplodeGeometry = GeoHelper.CheckLicense(ResourceStrings.ET_Msg102(4537))
             '
             'End of Error caputre
         Catch
@@ -220,7 +220,7 @@ Namespace EvdaTo
         '
         Try
             ' Unlike ET_IsEnabled, an error here leaves the flag at its previous value.
-            blnExplodeGeometry = GeoHelper.ET_IsETCommandEnabled(ResourceStrings.ET_Msg102(4537))
+            blnExplodeGeometry = GeoHelper.CheckLicense(ResourceStrings.ET_Msg102(4537))
 
             'End of Error capture
         Catch
@@ -321,7 +321,7 @@ Namespace EvdaTo
             ' compares layer coordinates.
             pEnvelope.Project(pSpatialReference)
             '
-            lInputCount = GeoHelper.ET_GetFeaturesCount(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266))
+            lInputCount = GeoHelper.CountFeatures(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266))
             '
             If lInputCount = 0 Then Exit Sub
             '
@@ -336,7 +336,7 @@ Namespace EvdaTo
 
             'Get the new writeable featurecursor that will be populated with the 
             'new features that either lie or inside the input envelope that is passed
-            pFeatCursor = GeoHelper.ET_GetFeatureCursor(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266), ResourceStrings.ET_Msg102(474))
+            pFeatCursor = GeoHelper.GetFeatureCursor(pEnvelope, pFeatClass, pSpatialReference, ResourceStrings.ET_Msg102(266), ResourceStrings.ET_Msg102(474))
             '
             If pFeatCursor Is Nothing Then
                 '

@@ -129,7 +129,7 @@ Public NotInheritable Class ETExplodeCommand
 
     Private Sub UpdateEnabled()
         Try
-            m_bEnabled = GeoHelper.IsCommandEnabled(ResourceStrings.GetString(4537))
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
 
         Catch ex As Exception
             ' Any failure while checking leaves the command disabled.
@@ -143,7 +143,7 @@ Public NotInheritable Class ETExplodeCommand
     Private Sub UpdateEnabledOnSelection()
         Try
 
-            m_bEnabled = GeoHelper.IsCommandEnabled(ResourceStrings.GetString(4537))
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
 
         Catch ex As Exception
             ' Unlike UpdateEnabled, a failure here keeps the previous enabled state.

@@ -133,7 +133,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
     End Property
     Private Sub sets()
         Try
-            m_EnableTool = GeoHelper.getActivePolylineLayerEditable(ResourceStrings.GetString(3078))
+            m_EnableTool = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 
         Catch
             m_EnableTool = False
@@ -143,7 +143,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
 
     Private Sub sethighlight()
         Try
-            m_EnableTool = GeoHelper.getActivePolylineLayerEditable(ResourceStrings.GetString(3078))
+            m_EnableTool = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 
 
         Catch
@@ -355,7 +355,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
             pEnvelop.Project(pSpatialReference)
             pError = 5
             '这里降低待延伸的线（参照线）增加判断是否在选择的线要素。
-            Dim selectNumber As Long = GeoHelper.getSelectedNumber(pEnvelop, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
+            Dim selectNumber As Long = GeoHelper.CountFeatures(pEnvelop, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
             ' Exactly one line must lie under the drag start. With zero or several, the tool stops
             ' before any edit operation is opened.
             If selectNumber <> 1 Then

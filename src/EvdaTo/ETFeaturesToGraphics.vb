@@ -136,7 +136,7 @@ Namespace EvdaTo
                 Else
                     ' The result is also cached in m_layerEnabled, which OnCreate copies into
                     ' m_enabled.
-                    m_layerEnabled = GeoHelper.IsLayerOfType(ResourceStrings.GetString(64), lyr)
+                    m_layerEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(64), lyr)
                 End If
             Else
                 m_layerEnabled = False
@@ -261,7 +261,7 @@ Namespace EvdaTo
             If fl_num <= 0 Then Exit Sub
             pArea = pEnv
 
-            pFeatCursor = GeoHelper.SelectFeaturesInEnvelope(pEnv, lgfcfeaadm, m_pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pFeatCursor = GeoHelper.GetFeatureCursor(pEnv, lgfcfeaadm, m_pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
 
             m_cursor = New MouseCursorClass
 

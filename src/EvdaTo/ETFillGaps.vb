@@ -149,7 +149,7 @@ Namespace EvdaTo
     ''' </summary>
     Private Sub OnSetupComplete()
         Try
-            m_IsEnabled = GeoHelper.GetAppDefault(ResourceStrings.GetString(2053), False, False)
+            m_IsEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
 
         Catch
             m_IsEnabled = False
@@ -162,7 +162,7 @@ Namespace EvdaTo
     ''' </summary>
     Private Sub OnPreferenceChanged()
         Try
-            m_IsEnabled = GeoHelper.GetAppDefault(ResourceStrings.GetString(2053), False, False)
+            m_IsEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
 
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629), , Nothing)
@@ -308,7 +308,7 @@ Namespace EvdaTo
 
             ' When nothing lies in the rectangle, no edit operation is started, so no empty undo
             ' entry is created.
-            intSelCount = GeoHelper.SelCount(area, pFC, pSpatialRef, ResourceStrings.GetString(266))
+            intSelCount = GeoHelper.CountFeatures(area, pFC, pSpatialRef, ResourceStrings.GetString(266))
             If intSelCount > 0 Then
 
                 strGaps_Method = SettingsAccessor.Settings.Gaps_Method
@@ -321,7 +321,7 @@ Namespace EvdaTo
                 ' Start modifying data
                 pEditor.StartOperation()
 
-                pFeatCur = GeoHelper.SelectWithin(area, pFC, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+                pFeatCur = GeoHelper.GetFeatureCursor(area, pFC, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
 
 
                 pMouseCursor = New MouseCursor

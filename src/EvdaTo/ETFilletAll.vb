@@ -278,7 +278,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
             pEnvelope.Project(pCopySR)
 
             Dim row_count As Integer
-            row_count = GeoHelper.getRowCount(pEnvelope, pFeatureCls, pCopySR, ResourceStrings.GetString(266)) 'always look at currently active featur layer 
+            row_count = GeoHelper.CountFeatures(pEnvelope, pFeatureCls, pCopySR, ResourceStrings.GetString(266)) 'always look at currently active featur layer 
 
             ' The tool acts only on exactly one hit. With no feature or several overlapping ones
             ' it beeps and changes nothing.

@@ -244,7 +244,7 @@ Namespace EvdaTo
                 searchEnvelope.SpatialReference = mapSpatialReference
                 searchEnvelope.Project(layerSpatialReference)
 
-                featureCount = GeoHelper.CountFeaturesInArea(searchEnvelope, featureClass, layerSpatialReference, ResourceStrings.GetString(266))
+                featureCount = GeoHelper.CountFeatures(searchEnvelope, featureClass, layerSpatialReference, ResourceStrings.GetString(266))
                 If featureCount <> 1 Then Beep() : Exit Sub
 
                 clickPoint.SpatialReference = mapSpatialReference
@@ -255,7 +255,7 @@ Namespace EvdaTo
 
                 addressOver = SettingsAccessor.Settings.AddressOver
 
-                featureCursor = GeoHelper.SelectFeaturesInArea(searchEnvelope, featureClass, layerSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+                featureCursor = GeoHelper.GetFeatureCursor(searchEnvelope, featureClass, layerSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
                 feature = featureCursor.NextFeature
 

@@ -253,7 +253,7 @@ Public NotInheritable Class ETFlip
             pEnv.SpatialReference = pMap.SpatialReference
             pEnv.Project(pSpatialReference)
 
-            CheckMisure = Support.GeoHelper.Check_Generalization_Categ(pEnv, pFC, pSpatialReference, Support.ResourceStrings.GetString(266))
+            CheckMisure = Support.GeoHelper.CountFeatures(pEnv, pFC, pSpatialReference, Support.ResourceStrings.GetString(266))
 
             ' A result of zero or less leaves before StartOperation, so no empty entry reaches the
             ' undo stack.
@@ -267,7 +267,7 @@ Public NotInheritable Class ETFlip
             ' named by resource string 42481.
             pEditor.StartOperation()
 
-            pFeatCursor = Support.GeoHelper.Seleziona_ElementiV631_FT(pEnv, pFC, pSpatialReference, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(474))
+            pFeatCursor = Support.GeoHelper.GetFeatureCursor(pEnv, pFC, pSpatialReference, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(474))
 
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
             pMouseCursor.SetCursor(2)

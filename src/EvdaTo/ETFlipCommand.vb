@@ -180,7 +180,7 @@ Public NotInheritable Class ETFlipCommand
 
             ' CheckMisure is zero when declared. Whatever value it holds after this call is what
             ' ET_Flip receives.
-            pFeatCursor = Support.GeoHelper.Seleziona_ElementiV631_FC(CheckMisure, pSpatialReference, pFeatLayer, Support.ResourceStrings.GetString(287))
+            pFeatCursor = Support.GeoHelper.GetSelectedFeatures(CheckMisure, pSpatialReference, pFeatLayer, Support.ResourceStrings.GetString(287))
 
             ' No cursor means nothing to flip, so the method exits before StartOperation and no
             ' empty undo entry is created.

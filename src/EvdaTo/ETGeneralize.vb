@@ -355,7 +355,7 @@ Public NotInheritable Class ETGeneralize
                 ReplaceFlag = False
             End If
 
-            m_pFeatureCursor = Support.GeoHelper.SelectFeatures(m_pGeometry, m_pFeatureClass, pSpatialReferenceNull, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(287))
+            m_pFeatureCursor = Support.GeoHelper.GetFeatureCursor(m_pGeometry, m_pFeatureClass, pSpatialReferenceNull, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(287))
 
 
             ' Everything ET_Generalize changes between here and StopOperation becomes one undo

@@ -93,7 +93,7 @@ Public NotInheritable Class ETGeneralizeCommand
                 If TypeOf hook Is IMxApplication Then
                     Support.MapSession.MxApplication = CType(hook, IMxApplication)
 
-                    m_Editor = Support.EditorAccess.ETGetTheEditor()
+                    m_Editor = Support.EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_Editor, ESRI.ArcGIS.Editor.Editor)
 
                     m_enabled = m_blEnabled
@@ -121,7 +121,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' </summary>
     Private Sub RegisterEditorEvents()
         Try
-            m_blEnabled = Support.GeoHelper.ETIsFeatureLayerSelectedForEditing(Support.ResourceStrings.GetString(4537))
+            m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537))
         Catch ex As Exception
             m_blEnabled = False
             Dim strError As String
@@ -137,7 +137,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' </summary>
     Private Sub UnRegisterEditorEvents()
         Try
-            m_blEnabled = Support.GeoHelper.ETIsFeatureLayerSelectedForEditing(Support.ResourceStrings.GetString(4537))
+            m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537))
         Catch ex As Exception
             Dim strError As String
             strError = Support.ResourceStrings.GetString(339) + CStr(Err.Number) + Support.ResourceStrings.GetString(352) + Err.Description + Support.ResourceStrings.GetString(357) + Err.Source + Support.ResourceStrings.GetString(4629)
@@ -182,7 +182,7 @@ Public NotInheritable Class ETGeneralizeCommand
             pCurGeoDS = CType(pCurFClass, IGeoDataset)
             pCurSR = pCurGeoDS.SpatialReference
 
-            pCursor = Support.GeoHelper.ETGetSelectedFeatures(HasCurve, pCurSR, pFeatureLayer, Support.ResourceStrings.GetString(287))
+            pCursor = Support.GeoHelper.GetSelectedFeatures(HasCurve, pCurSR, pFeatureLayer, Support.ResourceStrings.GetString(287))
             ' With no selected features the command stops before any edit operation is opened.
             If pCursor Is Nothing Then
                 MsgBox(Support.ResourceStrings.GetString(13973))

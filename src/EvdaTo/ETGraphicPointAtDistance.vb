@@ -133,13 +133,13 @@ Public NotInheritable Class ETGraphicPointAtDistance
 
             If Len(Trim(Support.MapSession.Session.cboTarget.Text)) > 0 Then
                 layerName = Trim(Support.MapSession.Session.cboTarget.Text)
-                curLayer = Support.GeoHelper.ET_GetLayerByName(layerName)
+                curLayer = Support.GeoHelper.ETGetLayerByName(layerName)
 
                 If curLayer Is Nothing Then
                     m_blEnabled = False
                     Return m_blEnabled
                 Else
-                    m_blEnabled = Support.GeoHelper.ETIsFeatureLayerSelected(Support.ResourceStrings.GetString(4537), curLayer)
+                    m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537), curLayer)
                 End If
 
             Else : m_blEnabled = False
@@ -239,7 +239,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
             strLayerName = Support.MapSession.Session.cboTarget.Text
             strLayerFieldName = Support.MapSession.Session.cboSureField.Text
 
-            pcurFeature = Support.GeoHelper.ET_GetLayerByName(strLayerName)
+            pcurFeature = Support.GeoHelper.ETGetLayerByName(strLayerName)
             If pcurFeature Is Nothing Then
                 Exit Sub
             End If
@@ -250,13 +250,13 @@ Public NotInheritable Class ETGraphicPointAtDistance
             ' below run in the layer's coordinates.
             pEnv.SpatialReference = pMapSR
             pEnv.Project(pCurSR)
-            HasCurve = Support.GeoHelper.ETCanSelectFromLayer(pEnv, pfc, pCurSR, Support.ResourceStrings.GetString(266))
+            HasCurve = Support.GeoHelper.CountFeatures(pEnv, pfc, pCurSR, Support.ResourceStrings.GetString(266))
             ' Any result other than 1 beeps and stops before the dialog is shown.
             If HasCurve <> 1 Then
                 Beep()
                 Exit Sub
             End If
-            cursor = Support.GeoHelper.ETSelectByMapLocationByIntersect(pEnv, pfc, pCurSR, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(474))
+            cursor = Support.GeoHelper.GetFeatureCursor(pEnv, pfc, pCurSR, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(474))
 
             ' Only the first intersecting feature sets the length shown in the dialog.
             pFeature = cursor.NextFeature
@@ -297,7 +297,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
 
             ' The first cursor was already advanced by NextFeature, so a new cursor over the same
             ' envelope is handed to the runner with the clicked feature still in it.
-            cursor = Support.GeoHelper.ETSelectByMapLocationByIntersect(pEnv, pfc, pCurSR, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(287))
+            cursor = Support.GeoHelper.GetFeatureCursor(pEnv, pfc, pCurSR, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(287))
 
             pStartPoint.SpatialReference = pMapSR
             pStartPoint.Project(pCurSR)

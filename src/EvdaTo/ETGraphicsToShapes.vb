@@ -136,7 +136,7 @@ Public NotInheritable Class ETGraphicsToShapes
         Try
             ' The command is available if any one of the three checks passes. An exception forces
             ' it to unavailable and shows the error.
-            m_bAvailable = GeoHelper.db(ResourceStrings.atr(64), False, False) Or GeoHelper.da(ResourceStrings.atr(3078)) Or GeoHelper.da(ResourceStrings.atr(1146))
+            m_bAvailable = GeoHelper.CheckLicense(ResourceStrings.atr(64), False, False) Or GeoHelper.da(ResourceStrings.atr(3078)) Or GeoHelper.da(ResourceStrings.atr(1146))
         Catch ex As Exception
             Dim mSG As MsgBoxResult
             m_bAvailable = False
@@ -150,7 +150,7 @@ Public NotInheritable Class ETGraphicsToShapes
     ''' </summary>
     Private Sub ET_AdjustHide()
         Try
-            m_bAvailable = GeoHelper.db(ResourceStrings.atr(64), False, False) Or GeoHelper.da(ResourceStrings.atr(3078)) Or GeoHelper.da(ResourceStrings.atr(1146))
+            m_bAvailable = GeoHelper.CheckLicense(ResourceStrings.atr(64), False, False) Or GeoHelper.da(ResourceStrings.atr(3078)) Or GeoHelper.da(ResourceStrings.atr(1146))
         Catch ex As Exception
             MsgBox(ResourceStrings.atr(339) & Err.Number & ResourceStrings.atr(352) & Err.Description & ResourceStrings.atr(357) & Err.Source & ResourceStrings.atr(4629))
         End Try

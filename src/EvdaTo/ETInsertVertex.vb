@@ -274,7 +274,7 @@ Public NotInheritable Class ETInsertVertex
             pGeometry.Project(pSpatialReference)
             ' mes is the number of features in the search square. For polygons, 1 means a single
             ' polygon and 2 means a boundary shared by two polygons.
-            mes = GeoHelper.ET_EL_FeatureCount(pGeometry, pFeatureClass, pSpatialReference, ResourceStrings.LoadResString(266))
+            mes = GeoHelper.CountFeatures(pGeometry, pFeatureClass, pSpatialReference, ResourceStrings.LoadResString(266))
 
             pMapPoint.SpatialReference = sRef
             ' After this, the click point is in the layer's spatial reference, the same system as
@@ -284,7 +284,7 @@ Public NotInheritable Class ETInsertVertex
             pInvArea = New ESRI.ArcGIS.Carto.InvalidArea
             pInvArea.Display = m_pEditor.Display
 
-            pFeatureCursor = GeoHelper.ET_EL_SearchByGeometryForFeatureLayer(pGeometry, pFeatureClass, pSpatialReference, ResourceStrings.LoadResString(266), ResourceStrings.LoadResString(287))
+            pFeatureCursor = GeoHelper.GetFeatureCursor(pGeometry, pFeatureClass, pSpatialReference, ResourceStrings.LoadResString(266), ResourceStrings.LoadResString(287))
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
             pFeature = pFeatureCursor.NextFeature

@@ -149,7 +149,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
             pFeatureLayer = pEditLayers.CurrentLayer
             pFeatureClass = pFeatureLayer.FeatureClass
             pGeoDataset = CType(pFeatureClass, IGeoDataset)
-            pFeatCursor = GeoHelper.SelectTargetFeatures(lSelectedSet, pGeoDataset.SpatialReference, _
+            pFeatCursor = GeoHelper.GetSelectedFeatures(lSelectedSet, pGeoDataset.SpatialReference, _
                             pFeatureLayer, ResourceStrings.GetString(474))
 
             ' No cursor means no targets were chosen, so it exits before any edit operation is

@@ -142,7 +142,7 @@ Public NotInheritable Class ETMergePolygons
     Private Sub m_pause_state()
         Try
             'paused
-            m_paused = GeoHelper.ReadFlag(ResourceStrings.GetString(2053), False, False)
+            m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
             ' If the flag cannot be read, the tool falls back to disabled.
             m_paused = False
@@ -154,7 +154,7 @@ Public NotInheritable Class ETMergePolygons
     Private Sub m_resume_state()
         Try
             'paused
-            m_paused = GeoHelper.ReadFlag(ResourceStrings.GetString(2053), False, False)
+            m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
 
             Dim Msg = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & _
@@ -355,7 +355,7 @@ Public NotInheritable Class ETMergePolygons
             pPolyLine.ToPoint = m_pDestination
 
             lret = 4
-            lret = GeoHelper.ValidateMergeLine(pPolyLine, pFClass, pSR, ResourceStrings.GetString(266))
+            lret = GeoHelper.CountFeatures(pPolyLine, pFClass, pSR, ResourceStrings.GetString(266))
             ' The merge goes ahead only when the validator returns 2. Any other result exits
             ' before an edit operation is started.
             If lret <> 2 Then

@@ -130,7 +130,7 @@ Public NotInheritable Class ETMoveSharedNode
             If Not hook Is Nothing Then
                 If TypeOf (hook) Is IMxApplication Then
                     MapSession.MxApplication = hook
-                    m_editor = EditorAccess.TOCEditor()
+                    m_editor = EditorAccess.GetEditor()
                     m_pEditorEvents = m_editor
 
                     ' success still holds its default of False here, so the tool starts out
@@ -169,7 +169,7 @@ Public NotInheritable Class ETMoveSharedNode
         Dim fc As IFeatureClass
 
         Try
-            success = GeoHelper.ETCheckEditSession(ResourceStrings.GetString(4537))
+            success = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
             If success = True Then
                 edit = m_editor
                 fc = edit.CurrentLayer.FeatureClass
@@ -196,7 +196,7 @@ Public NotInheritable Class ETMoveSharedNode
         Dim fc As IFeatureClass
 
         Try
-            success = GeoHelper.ETCheckEditSession(ResourceStrings.GetString(4537))
+            success = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
             If success = True Then
                 edit = m_editor
                 fc = edit.CurrentLayer.FeatureClass
@@ -304,7 +304,7 @@ Public NotInheritable Class ETMoveSharedNode
             If MapSession.GenFunRunner Is Nothing Then
                 MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRun
             End If
-            pEditor = EditorAccess.TOCEditor()
+            pEditor = EditorAccess.GetEditor()
 
             tempanchorexists = True
 
@@ -331,7 +331,7 @@ Public NotInheritable Class ETMoveSharedNode
             ' class's spatial reference, so the queries compare against coordinates as they are
             ' stored.
             searchgeom.Project(pSpatialReference)
-            originFound = GeoHelper.ET_determine_origin_point(searchgeom, fc, pSpatialReference, ResourceStrings.GetString(266))
+            originFound = GeoHelper.CountFeatures(searchgeom, fc, pSpatialReference, ResourceStrings.GetString(266))
 
 
 
@@ -344,7 +344,7 @@ Public NotInheritable Class ETMoveSharedNode
                 m_document.ActiveView.Refresh()
                 Exit Sub
             End If
-            moveFCur = GeoHelper.ET_select_first_feature(searchgeom, fc, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            moveFCur = GeoHelper.GetFeatureCursor(searchgeom, fc, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
 
             ' The feature list is created late-bound from a resource-string ProgID, so AddRecord,

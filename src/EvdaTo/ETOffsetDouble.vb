@@ -319,7 +319,7 @@ Public NotInheritable Class ETOffsetDouble
             Dim twoLayers As Integer = 0
 
             'Determine selected objects that lie within the provided extent.
-            twoLayers = GeoHelper.ETDetermineSelection(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266))
+            twoLayers = GeoHelper.CountFeatures(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266))
             ' Leaving before StartOperation means an empty selection never creates an empty edit
             ' operation on the undo stack.
             If twoLayers <= 0 Then Exit Sub
@@ -333,10 +333,10 @@ Public NotInheritable Class ETOffsetDouble
             ' and leaves it False.
             If Shift = 1 Then bIsEsaretli = True Else bIsEsaretli = False
 
-            If GeoHelper.getSelectionType(pFC) = ResourceStrings.GetString(19909) Then
-                pFeatCursor = GeoHelper.ETDetermineFeatures(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            If GeoHelper.GetDataSourceType(pFC) = ResourceStrings.GetString(19909) Then
+                pFeatCursor = GeoHelper.GetFeatureCursor(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
             Else
-                pFeatCursor = GeoHelper.ETDetermineFeatures(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+                pFeatCursor = GeoHelper.GetFeatureCursor(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             End If
 
             ' Everything between StartOperation and StopOperation is undone as one step.

@@ -385,7 +385,7 @@ Namespace EvdaTo
             pNewPointColl.AddPoint(m_pt2)
 
             pPyLine = MapHelpers.ET_Get_Polyline_From_Points(pNewPointColl)
-            sCount = GeoHelper.ET_Quick_Select(pPyLine, pFeatureClass, pSpRef, ResourceStrings.GetString(266))
+            sCount = GeoHelper.CountFeatures(pPyLine, pFeatureClass, pSpRef, ResourceStrings.GetString(266))
 
             ' Exactly one feature must be crossed. None or several stops here, before any edit
             ' operation starts.
@@ -441,7 +441,7 @@ Namespace EvdaTo
 
             i = 3
             'Construct feature cursor using ordered data.
-            pFeatureCursor = GeoHelper.ET_Create_Feature_Cursor(pPyLine, pFeatureClass, pSpRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pFeatureCursor = GeoHelper.GetFeatureCursor(pPyLine, pFeatureClass, pSpRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             pMouse = New MouseCursor
             pMouse.SetCursor(2)
 

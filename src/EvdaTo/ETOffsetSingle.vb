@@ -323,7 +323,7 @@ Public NotInheritable Class ETOffsetSingle
                 m_pMultipoint.AddPoint(m_Pointend)
                 m_pPolyline = MapHelpers.MultipointToPolyline(m_pMultipoint)
 
-                lRetW = GeoHelper.ET_GenSnap_linePoint(m_pPolyline, m_pFeatureClass, m_pSpatialReference, ResourceStrings.GetString(266))
+                lRetW = GeoHelper.CountFeatures(m_pPolyline, m_pFeatureClass, m_pSpatialReference, ResourceStrings.GetString(266))
                 ' Any result other than 1 aborts. The Return still runs the Finally block, so COM
                 ' references are released.
                 If lRetW <> 1 Then
@@ -367,7 +367,7 @@ Public NotInheritable Class ETOffsetSingle
                     bRev = True
                 End If
                 iStep = 3
-                m_pReqFeatCursor = GeoHelper.PolylineToFeatureCursor(m_pPolyline, m_pFeatureClass, m_pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+                m_pReqFeatCursor = GeoHelper.GetFeatureCursor(m_pPolyline, m_pFeatureClass, m_pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
                 cursor = New MouseCursor
                 cursor.SetCursor(2)
                 m_pInvalidArea = New InvalidArea

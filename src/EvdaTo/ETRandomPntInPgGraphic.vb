@@ -139,13 +139,13 @@ Public NotInheritable Class ETRandomPntInPgGraphic
             ' An empty or all-blank layer name disables the tool without looking up any layer.
             If Len(Trim(MapSession.Session.cboLayer.Text)) > 0 Then
                 strLayerName = Trim(MapSession.Session.cboLayer.Text)
-                pFeatLayer = GeoHelper.GetFeatureLayerByName(strLayerName)
+                pFeatLayer = GeoHelper.ETGetLayerByName(strLayerName)
                 If pFeatLayer Is Nothing Then
                     boolCurEnabled = False
                 Else
                     'check whether current selected layer is a polygon
                     'featureclass
-                    boolCurEnabled = GeoHelper.IsExistFeatureType(ResourceStrings.GetString(2053), pFeatLayer)
+                    boolCurEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), pFeatLayer)
                 End If
             Else
                 boolCurEnabled = False
@@ -298,7 +298,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
             sLineName = MapSession.Session.cboLayer.Text
             sDisplayText = MapSession.Session.cboField.Text
 
-            pFeatureLayer = GeoHelper.GetFeatureLayerByName(sLineName)
+            pFeatureLayer = GeoHelper.ETGetLayerByName(sLineName)
             If pFeatureLayer Is Nothing Then
                 Exit Sub
             End If
@@ -326,7 +326,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
             ' The count is taken before opening the cursor, so the external routine only runs when
             ' at least one polygon lies in the dragged rectangle. It receives this count along
             ' with the cursor.
-            lngpolyID = GeoHelper.GetFeatureCount(pNewEnvelope, pPointFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
+            lngpolyID = GeoHelper.CountFeatures(pNewEnvelope, pPointFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
 
             If lngpolyID <= 0 Then Exit Sub
 

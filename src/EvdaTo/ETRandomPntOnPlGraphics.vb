@@ -142,7 +142,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
         Get
             Dim m_pEnabled As ESRI.ArcGIS.Carto.IFeatureLayer
             If Len(Trim(MapSession.Session.cboQLayer.Text)) > 0 Then
-                m_pEnabled = GeoHelper.FindLayerByName(Trim(MapSession.Session.cboQLayer.Text))
+                m_pEnabled = GeoHelper.ETGetLayerByName(Trim(MapSession.Session.cboQLayer.Text))
 
                 If m_pEnabled Is Nothing Then
                     m_blEnabled = False
@@ -288,7 +288,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
             ' boxes applies to the next drag.
             cLayer = MapSession.Session.cboQLayer.Text
             cTrans = MapSession.Session.cboTrans.Text
-            pFLayer = GeoHelper.FindLayerByName(cLayer)
+            pFLayer = GeoHelper.ETGetLayerByName(cLayer)
             If pFLayer Is Nothing Then
                 Exit Sub
             End If
@@ -307,10 +307,10 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
             pEnvelope.Project(pSref)
             ' If zero or fewer features are found, the click ends before any selection. Otherwise
             ' the count goes to the generator together with the cursor.
-            iAzahl = GeoHelper.FindFeature(pEnvelope, pFClass, pSref, ResourceStrings.GetTransString(266))
+            iAzahl = GeoHelper.CountFeatures(pEnvelope, pFClass, pSref, ResourceStrings.GetTransString(266))
             If iAzahl <= 0 Then Exit Sub
             pArea = CType(pEnvelope, IArea)
-            pFCursor = GeoHelper.SelectFeatures(pEnvelope, pFClass, pSref, ResourceStrings.GetTransString(266), ResourceStrings.GetTransString(474))
+            pFCursor = GeoHelper.GetFeatureCursor(pEnvelope, pFClass, pSref, ResourceStrings.GetTransString(266), ResourceStrings.GetTransString(474))
             pMouseCursor = New MouseCursor
 
             pMouseCursor.SetCursor(2)

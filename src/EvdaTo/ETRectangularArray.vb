@@ -92,7 +92,7 @@ Public NotInheritable Class ETRectangularArray
 				If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = DirectCast(hook, IMxApplication)
 
-					m_pEditor = EditorAccess.ET_GetEditor()
+					m_pEditor = EditorAccess.GetEditor()
 					m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
 
 					m_enabled = m_blEnabled
@@ -198,7 +198,7 @@ Public NotInheritable Class ETRectangularArray
 
             ' iRectArr is treated as the number of selected features. No cursor, or any count
             ' other than one, gives the same message and ends the click.
-            pFCursor = GeoHelper.SelectAnd_GetFeatures(iRectArr, pSRef, pFLayer, ResourceStrings.GetTransString(287))
+            pFCursor = GeoHelper.GetSelectedFeatures(iRectArr, pSRef, pFLayer, ResourceStrings.GetTransString(287))
 
             If pFCursor Is Nothing Then
                 Dim btD As MsgBoxResult = MsgBox(ResourceStrings.GetTransString(24944))

@@ -136,7 +136,7 @@ Public NotInheritable Class ETRemoveDupPoints
     ''' <remarks></remarks>
     Private Sub RefreshEnabled()
         Try
-            p_Enable = GeoHelper.CheckLicence(ResourceStrings.GetText(1146))
+            p_Enable = GeoHelper.CheckLicense(ResourceStrings.GetText(1146))
         Catch ex As Exception
             ' A failed check disables the tool, whereas RefreshAll keeps the previous value.
             p_Enable = False
@@ -149,7 +149,7 @@ Public NotInheritable Class ETRemoveDupPoints
 
     Private Sub RefreshAll()
         Try
-            p_Enable = GeoHelper.CheckLicence(ResourceStrings.GetText(1146))
+            p_Enable = GeoHelper.CheckLicense(ResourceStrings.GetText(1146))
         Catch ex As Exception
             MsgBox(ResourceStrings.GetText(339) & Err.Number & _
                   ResourceStrings.GetText(352) & Err.Description & _
@@ -294,7 +294,7 @@ Public NotInheritable Class ETRemoveDupPoints
             pInvalidArea.Display = pEditor.Display
             ' Every edit up to StopOperation becomes one undoable operation, named by text 14612.
             pEditor.StartOperation()
-            pFeatureCursor = GeoHelper.SearchFeaturesInEnvelope(pEnv, pFeatureClass, pSpatialReference, ResourceStrings.GetText(266), ResourceStrings.GetText(474))
+            pFeatureCursor = GeoHelper.GetFeatureCursor(pEnv, pFeatureClass, pSpatialReference, ResourceStrings.GetText(266), ResourceStrings.GetText(474))
 
             '增加鼠标的等待状态
             pMouseCursor = New MouseCursor

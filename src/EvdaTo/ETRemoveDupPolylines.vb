@@ -123,7 +123,7 @@ Public NotInheritable Class ETRemoveDupPolylines
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = hook
 
-                    m_cEditor_Renamed = EditorAccess.getApplicationEditor()
+                    m_cEditor_Renamed = EditorAccess.GetEditor()
                     ' Assigning to the WithEvents field is what subscribes this tool to the
                     ' editor's events.
                     m_pEditorEvents = m_cEditor_Renamed
@@ -148,7 +148,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     Private Sub initStius()
         Try
-            m_bEnabled = GeoHelper.ET_EdittingIsAllowed(TXT_REMOVE_DUP_POLYLINE_MSG)
+            m_bEnabled = GeoHelper.CheckLicense(TXT_REMOVE_DUP_POLYLINE_MSG)
 
         Catch d As Exception
             ' If the check fails, the tool is disabled. initStius1 keeps the previous value
@@ -161,7 +161,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     Private Sub initStius1()
         Try
-            m_bEnabled = GeoHelper.ET_EdittingIsAllowed(TXT_REMOVE_DUP_POLYLINE_MSG)
+            m_bEnabled = GeoHelper.CheckLicense(TXT_REMOVE_DUP_POLYLINE_MSG)
 
         Catch d As Exception
             MsgBox(AN_ERRER & Err.Number & vbCrLf & AN_DES & Err.Description & vbCrLf & AN_IN & Err.Source & TXT_remove_dup_polylies_init & vbCrLf & CONTACT, MsgBoxStyle.OkOnly)
@@ -262,7 +262,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             End If
 
             'get the editor
-            pEditor = EditorAccess.getApplicationEditor()
+            pEditor = EditorAccess.GetEditor()
             is_operation_open = True
 
             'check if edit is on
@@ -297,7 +297,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' Project so the conversion to the layer's reference has a source.
             new_Env.SpatialReference = pMap.SpatialReference
             new_Env.Project(pSrc)
-            FieldValue = GeoHelper.ET_GetFeatMapID(new_Env, FeatText, pSrc, GF_DB_ID)
+            FieldValue = GeoHelper.CountFeatures(new_Env, FeatText, pSrc, GF_DB_ID)
             ' A result of zero or less ends the click before any edit operation is started.
             If FieldValue <= 0 Then Exit Sub
             pArea = new_Env
@@ -312,7 +312,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' Every deletion between StartOperation and StopOperation becomes one undo step, named
             ' TXT_REMOVE_DUP_POLYLINE.
             pEditor.StartOperation()
-            pCursor = GeoHelper.ET_GetFeaturesByEnvelop(new_Env, FeatText, pSrc, GF_DB_ID, F_ID_Sort)
+            pCursor = GeoHelper.GetFeatureCursor(new_Env, FeatText, pSrc, GF_DB_ID, F_ID_Sort)
 
 
             'add cursor

@@ -123,7 +123,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
 
                     Support.MapSession.MxApplication = DirectCast(hook, IMxApplication)
 
-                    m_pEditor = Support.EditorAccess.BuildEditObject()
+                    m_pEditor = Support.EditorAccess.GetEditor()
 
                     m_pEditorEvents = DirectCast(m_pEditor, Editor)
 
@@ -447,7 +447,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
                 Support.MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRunClass
             End If
             Dim pEditor As IEditor
-            pEditor = Support.EditorAccess.BuildEditObject()
+            pEditor = Support.EditorAccess.GetEditor()
 
             bCompleted = Support.MapHelpers.CheckEditObject(pEditor)
 
@@ -486,7 +486,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
 
                 ' Only a result of exactly 1 lets the reshape go ahead. Greater and smaller values
                 ' show different messages and leave the data unchanged.
-                iReturn = Support.GeoHelper.ETTestPoint(pPoint, pFeatureClass, pSpat, Support.ResourceStrings.GetString(266))
+                iReturn = Support.GeoHelper.CountFeatures(pPoint, pFeatureClass, pSpat, Support.ResourceStrings.GetString(266))
                 If iReturn > 1 Then
                     MsgBox(Support.ResourceStrings.GetString(48990))
                     Exit Sub

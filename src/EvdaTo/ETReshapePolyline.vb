@@ -402,11 +402,11 @@ Public NotInheritable Class ETReshapePolyline
             pPolycurve.Project(pSpatialRef)
 
             'Get the features to be reshaped
-            iFeatureCount = GeoHelper.CountFeaturesInPolygon(pPolycurve, pFeatureClass, pSpatialRef, ResourceStrings.getString(266))
+            iFeatureCount = GeoHelper.CountFeatures(pPolycurve, pFeatureClass, pSpatialRef, ResourceStrings.getString(266))
             ' No feature is touched by the sketch, so the tool exits silently without starting an
             ' edit operation.
             If iFeatureCount = 0 Then Return
-            pFeatureCursor = GeoHelper.GetFeaturesInPolygon(pPolycurve, pFeatureClass, pSpatialRef, ResourceStrings.getString(266), ResourceStrings.getString(287))
+            pFeatureCursor = GeoHelper.GetFeatureCursor(pPolycurve, pFeatureClass, pSpatialRef, ResourceStrings.getString(266), ResourceStrings.getString(287))
 
             ' With exactly one hit there is nothing to choose between, so the first cursor row is
             ' taken directly.
@@ -420,7 +420,7 @@ Public NotInheritable Class ETReshapePolyline
                 If iNumToReshape = 1 Then
                     ' A second query gives ET_GetReshFeature a cursor that starts at the first
                     ' candidate, whatever the counting pass did with the earlier cursor.
-                    pFeatureCursor = GeoHelper.GetFeaturesInPolygon(pPolycurve, pFeatureClass, pSpatialRef, ResourceStrings.getString(266), ResourceStrings.getString(287))
+                    pFeatureCursor = GeoHelper.GetFeatureCursor(pPolycurve, pFeatureClass, pSpatialRef, ResourceStrings.getString(266), ResourceStrings.getString(287))
                     pFeature = ReshapeOperations.ET_GetReshFeature(pFeatureCursor, pPolycurve)
 
                 Else

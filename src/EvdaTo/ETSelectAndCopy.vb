@@ -393,7 +393,7 @@ Namespace EvdaTo
                 ' compare it with features in the same coordinates.
                 pEvnlope.SpatialReference = pMap.SpatialReference
                 pEvnlope.Project(pSpatRef)
-                iFoundCount = GeoHelper.getCountGeom(pEvnlope, cliFeatureClass, pSpatRef, "frmMainET::Sel By Lines")
+                iFoundCount = GeoHelper.CountFeatures(pEvnlope, cliFeatureClass, pSpatRef, "frmMainET::Sel By Lines")
                 ' Nothing was found under the rectangle, so the method returns before any edit
                 ' operation starts and nothing is added to the undo stack.
                 If iFoundCount <= 0 Then

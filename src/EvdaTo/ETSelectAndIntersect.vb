@@ -98,7 +98,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = CType(hook, IMxApplication)
                     ' In ArcMap, return the IEditor for the current session
-                    m_Editor = EditorAccess.m_EditorHookHelper()
+                    m_Editor = EditorAccess.GetEditor()
                     ' In ArcMap, use the IEditor to get access to the IEditEvents_Event interface
                     ' This is used to set the Enabled property and for operations/edit task events
                     m_pEditorEvents = CType(m_Editor, Editor)
@@ -126,7 +126,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
 
         Try
 
-            m_bEnabled = GeoHelper.ET_GlobalCheck(ResourceStrings.TextStr(3078))
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.TextStr(3078))
 
         Catch
             m_bEnabled = False
@@ -139,7 +139,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     Private Sub Check4Lic()
 
         Try
-            m_bEnabled = GeoHelper.ET_GlobalCheck(ResourceStrings.TextStr(3078))
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.TextStr(3078))
         Catch ex As Exception
             MsgBox(ResourceStrings.TextStr(339) & Err.Number & ResourceStrings.TextStr(352) & Err.Description & ResourceStrings.TextStr(357) & Err.Source & ResourceStrings.TextStr(4629))
         End Try
@@ -249,7 +249,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
 
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New TGTEGenFunRunClass()
 
-            pEd = EditorAccess.m_EditorHookHelper()
+            pEd = EditorAccess.GetEditor()
             ' Set flag to disable mouse move actions
             m_RubberLayerEnvelope = True
             blnBreak = MapHelpers.ET_SecurityCheck(pEd)
@@ -292,7 +292,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
 
             'TableID reicht somit schon für die Intersecttabelle 
             '(muss zusammen mit dem ersten WhereClause verwendet werden)
-            TableID = GeoHelper.ET_Get_Table_Id(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266))
+            TableID = GeoHelper.CountFeatures(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266))
 
             ' Leaving here happens before StartOperation, so no empty operation is left on the
             ' undo stack.
@@ -315,7 +315,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
             ' Everything up to StopOperation is recorded as one undoable edit.
             pEd.StartOperation()
 
-            pFcursor = GeoHelper.ET_Select_Cursor_by_Search_Geometry(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266), ResourceStrings.TextStr(474))
+            pFcursor = GeoHelper.GetFeatureCursor(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266), ResourceStrings.TextStr(474))
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)

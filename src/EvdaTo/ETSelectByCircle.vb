@@ -206,7 +206,7 @@ Public NotInheritable Class ETSelectByCircle : Inherits BaseTool
                     Exit Sub
                 End If
             Else
-                pFeatureLayer = GeoHelper.LayerByName(sFeatureLayerName)
+                pFeatureLayer = GeoHelper.ETGetLayerByName(sFeatureLayerName)
                 ' The stored layer name no longer matches a layer. Reset it to the marker and
                 ' save, then fall back to the current edit layer. Exit only if there is no edit
                 ' layer.

@@ -233,7 +233,7 @@ Public NotInheritable Class ETSelectByPolygon
 
                 ' A saved layer name that no longer resolves is reset and saved. The tool then
                 ' falls back to the edit layer, and refuses if there is none.
-                clickLayer = GeoHelper.cs(tmplayer_name)
+                clickLayer = GeoHelper.ETGetLayerByName(tmplayer_name)
                 If clickLayer Is Nothing Then
                     SettingsAccessor.Settings.Selection_Layer = ResourceStrings.atr(51880)
                     SettingsAccessor.Settings.Save()

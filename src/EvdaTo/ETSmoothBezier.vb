@@ -315,7 +315,7 @@ Public NotInheritable Class ETSmoothBezier
 
             ' A count of zero or less ends the click before StartOperation, so no edit operation
             ' is opened. The count is also passed on to ET_SmoothRun.
-            fSet = GeoHelper.getFeatureCountInsideArea(pEnv, pFCls, pSpRef, ResourceStrings.GetString(266))
+            fSet = GeoHelper.CountFeatures(pEnv, pFCls, pSpRef, ResourceStrings.GetString(266))
             If fSet <= 0 Then
                 Exit Sub
             End If
@@ -332,7 +332,7 @@ Public NotInheritable Class ETSmoothBezier
                 bIsUpdate = False
             End If
 
-            pFCur = GeoHelper.getFeatureInsideAreaInteresting(pEnv, pFCls, pSpRef, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            pFCur = GeoHelper.GetFeatureCursor(pEnv, pFCls, pSpRef, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
             ' StartOperation and StopOperation make every edit from ET_SmoothRun one undoable
             ' step, named by the string passed to StopOperation.

@@ -144,7 +144,7 @@ Public NotInheritable Class ETSmoothBezierCommand
 
             '
             '_____________________________TEST  SELECTION_________________________________________
-            lFeaCursor = GeoHelper.GetSelectionCursor(lFeaCount, pTopCurEDlayerSpatRef, pTopCurEdLayer, ResourceStrings.GetString(287))
+            lFeaCursor = GeoHelper.GetSelectedFeatures(lFeaCount, pTopCurEDlayerSpatRef, pTopCurEdLayer, ResourceStrings.GetString(287))
             ' With no selection, the command stops before the prompt. The Finally block still runs
             ' on this exit.
             If lFeaCursor         Is        Nothing        Then MsgBox(ResourceStrings.GetString(13671)): Exit Sub

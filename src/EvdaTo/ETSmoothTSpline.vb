@@ -356,7 +356,7 @@ Namespace EvdaTo
 
                 ' Counting first lets an empty rectangle leave before StartOperation, so no empty
                 ' edit operation is created. The count is also handed to the smoothing run.
-                faces = GeoHelper.ETFeatureCount_Envelope(pEnvelope4T, pGFeatureClass3, pSpacR2, ResourceStrings.GetETString(266))
+                faces = GeoHelper.CountFeatures(pEnvelope4T, pGFeatureClass3, pSpacR2, ResourceStrings.GetETString(266))
 
                 If faces <= 0 Then Exit Sub
 
@@ -374,7 +374,7 @@ Namespace EvdaTo
                     TrackPolygon = False
                 End If
 
-                pGFeatureCursor4 = GeoHelper.ETSearchPolygon(pEnvelope4T, pGFeatureClass3, pSpacR2, ResourceStrings.GetETString(266), ResourceStrings.GetETString(287))
+                pGFeatureCursor4 = GeoHelper.GetFeatureCursor(pEnvelope4T, pGFeatureClass3, pSpacR2, ResourceStrings.GetETString(266), ResourceStrings.GetETString(287))
 
                 ' Every polygon smoothed by ET_SmoothRun falls between StartOperation and
                 ' StopOperation, so the whole batch is undone as one edit.

@@ -135,7 +135,7 @@ Namespace EvdaTo
         ''' </summary>
         Private Sub checkForManualEdit()
             Try
-                m_bEnabled = GeoHelper.ETCheckAuthorization(myAuthorization.ETManualEdit)
+                m_bEnabled = GeoHelper.CheckLicense(myAuthorization.ETManualEdit)
 
             Catch ex As Exception
                 m_bEnabled = False
@@ -159,7 +159,7 @@ Namespace EvdaTo
         Private Sub checkForManualEditWarning()
 
             Try
-                m_bEnabled = GeoHelper.ETCheckAuthorization(myAuthorization.ETManualEdit)
+                m_bEnabled = GeoHelper.CheckLicense(myAuthorization.ETManualEdit)
             Catch ex As Exception
                 Dim lngERRNumber As Long = Err.Number
                 Dim strErrDescription As String = Err.Description
@@ -231,7 +231,7 @@ Namespace EvdaTo
                 pMyDataSet = CType(pTargetFeatureClass, IGeoDataset)
                 pSpatialReference = pMyDataSet.SpatialReference
 
-                pFeatureCursor = GeoHelper.ETCreateUpdateCursor(lngResponseTime, pSpatialReference, pFLayer, "T-Smooth")
+                pFeatureCursor = GeoHelper.GetSelectedFeatures(lngResponseTime, pSpatialReference, pFLayer, "T-Smooth")
 
                 ' Without a cursor there is nothing to smooth, so the command stops before
                 ' prompting and before any edit operation starts.

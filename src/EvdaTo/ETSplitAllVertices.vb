@@ -296,7 +296,7 @@ Namespace EvdaTo
 
                 REM Search feature within this tolerance
                 pOriEnvelope.Project(pSpatialReference)
-                iWhat = GeoHelper.GetTheFeatureCount(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266))
+                iWhat = GeoHelper.CountFeatures(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266))
                 ' Exactly one feature must lie in the search box; with none or several the click
                 ' only beeps. The check runs before StartOperation, so this exit leaves no edit
                 ' operation open.
@@ -323,7 +323,7 @@ Namespace EvdaTo
                 m_Editor.StartOperation()
 
                 REM Find feature be splitted
-                pFeatureCursor = GeoHelper.GetFeatureCursorByEnvelopeSpatialFilter(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266), ResourceStrings.GetLangStr(287))
+                pFeatureCursor = GeoHelper.GetFeatureCursor(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266), ResourceStrings.GetLangStr(287))
 
                 REM Init mouse cursor
                 pMouseCursor = New MouseCursor

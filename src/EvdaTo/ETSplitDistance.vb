@@ -285,13 +285,13 @@ Namespace EvdaTo
 
                 ' Any result other than 1 stops with a beep before an edit operation is started,
                 ' so nothing has to be undone.
-                dFound = GeoHelper.ETCheckSpatialReferencesAreTheSame(maparea, pFeatureClass, pSpatRef, "ET_SplitDistance")
+                dFound = GeoHelper.CountFeatures(maparea, pFeatureClass, pSpatRef, "ET_SplitDistance")
                 If dFound <> 1 Then
                     Beep()
                     Exit Sub
                 End If
 
-                pFeatureCursor = GeoHelper.ETGetFeaturesToWorkWithBySelectOrWindow(maparea, pFeatureClass, pSpatRef, "ET_SplitDistance", clsStringsR.ET_WindowFeatures)
+                pFeatureCursor = GeoHelper.GetFeatureCursor(maparea, pFeatureClass, pSpatRef, "ET_SplitDistance", clsStringsR.ET_WindowFeatures)
 
                 ' Only the first feature from the cursor is used to show lengths in the dialog.
                 pFeat = pFeatureCursor.NextFeature
@@ -317,7 +317,7 @@ Namespace EvdaTo
 
                 ' The first query only supplies the line whose length is shown; this second query
                 ' supplies the features that are actually split.
-                pFeatureCursor = GeoHelper.ETGetFeaturesToWorkWithBySelectOrWindow(maparea, pFeatureClass, pSpatRef, "ET_SplitDistance", "SELECTED_FEATURES")
+                pFeatureCursor = GeoHelper.GetFeatureCursor(maparea, pFeatureClass, pSpatRef, "ET_SplitDistance", "SELECTED_FEATURES")
 
                 ptUSerInput.SpatialReference = pSpatialReference
                 ' The click point is projected to the layer's spatial reference like the search

@@ -271,7 +271,7 @@ Public NotInheritable Class ETSplitMiddle
             pEnvelop.Project(pSpRefTarget)
 
             Dim nInom As Integer
-            nInom = GeoHelper.ETCheckQueryEnvelope(pEnvelop, pFeatClass, pSpRefTarget, ResourceStrings.GetString(266))
+            nInom = GeoHelper.CountFeatures(pEnvelop, pFeatClass, pSpRefTarget, ResourceStrings.GetString(266))
             ' Any result other than 1 ends the click with a beep before any edit operation begins.
             If nInom <> 1 Then
                 Beep()
@@ -292,7 +292,7 @@ Public NotInheritable Class ETSplitMiddle
             ' never starts one. The split and its redraw are closed below as a single undoable
             ' step by StopOperation.
             m_pEditor.StartOperation()
-            pFeatCur = GeoHelper.ETGetFeatureCursor(pEnvelop, pFeatClass, pSpRefTarget, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            pFeatCur = GeoHelper.GetFeatureCursor(pEnvelop, pFeatClass, pSpRefTarget, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
             aMouseCurser = New MouseCursorClass()
             aMouseCurser.SetCursor(2)

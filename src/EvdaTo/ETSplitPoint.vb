@@ -277,7 +277,7 @@ Public NotInheritable Class ETSplitPoint
 
             env.Project(sp)
 
-            num = GeoHelper.dd(env, feat_class, sp, ResourceStrings.atr(266))
+            num = GeoHelper.CountFeatures(env, feat_class, sp, ResourceStrings.atr(266))
 
             ' Only a click that matches exactly one feature goes on. None or several matches beep
             ' and leave before StartOperation, so no empty edit operation is ever opened.
@@ -301,7 +301,7 @@ Public NotInheritable Class ETSplitPoint
             ' StopOperation becomes one undoable edit under the given caption.
             m_pEditor.StartOperation()
 
-            feat_curs = GeoHelper.de(env, feat_class, sp, ResourceStrings.atr(266), ResourceStrings.atr(287))
+            feat_curs = GeoHelper.GetFeatureCursor(env, feat_class, sp, ResourceStrings.atr(266), ResourceStrings.atr(287))
             mc = New MouseCursor
             mc.SetCursor(2)
             ref = CType(MapSession.MxApplication, AppRef)

@@ -99,7 +99,7 @@ Public NotInheritable Class ETSplitPolygonByArea
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
                     ok = m_pEditor.EditState = esriEditState.esriStateEditing
                     If ok Then
-                        m_bEnabled = GeoHelper.GetSetting(ResourceStrings.GetString(3078))
+                        m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
                     End If
                     MyBase.m_enabled = m_bEnabled
                 Else
@@ -122,7 +122,7 @@ Public NotInheritable Class ETSplitPolygonByArea
     Private Sub UpdateEnabledState()
         Try
 
-            m_bEnabled = GeoHelper.GetSettingValue(ResourceStrings.GetString(2053), False, False)
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
 
             m_bEnabled = False
@@ -132,7 +132,7 @@ Public NotInheritable Class ETSplitPolygonByArea
     Private Sub RefreshEnabledState()
         Try
 
-            m_bEnabled = GeoHelper.GetSettingValue(ResourceStrings.GetString(2053), False, False)
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
 
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629))
@@ -332,7 +332,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             ' coordinates.
             pEnv.SpatialReference = pSR
             pEnv.Project(sSpatialReference)
-            lSet = GeoHelper.IsInGeoDataset(pEnv, pFC, sSpatialReference, ResourceStrings.GetString(266))
+            lSet = GeoHelper.CountFeatures(pEnv, pFC, sSpatialReference, ResourceStrings.GetString(266))
             ' The tool beeps and stops unless exactly 1 is returned. The Finally block still runs
             ' and releases the COM objects.
             If lSet <> 1 Then Beep() : Return
@@ -344,7 +344,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             pInvalidArea = New InvalidAreaClass
             pInvalidArea.Display = m_pEditor.Display
             bAddressOver = SettingsAccessor.Settings.AddressOver
-            pFCur = GeoHelper.IsCurrentLayerGeomPolygon(pEnv, pFC, sSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            pFCur = GeoHelper.GetFeatureCursor(pEnv, pFC, sSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
             pFea = pFCur.NextFeature()
             ' ShapeCopy gives a separate geometry, so the area readout and the cut-line search
             ' never touch the stored shape.

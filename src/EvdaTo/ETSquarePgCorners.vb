@@ -347,7 +347,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
             pEnv.Project(pPolyFCSR)
 
             ' Check the polygon returned to see if it is targeted at a polygon 
-            Dim iCanBE_CMP As Integer = GeoHelper.GetCanBePolyline(pEnv, pFClass, pPolyFCSR, ImageResources.strEnforcingPolyline)
+            Dim iCanBE_CMP As Integer = GeoHelper.CountFeatures(pEnv, pFClass, pPolyFCSR, ImageResources.strEnforcingPolyline)
             ' Any result other than 1 beeps and exits before an edit operation starts.
             If Not iCanBE_CMP = 1 Then
                 Beep()
@@ -371,7 +371,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
             m_pEditor.StartOperation()
 
             ' Create Envelope Feature Cursor to find the clicked polygon or polyline 
-            pFCursor = GeoHelper.GetFeatures(pEnv, pFClass, pPolyFCSR, ImageResources.strEnforcingPolyline, "")
+            pFCursor = GeoHelper.GetFeatureCursor(pEnv, pFClass, pPolyFCSR, ImageResources.strEnforcingPolyline, "")
 
             ' Set the cursor
             pCursor = New MouseCursor

@@ -288,7 +288,7 @@ Public NotInheritable Class ETVerticesToGraphics
 
             pArea = pEnvelope
 
-            pFtrCursor = GeoHelper.SelectFeaturesInEnvelope(pEnvelope, pFeatureClass, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pFtrCursor = GeoHelper.GetFeatureCursor(pEnvelope, pFeatureClass, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)

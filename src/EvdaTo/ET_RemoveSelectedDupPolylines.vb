@@ -200,7 +200,7 @@ ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
             pSpatRef = pGeoDataSet.SpatialReference
 
 
-            pDirResolver = GeoHelper.ET_GetSelFeatCursor(lrCount, pSpatRef, pLayer, ResourceStrings.GetString(287))
+            pDirResolver = GeoHelper.GetSelectedFeatures(lrCount, pSpatRef, pLayer, ResourceStrings.GetString(287))
 
             ' With no cursor, a message is shown and the command exits before StartOperation, so
             ' no empty undo entry is created.

@@ -295,7 +295,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
             pExt.Project(pSpatRef)
 
 
-            dblTolerance = GeoHelper.ET_GetMinSnappingTolerance(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266))
+            dblTolerance = GeoHelper.CountFeatures(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266))
             ' A tolerance of 1 or less ends the tool quietly before StartOperation, so nothing is
             ' edited and no undo entry is created.
             If dblTolerance <= 1 Then
@@ -315,7 +315,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
             ' have passed, so an early exit above never leaves an open operation. Every edit the
             ' runner makes falls into the single undo step closed by StopOperation below.
             pEditor.StartOperation()
-            pFeatCursQ = GeoHelper.ET_GetFeatureCursorByEnvelope(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
+            pFeatCursQ = GeoHelper.GetFeatureCursor(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             'Changing Cursor Shape on the Fly
             pMoveCursor = New MouseCursor
             pMoveCursor.SetCursor(2)

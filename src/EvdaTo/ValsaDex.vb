@@ -334,7 +334,7 @@ Public NotInheritable Class ValsaDex
             env_dis.SpatialReference = sr
             env_dis.Project(fSr)
 
-            Dim n As Integer = GeoHelper.getCount(env_dis, pfc, fSr, ResourceStrings.desc(266))
+            Dim n As Integer = GeoHelper.CountFeatures(env_dis, pfc, fSr, ResourceStrings.desc(266))
 
             ' Returning before StartOperation means that an area with no features leaves no edit
             ' operation behind.
@@ -351,7 +351,7 @@ Public NotInheritable Class ValsaDex
                 doDens = False
             End If
 
-            feat_cursor = GeoHelper.GetfeaturesinExtent(env_dis, pfc, fSr, ResourceStrings.desc(266), ResourceStrings.desc(287))
+            feat_cursor = GeoHelper.GetFeatureCursor(env_dis, pfc, fSr, ResourceStrings.desc(266), ResourceStrings.desc(287))
 
             ' StartOperation and StopOperation wrap the densify so that all changed features form
             ' one operation on the undo stack.

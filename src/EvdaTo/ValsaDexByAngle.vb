@@ -365,7 +365,7 @@ Public NotInheritable Class ValsaDexByAngle
                 lIsSub = False
             End If
 
-            pFeatCursor = GeoHelper.GetFeaturesInEnvelope(pEnvelope, pFeatureCls, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
+            pFeatCursor = GeoHelper.GetFeatureCursor(pEnvelope, pFeatureCls, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
             ' StartOperation and StopOperation wrap the densify so it can be undone as one step,
             ' named by the StopOperation label.

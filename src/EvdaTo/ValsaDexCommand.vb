@@ -179,7 +179,7 @@ Public NotInheritable Class ValsaDexCommand
             'Layer Spatial Ref
             pSpatRef1 = pGeoDataset.SpatialReference
 
-            pFeatCursor = GeoHelper.ET_GetFeatureCursor(lCounter, pSpatRef1, pFeatureLayer, ResourceStrings.GetString(287))
+            pFeatCursor = GeoHelper.GetSelectedFeatures(lCounter, pSpatRef1, pFeatureLayer, ResourceStrings.GetString(287))
             ' Without a cursor no edit operation has started yet, so leaving here changes nothing.
             If pFeatCursor Is Nothing Then
                 MsgBox(ResourceStrings.GetString(12247), MsgBoxStyle.OkOnly, Nothing)

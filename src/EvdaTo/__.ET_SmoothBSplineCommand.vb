@@ -90,7 +90,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
                 Dim flag As Boolean = TypeOf hook Is IMxApplication
                 If flag Then
                     MapSession.MxApplication = CType(hook, IMxApplication)
-                    pEditor = EditorAccess.ETFindEditor()
+                    pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(pEditor, Editor)
                     m_enabled = m_EditorEnabled
                 Else
@@ -115,7 +115,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
     Private Sub OpenRegistry()
 
         Try
-            m_EditorEnabled = GeoHelper.ETReadReg(GC.nortenix_Lic)
+            m_EditorEnabled = GeoHelper.CheckLicense(GC.nortenix_Lic)
         Catch ex As Exception
             m_EditorEnabled = False
             Dim iMsgRes As MsgBoxResult = MsgBox(nortenix_ErrorMSg & Err.Number & Err.Description & Err.Source & GC.nortenix_ErrorDetail, MsgBoxStyle.OkOnly)
@@ -126,7 +126,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
     Private Sub ETReadLicence()
 
         Try
-            m_EditorEnabled = GeoHelper.ETReadReg(GC.nortenix_Lic)
+            m_EditorEnabled = GeoHelper.CheckLicense(GC.nortenix_Lic)
         Catch ex As Exception
             MsgBox(nortenix_ErrorMSg & Err.Number & Err.Description & Err.Source & GC.nortenix_ErrorDetail, MsgBoxStyle.OkOnly)
         End Try
@@ -171,7 +171,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
             ' differ from the map's.
             _pSpatialReference2 = pGeoDataset.SpatialReference
             'Get the Geometries from current selection
-            pFeatCur = GeoHelper.ETSelectRightFeaturesInFeatureLayer(iSelCount, _pSpatialReference2, pFeatLayer)
+            pFeatCur = GeoHelper.GetSelectedFeatures(iSelCount, _pSpatialReference2, pFeatLayer)
             ' A missing cursor means no usable selection, so the command stops before asking for
             ' parameters.
             If pFeatCur Is Nothing Then

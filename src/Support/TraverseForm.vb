@@ -584,7 +584,7 @@ Public Function createTraverse(ByVal bRefreshAll As Boolean, Optional ByVal bClo
             pFeatLayer = pEditLayers.CurrentLayer
             pFC = pFeatLayer.FeatureClass
 
-            If Not GeoHelper.CheckFieldExistence(ResourceStrings.GetString(4537)) Then
+            If Not GeoHelper.CheckLicense(ResourceStrings.GetString(4537)) Then
                 ret = False
                 bIsPoly = False
             Else
