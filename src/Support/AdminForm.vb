@@ -2,6 +2,7 @@ Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
 Namespace Support
 Friend Class AdminForm
     Inherits System.Windows.Forms.Form
@@ -111,5 +112,119 @@ Friend Class AdminForm
         Return DEtext
     End Function
 
+    ''' <summary>
+    ''' The commands make a new form when MapSession holds none, so a closed form is let go.
+    ''' </summary>
+    Private Sub AdminForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+        If MapSession.ExtentHandler Is Me Then MapSession.ExtentHandler = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Lists the focus map's feature layers as the source and target choices.
+    ''' </summary>
+    Private Sub AdminForm_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Dim pMap As IMap = pMxDoc.FocusMap
+        For i As Integer = 0 To pMap.LayerCount - 1
+            If TypeOf pMap.Layer(i) Is IFeatureLayer Then
+                SourceComboBox.Items.Add(pMap.Layer(i).Name)
+                TargetComboBox.Items.Add(pMap.Layer(i).Name)
+            End If
+        Next
+    End Sub
+
+    Private Sub AdminForm_Resize(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub ListDomain_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub ListSubtype_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub FirstTab_Enter(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub SecondTab_Enter(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub AttributeGrid_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+    End Sub
+
+    ''' <summary>
+    ''' A tick counts at once: the commands call RefreshEdit before reading, which drops an edit
+    ''' not yet committed.
+    ''' </summary>
+    Private Sub AttributeGrid_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        If AttributeGrid.IsCurrentCellDirty Then AttributeGrid.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
+    Private Sub AttributeGrid_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs)
+    End Sub
+
+    Private Sub AttributeGrid_CellMouseUp(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs)
+    End Sub
+
+    Private Sub AttributeGrid_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+    End Sub
+
+    Private Sub SecondButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub FirstButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub PasteToSelectedButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    ''' <summary>
+    ''' One row per attribute field of the source layer: its name as source field (column 0) and
+    ''' as target field (1), the copy tick (2) and the value the commands read from a source
+    ''' feature (3).
+    ''' </summary>
+    Private Sub SourceComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        AttributeGrid.Rows.Clear()
+        Dim pMap As IMap = pMxDoc.FocusMap
+        For i As Integer = 0 To pMap.LayerCount - 1
+            If TypeOf pMap.Layer(i) Is IFeatureLayer AndAlso pMap.Layer(i).Name = SourceComboBox.Text Then
+                Dim pFields As IFields = CType(pMap.Layer(i), IFeatureLayer).FeatureClass.Fields
+                For j As Integer = 0 To pFields.FieldCount - 1
+                    If pFields.Field(j).Type <> esriFieldType.esriFieldTypeGeometry AndAlso pFields.Field(j).Type <> esriFieldType.esriFieldTypeOID Then
+                        AttributeGrid.Rows.Add(pFields.Field(j).Name, pFields.Field(j).Name, False, Nothing)
+                    End If
+                Next
+                Exit For
+            End If
+        Next
+    End Sub
+
+    Private Sub VerTargetComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TargetComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TargetComboBox_MouseLeave(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TargetComboBox_Leave(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub VerSourceComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub FourthButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub FifthButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub AllowCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub PassTextBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+    End Sub
+
+    Private Sub ItemList_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
 End Class
 End Namespace

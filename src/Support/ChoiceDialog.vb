@@ -59,5 +59,20 @@ Friend Class ChoiceDialog
 
 
     End Function
+
+    Private Sub ChoiceDialog_Activated(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub ChoiceDialog_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+
+    ' Enter or Escape closes the dialog; the caller reads the box however it closed.
+    Private Sub ChoiceBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        If e.KeyChar = ChrW(Keys.Enter) OrElse e.KeyChar = ChrW(Keys.Escape) Then Me.Close()
+    End Sub
 End Class
 End Namespace

@@ -59,5 +59,24 @@ Friend Class ChoiceWithOptionsDialog
 
 
     End Function
+
+    ''' <summary>
+    ''' Offers the options the caller passed as a choice in the box; typed text counts as well.
+    ''' </summary>
+    Private Sub ChoiceWithOptionsDialog_Activated(ByVal sender As Object, ByVal e As EventArgs)
+        If Len(sOptions) > 0 AndAlso Not ChoiceBox.Items.Contains(sOptions) Then ChoiceBox.Items.Add(sOptions)
+    End Sub
+
+    Private Sub ChoiceWithOptionsDialog_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+
+    ' Enter or Escape closes the dialog; the caller reads the box however it closed.
+    Private Sub ChoiceBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        If e.KeyChar = ChrW(Keys.Enter) OrElse e.KeyChar = ChrW(Keys.Escape) Then Me.Close()
+    End Sub
 End Class
 End Namespace

@@ -97,9 +97,9 @@ Friend Class ComboPromptForm
         Dim DR As System.Windows.Forms.DialogResult
         DR = Me.ShowDialog()
 
-        ' The two values are joined by a tab, so a tab typed into either box would shift the
-        ' split.
-        getModalResult = Me.Cmb1.Text + vbTab + Me.Cmb2.Text
+        ' The two values are joined by string 14865, the separator the callers split on, so that
+        ' separator typed into either box would shift the split.
+        getModalResult = Me.Cmb1.Text + ResourceStrings.GetString(14865) + Me.Cmb2.Text
 
 
         Me.Close()

@@ -18,5 +18,28 @@ Partial Friend Class ConnectionTestForm
         AddHandler CancelButton.Click, AddressOf CancelButton_Click
         AddHandler OkButton.Click, AddressOf OkButton_Click
     End Sub
+
+    Private Sub ConnectionTestForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub ConnectionTestForm_Load(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TestButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub ResetButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        ServerTextBox2.Text = ""
+        TcpPortTextBox2.Text = ""
+        UdpPortTextBox2.Text = ""
+    End Sub
+
+    Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
 End Class
 End Namespace

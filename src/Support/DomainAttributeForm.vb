@@ -71,5 +71,28 @@ Friend Class DomainAttributeForm
         End Set
     End Property
 
+    ''' <summary>
+    ''' One row per attribute field of the layer being edited: its name (column 0), the tick
+    ''' (1) and the value (2) that the drawing tools read and fill.
+    ''' </summary>
+    Private Sub DomainAttributeForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        Dim pEditLayers As ESRI.ArcGIS.Editor.IEditLayers = CType(MapSession.MxApplication, IApplication).FindExtensionByName("ESRI Object Editor")
+        If pEditLayers.CurrentLayer Is Nothing Then Exit Sub
+        Dim pFields As IFields = pEditLayers.CurrentLayer.FeatureClass.Fields
+        For i As Integer = 0 To pFields.FieldCount - 1
+            If pFields.Field(i).Type <> esriFieldType.esriFieldTypeGeometry AndAlso pFields.Field(i).Type <> esriFieldType.esriFieldTypeOID Then
+                PFlexGridAtt.Rows.Add(pFields.Field(i).Name, False, Nothing)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A tick counts at once: the tools call RefreshEdit before reading, which drops an edit not
+    ''' yet committed.
+    ''' </summary>
+    Private Sub PFlexGridAtt_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles PFlexGridAtt.CellContentClick
+        If PFlexGridAtt.IsCurrentCellDirty Then PFlexGridAtt.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
 End Class
 End Namespace

@@ -33,8 +33,8 @@ Friend Class DualInputDialog
     End Sub
 
     ''' <summary>
-    ''' Shows the form modally and returns both fields joined by a tab. For example, "12" and "5"
-    ''' give "12" &amp; vbTab &amp; "5", so a tab typed into a field makes the split ambiguous. The
+    ''' Shows the form modally and returns both fields joined by string 12401, the separator its
+    ''' callers split on, so that separator typed into a field makes the split ambiguous. The
     ''' fields are returned however the dialog was closed.
     ''' </summary>
     Function getModalResult(ByVal sTitle As String, ByVal sDefault As String, ByVal sDefault2 As String, ByVal sPar As String, ByVal sPar2 As String, ByVal sType As String, ByVal sType2 As String, ByVal bMinus As Boolean, ByVal bMinus2 As Boolean, ByVal pEnv As IEnvelope) As String
@@ -78,10 +78,31 @@ Friend Class DualInputDialog
         ' so this must run before ShowDialog.
         Dim lngReturn As Long = MapSession.SetWindowLong(hwndthis.ToInt32(), -8, lngHWnd)
         Me.ShowDialog()
-        strReturn = FirstTextBox.Text & vbTab & SecondTextBox.Text
+        strReturn = FirstTextBox.Text & ResourceStrings.GetString(12401) & SecondTextBox.Text
         Me.Close()
         Return strReturn
 
     End Function
+
+    ' Enter or Escape closes the dialog; the caller reads both fields however it closed.
+    Private Sub DualInputDialog_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Escape Then Me.Close()
+    End Sub
+
+    Private Sub DualInputDialog_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub FirstTextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+    End Sub
+
+    Private Sub FirstTextBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+    End Sub
+
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+
+    Private Sub SecondTextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+    End Sub
 End Class
 End Namespace

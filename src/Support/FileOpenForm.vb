@@ -16,5 +16,16 @@ Friend Class FileOpenForm
         AddHandler ActionButton.Click, AddressOf Me.ActionButton_Click
         AddHandler FileDialog.FileOk, AddressOf Me.FileDialog_FileOk
     End Sub
+
+    Private Sub FileOpenForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub ActionButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        FileDialog.ShowDialog()
+    End Sub
+
+    Private Sub FileDialog_FileOk(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        Me.Close()
+    End Sub
 End Class
 End Namespace

@@ -126,5 +126,17 @@ Partial Friend Class InputDialog
 
     End Function
 
+
+    ''' <summary>
+    ''' The entries sMethod shows, joined by string 12401 as the other input dialogs join theirs:
+    ''' sub-method, first and second input, then the third input (all options) and the side (True
+    ''' for left) where that method shows them.
+    ''' </summary>
+    Private Function DoOKButton(ByVal sMethod As String) As String
+        Dim sSep As String = ResourceStrings.GetString(12401)
+        DoOKButton = MethodList.Text & sSep & FirstInput.Text & sSep & SecondInput.Text
+        If sMethod = ResourceStrings.GetString(21094) Then DoOKButton &= sSep & ThirdInput.Text
+        If sMethod <> ResourceStrings.GetString(5673) Then DoOKButton &= sSep & CStr(LeftOption.Checked)
+    End Function
 End Class
 End Namespace

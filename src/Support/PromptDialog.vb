@@ -57,5 +57,26 @@ Partial Friend Class PromptDialog
 
     End Function
 
+
+    ' Lists the focus map's layers in the box, once; a typed name or path counts as well.
+    Private Sub PromptDialog_Activated(ByVal sender As Object, ByVal e As EventArgs)
+        If ValueCombo.Items.Count > 0 Then Exit Sub
+        Dim pMap As ESRI.ArcGIS.Carto.IMap = CType(CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.IApplication).Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap
+        For i As Integer = 0 To pMap.LayerCount - 1
+            ValueCombo.Items.Add(pMap.Layer(i).Name)
+        Next
+    End Sub
+
+    Private Sub PromptDialog_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+
+    ' Enter or Escape closes the dialog; the caller reads the box however it closed.
+    Private Sub ValueCombo_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        If e.KeyChar = ChrW(Keys.Enter) OrElse e.KeyChar = ChrW(Keys.Escape) Then Me.Close()
+    End Sub
 End Class
 End Namespace

@@ -10,5 +10,15 @@ Friend Class SaveMailForm
         AddHandler SaveButton.Click, AddressOf Me.SaveButton_Click
         AddHandler MailButton.Click, AddressOf Me.MailButton_Click
     End Sub
+
+    Private Sub SaveMailForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
+
+    Private Sub SaveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        SaveDialog.ShowDialog()
+    End Sub
+
+    Private Sub MailButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
 End Class
 End Namespace

@@ -96,5 +96,13 @@ Friend Class TextInputForm
 
     End Function
 
+
+    ' Enter or Escape closes the dialog; the caller reads the entry however it closed.
+    Private Overloads Sub OnKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Escape Then Me.Close()
+    End Sub
+
+    Private Overloads Sub OnFormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
 End Class
 End Namespace

@@ -98,17 +98,24 @@ Friend Class TripleInputForm
         Dim iMyresult As DialogResult
         iMyresult = Me.ShowDialog()
 
-        ' Five slots hold three entries with commas between them. Example: "1", "2", "3" gives
-        ' "1,2,3", and all empty gives ",,". A comma typed inside a box cannot be told apart from
-        ' a separator.
+        ' Five slots hold three entries with string 12401, the separator the caller splits on,
+        ' between them. That separator typed inside a box cannot be told apart from a separator.
         Dim sRes(4) As String
         sRes(0) = FirstTextBox.Text
-        sRes(1) = ","
+        sRes(1) = ResourceStrings.GetString(12401)
         sRes(2) = SecondTextBox.Text
-        sRes(3) = ","
+        sRes(3) = ResourceStrings.GetString(12401)
         sRes(4) = ThirdTextBox.Text
         getModalResult = sRes(0) & sRes(1) & sRes(2) & sRes(3) & sRes(4)
         Me.Close()
     End Function
+
+    ' Enter or Escape closes the dialog; the caller reads the entry however it closed.
+    Private Overloads Sub OnKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Escape Then Me.Close()
+    End Sub
+
+    Private Overloads Sub OnFormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+    End Sub
 End Class
 End Namespace

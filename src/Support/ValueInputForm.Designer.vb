@@ -22,5 +22,43 @@ Partial Class ValueInputForm
     Friend WithEvents MessageLabel As System.Windows.Forms.Label
     Friend WithEvents SecondMessageLabel As System.Windows.Forms.Label
     Friend WithEvents ValueLabel As System.Windows.Forms.Label
+
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.MessageLabel = New System.Windows.Forms.Label
+        Me.ValueLabel = New System.Windows.Forms.Label
+        Me.SecondMessageLabel = New System.Windows.Forms.Label
+        Me.ValueTextBox = New System.Windows.Forms.TextBox
+        Me.OkButton = New System.Windows.Forms.Button
+        Me.SuspendLayout()
+        Me.MessageLabel.Location = New System.Drawing.Point(12, 12)
+        Me.MessageLabel.Name = "MessageLabel"
+        Me.MessageLabel.Size = New System.Drawing.Size(360, 32)
+        Me.ValueLabel.Location = New System.Drawing.Point(12, 48)
+        Me.ValueLabel.Name = "ValueLabel"
+        Me.ValueLabel.Size = New System.Drawing.Size(360, 20)
+        Me.SecondMessageLabel.Location = New System.Drawing.Point(12, 72)
+        Me.SecondMessageLabel.Name = "SecondMessageLabel"
+        Me.SecondMessageLabel.Size = New System.Drawing.Size(360, 32)
+        Me.ValueTextBox.Location = New System.Drawing.Point(12, 108)
+        Me.ValueTextBox.Name = "ValueTextBox"
+        Me.ValueTextBox.Size = New System.Drawing.Size(272, 20)
+        Me.ValueTextBox.TabIndex = 0
+        Me.OkButton.Location = New System.Drawing.Point(292, 106)
+        Me.OkButton.Name = "OkButton"
+        Me.OkButton.Size = New System.Drawing.Size(80, 23)
+        Me.OkButton.TabIndex = 1
+        Me.OkButton.Text = "&OK"
+        Me.OkButton.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.ClientSize = New System.Drawing.Size(384, 142)
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.MessageLabel, Me.ValueLabel, Me.SecondMessageLabel, Me.ValueTextBox, Me.OkButton})
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.KeyPreview = True
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "ValueInputForm"
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
 End Class
 End Namespace
