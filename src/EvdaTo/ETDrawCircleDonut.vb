@@ -412,8 +412,8 @@ Public NotInheritable Class ETDrawCircleDonut
 
                     Dim d1, d2 As Double
 
-                    ' Despite the X , Y prompt, this key edits the two Densify tolerances. Input
-                    ' without a comma makes index (1) fail, and the outer Catch reports it.
+                    ' Despite the X , Y prompt, this key edits the two Densify tolerances, one in
+                    ' each field of the dialog.
                     d1 = SettingsAccessor.Settings.DenTol1
                     d2 = SettingsAccessor.Settings.DenTol2
 
@@ -421,18 +421,18 @@ Public NotInheritable Class ETDrawCircleDonut
                                                    CStr(d1), CStr(d2), "Format: X1 , Y1", "The X and Y values MUST be delimited by a comma"", and a space ""," & _
                                                    " otherwise no new feature will be created.", "", "", False, False, pEnv)
                     ' Check that a valid entry has been made to the modeless form
-                    If Not IsNumeric(Split(modalString, ",")(0)) Then
+                    If Not IsNumeric(Split(modalString, ResourceStrings.GetString(12401))(0)) Then
                         MsgBox("Point must be entered as X , Y")
                         Exit Sub
                     Else
-                        d1 = CDbl(Split(modalString, ",")(0))
+                        d1 = CDbl(Split(modalString, ResourceStrings.GetString(12401))(0))
                     End If
 
-                    If Not IsNumeric(Split(modalString, ",")(1)) Then
+                    If Not IsNumeric(Split(modalString, ResourceStrings.GetString(12401))(1)) Then
                         MsgBox("Point must be entered as X , Y")
                         Exit Sub
                     Else
-                        d2 = CDbl(Split(modalString, ",")(1))
+                        d2 = CDbl(Split(modalString, ResourceStrings.GetString(12401))(1))
 
                     End If
                     ' The first value must be greater than zero. The second may be zero.
@@ -528,16 +528,16 @@ Public NotInheritable Class ETDrawCircleDonut
 
                     If Len(modalString) > 0 Then
                         ' Check that a valid entry has been made to the modeless form
-                        'if the result is a string with a comma retrieve the values for x and y
+                        'retrieve the values for x and y from the two fields of the result
 
-                        If Not IsNumeric(Split(modalString, ",")(0)) Or Not IsNumeric(Split(modalString, ",")(1)) Then
+                        If Not IsNumeric(Split(modalString, ResourceStrings.GetString(12401))(0)) Or Not IsNumeric(Split(modalString, ResourceStrings.GetString(12401))(1)) Then
                             MsgBox("Point must be entered as X , Y")
                             pp_DrawMode = False
                         Else
 
                             Dim d_Y, d_X As Double
-                            d_X = CDbl(Split(modalString, ",")(0))
-                            d_Y = CDbl(Split(modalString, ",")(1))
+                            d_X = CDbl(Split(modalString, ResourceStrings.GetString(12401))(0))
+                            d_Y = CDbl(Split(modalString, ResourceStrings.GetString(12401))(1))
 
 
                             ' Construct a point based on the user's input for X and Y

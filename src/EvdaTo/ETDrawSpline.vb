@@ -335,17 +335,16 @@ Namespace EvdaTo
                         Dim tolerance2 As Double = SettingsAccessor.Settings.DenTol2
 
                         databuffer = output_variables.getModalResult(ResourceStrings.GetString(12344), tolerance1, tolerance2, "Click 'OK' to accept or change input variables.", "Simplify Active Element", ResourceStrings.GetString(6825), ResourceStrings.GetString(6825), False, False, pSearchEnvelope)
-                        ' The dialog returns "tol1|tol2". Any non-numeric part aborts without
-                        ' saving. A result without "|" fails at index 1 and ends in the Catch
-                        ' block.
-                        If IsNumeric(Split(databuffer, "|")(0)) Then
-                            tolerance1 = Split(databuffer, "|")(0)
+                        ' The dialog returns both tolerances joined by string 12401. Any
+                        ' non-numeric part aborts without saving.
+                        If IsNumeric(Split(databuffer, ResourceStrings.GetString(12401))(0)) Then
+                            tolerance1 = Split(databuffer, ResourceStrings.GetString(12401))(0)
                         Else
                             MsgBox("Not an integer value")
                             Exit Sub
                         End If
-                        If IsNumeric(Split(databuffer, "|")(1)) Then
-                            tolerance2 = Split(databuffer, "|")(1)
+                        If IsNumeric(Split(databuffer, ResourceStrings.GetString(12401))(1)) Then
+                            tolerance2 = Split(databuffer, ResourceStrings.GetString(12401))(1)
                         Else
                             MsgBox("Not an integer value")
                             Exit Sub

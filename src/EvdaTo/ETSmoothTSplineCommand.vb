@@ -243,15 +243,15 @@ Namespace EvdaTo
                 tsmooth = SettingsAccessor.Settings.TSmoothness
                 ttension = SettingsAccessor.Settings.TTension
 
-                ' The prompt answers with one string, smoothness then tension separated by a
-                ' comma. The 2–20 and 1–100 ranges are passed to it, but the bounds are enforced
+                ' The prompt answers with one string, smoothness then tension separated by
+                ' string 14865. The 2–20 and 1–100 ranges are passed to it, but the bounds are enforced
                 ' again below.
                 inputstring = (New ComboPromptForm).getModalResult("T-Smooth Param", tsmooth, ttension, "Smooth", "Tension", 2, 20, 1, 100, pSREnv)
 
                 ' A non-numeric smoothness exits without saving settings or starting an edit.
                 ' Decimal input passes IsNumeric and is rounded by the conversion to Short.
-                If IsNumeric(Split(inputstring, ",")(0)) Then
-                    tsmooth = CType(Split(inputstring, ",")(0), Short)
+                If IsNumeric(Split(inputstring, ResourceStrings.GetString(14865))(0)) Then
+                    tsmooth = CType(Split(inputstring, ResourceStrings.GetString(14865))(0), Short)
                 Else
                     MsgBox(My.Resources.CorrectData, MsgBoxStyle.OkOnly)
                     Exit Sub
@@ -260,10 +260,8 @@ Namespace EvdaTo
                 ' example, 25 becomes 5.
                 If tsmooth < 2 Or tsmooth > 20 Then tsmooth = 5
 
-                ' A reply with no comma has no second element, so this index throws and control
-                ' goes to the Catch block.
-                If IsNumeric(Split(inputstring, ",")(1)) Then
-                    ttension = CType(Split(inputstring, ",")(1), Short)
+                If IsNumeric(Split(inputstring, ResourceStrings.GetString(14865))(1)) Then
+                    ttension = CType(Split(inputstring, ResourceStrings.GetString(14865))(1), Short)
                 Else
                     MsgBox(My.Resources.CorrectData)
                     Exit Sub
