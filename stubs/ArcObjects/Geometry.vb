@@ -14,6 +14,25 @@ Namespace ESRI.ArcGIS.Geometry
         esriGeometryCircularArc = 14
     End Enum
 
+    Public Enum esriGeometryDimension
+        esriGeometryNoDimension = 0
+        esriGeometry0Dimension = 1
+        esriGeometry1Dimension = 2
+        esriGeometry2Dimension = 4
+    End Enum
+
+    Public Enum esriSegmentExtension
+        esriNoExtension = 0
+        esriExtendTangentAtFrom = 1
+        esriExtendEmbeddedAtFrom = 2
+        esriExtendAtFrom = 3
+        esriExtendTangentAtTo = 4
+        esriExtendTangents = 5
+        esriExtendEmbeddedAtTo = 8
+        esriExtendEmbedded = 10
+        esriExtendAtTo = 12
+    End Enum
+
     Public Interface IGeometry
         ReadOnly Property GeometryType As esriGeometryType
         ReadOnly Property Envelope As IEnvelope
@@ -50,6 +69,11 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property Length As Double
         Property FromPoint As IPoint
         Property ToPoint As IPoint
+        ReadOnly Property IsClosed As Boolean
+        Sub ReverseOrientation()
+        Sub QueryPoint(ByVal extension As esriSegmentExtension, ByVal distanceAlongCurve As Double, ByVal asRatio As Boolean, ByVal outPoint As IPoint)
+        Sub QueryPointAndDistance(ByVal extension As esriSegmentExtension, ByVal inPoint As IPoint, ByVal asRatio As Boolean, ByVal outPoint As IPoint, ByRef distanceAlongCurve As Double, ByRef distanceFromCurve As Double, ByRef bRightSide As Boolean)
+        Sub GetSubcurve(ByVal fromDistance As Double, ByVal toDistance As Double, ByVal asRatio As Boolean, ByRef outSubcurve As ICurve)
     End Interface
 
     Public Interface ISegment
@@ -104,9 +128,13 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property PointCount As Integer
         ReadOnly Property Point(ByVal i As Integer) As IPoint
         Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+        Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint)
+        Sub RemovePoints(ByVal index As Integer, ByVal count As Integer)
     End Interface
 
     Public Interface ISegmentCollection
+        ReadOnly Property SegmentCount As Integer
+        ReadOnly Property Segment(ByVal i As Integer) As ISegment
         Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
     End Interface
 
@@ -114,12 +142,20 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property GeometryCount As Integer
         ReadOnly Property Geometry(ByVal index As Integer) As IGeometry
         Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+        Sub RemoveGeometries(ByVal index As Integer, ByVal count As Integer)
     End Interface
 
     Public Interface ITopologicalOperator
         ReadOnly Property Boundary As IGeometry
         Function Buffer(ByVal distance As Double) As IGeometry
         Sub Simplify()
+        ReadOnly Property IsSimple As Boolean
+        Function Union(ByVal other As IGeometry) As IGeometry
+        Function Intersect(ByVal other As IGeometry, ByVal resultDimension As esriGeometryDimension) As IGeometry
+        Function Difference(ByVal other As IGeometry) As IGeometry
+        Function SymmetricDifference(ByVal other As IGeometry) As IGeometry
+        Function ConvexHull() As IGeometry
+        Sub Cut(ByVal cutter As IPolyline, ByRef leftGeom As IGeometry, ByRef rightGeom As IGeometry)
     End Interface
 
     Public Interface ITopologicalOperator2
@@ -129,6 +165,12 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IRelationalOperator
         Function Contains(ByVal other As IGeometry) As Boolean
+        Function Within(ByVal other As IGeometry) As Boolean
+        Function Disjoint(ByVal other As IGeometry) As Boolean
+        Function Touches(ByVal other As IGeometry) As Boolean
+        Function Crosses(ByVal other As IGeometry) As Boolean
+        Function Overlaps(ByVal other As IGeometry) As Boolean
+        Function Equals(ByVal other As IGeometry) As Boolean
     End Interface
 
     Public Interface ITransform2D
@@ -137,6 +179,8 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IProximityOperator
         Function ReturnDistance(ByVal other As IGeometry) As Double
+        Function ReturnNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension) As IPoint
+        Sub QueryNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension, ByVal nearest As IPoint)
     End Interface
 
     Public Interface ISpatialReference

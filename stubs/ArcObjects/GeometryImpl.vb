@@ -1,13 +1,15 @@
 ' Stand-in for ArcObjects: the ESRI.ArcGIS.Geometry classes. Vertices are held as plain
 ' coordinates; topological, relational and proximity operators are handed on to NetTopologySuite.
 Imports NG = NetTopologySuite.Geometries
+Imports NetTopologySuite.LinearReferencing
+Imports ESRI.ArcGIS.esriSystem
 
 Namespace ESRI.ArcGIS.Geometry
 
     ''' <summary>What every stand-in geometry shares: its spatial reference, projection and the
     ''' operators computed by NetTopologySuite.</summary>
     Public MustInherit Class GeometryBase
-        Implements IGeometry, ITopologicalOperator2, IRelationalOperator, IProximityOperator
+        Implements IGeometry, ITopologicalOperator2, IRelationalOperator, IProximityOperator, IClone
         Implements ITransform2D
 
         Friend Shared ReadOnly Factory As New NG.GeometryFactory()
@@ -80,6 +82,132 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
             Return ToNts().Distance(NtsOf(other))
+        End Function
+
+        Public Function ReturnNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension) As IPoint Implements IProximityOperator.ReturnNearestPoint
+            Dim nearest As New Point()
+            QueryNearestPoint(p, extension, nearest)
+            Return nearest
+        End Function
+
+        Public Sub QueryNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension, ByVal nearest As IPoint) Implements IProximityOperator.QueryNearestPoint
+            Dim c = NetTopologySuite.Operation.Distance.DistanceOp.NearestPoints(ToNts(), NtsOf(p))(0)
+            nearest.PutCoords(c.X, c.Y)
+            nearest.SpatialReference = m_sr
+        End Sub
+
+        Public Function Within(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Within
+            Return Not IsEmpty AndAlso NtsOf(other).Covers(ToNts())
+        End Function
+        Public Function Disjoint(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Disjoint
+            Return IsEmpty OrElse other.IsEmpty OrElse ToNts().Disjoint(NtsOf(other))
+        End Function
+        Public Function Touches(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Touches
+            Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Touches(NtsOf(other))
+        End Function
+        Public Function Crosses(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Crosses
+            Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Crosses(NtsOf(other))
+        End Function
+        Public Function Overlaps(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Overlaps
+            Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Overlaps(NtsOf(other))
+        End Function
+        Public Function SameShape(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Equals
+            If IsEmpty OrElse other Is Nothing OrElse other.IsEmpty Then Return IsEmpty AndAlso other IsNot Nothing AndAlso other.IsEmpty
+            Return ToNts().EqualsTopologically(NtsOf(other))
+        End Function
+
+        Public ReadOnly Property IsSimple As Boolean Implements ITopologicalOperator.IsSimple
+            Get
+                Dim g = ToNts()
+                Return If(g.Dimension = NG.Dimension.Surface, g.IsValid, g.IsSimple)
+            End Get
+        End Property
+
+        ''' <summary>The kind a result of this geometry's kind is (points gather into a multipoint,
+        ''' an envelope is an area, a path a line, a ring an area).</summary>
+        Private ReadOnly Property ResultKind As esriGeometryType
+            Get
+                Select Case GeometryType
+                    Case esriGeometryType.esriGeometryPoint, esriGeometryType.esriGeometryMultipoint : Return esriGeometryType.esriGeometryMultipoint
+                    Case esriGeometryType.esriGeometryPolygon, esriGeometryType.esriGeometryEnvelope, esriGeometryType.esriGeometryRing : Return esriGeometryType.esriGeometryPolygon
+                    Case Else : Return esriGeometryType.esriGeometryPolyline
+                End Select
+            End Get
+        End Property
+
+        Public Function Union(ByVal other As IGeometry) As IGeometry Implements ITopologicalOperator.Union
+            Return FromNts(ToNts().Union(NtsOf(other)), ResultKind, m_sr)
+        End Function
+
+        Public Function Intersect(ByVal other As IGeometry, ByVal resultDimension As esriGeometryDimension) As IGeometry Implements ITopologicalOperator.Intersect
+            Dim kind = esriGeometryType.esriGeometryPolygon
+            If resultDimension = esriGeometryDimension.esriGeometry0Dimension Then kind = esriGeometryType.esriGeometryMultipoint
+            If resultDimension = esriGeometryDimension.esriGeometry1Dimension Then kind = esriGeometryType.esriGeometryPolyline
+            Dim r = ToNts().Intersection(NtsOf(other))
+            If kind = esriGeometryType.esriGeometryMultipoint Then r = Factory.CreateMultiPointFromCoords(r.Coordinates.Distinct().ToArray())
+            Return FromNts(r, kind, m_sr)
+        End Function
+
+        Public Function Difference(ByVal other As IGeometry) As IGeometry Implements ITopologicalOperator.Difference
+            Return FromNts(ToNts().Difference(NtsOf(other)), ResultKind, m_sr)
+        End Function
+
+        Public Function SymmetricDifference(ByVal other As IGeometry) As IGeometry Implements ITopologicalOperator.SymmetricDifference
+            Return FromNts(ToNts().SymmetricDifference(NtsOf(other)), ResultKind, m_sr)
+        End Function
+
+        Public Function ConvexHull() As IGeometry Implements ITopologicalOperator.ConvexHull
+            Dim h = ToNts().ConvexHull()
+            Dim kind = If(h.Dimension = NG.Dimension.Surface, esriGeometryType.esriGeometryPolygon, If(h.Dimension = NG.Dimension.Curve, esriGeometryType.esriGeometryPolyline, esriGeometryType.esriGeometryPoint))
+            Return FromNts(h, kind, m_sr)
+        End Function
+
+        ''' <summary>Splits the shape by a line into what lies left and right of it (an error when
+        ''' the line does not split it).</summary>
+        Public Sub Cut(ByVal cutter As IPolyline, ByRef leftGeom As IGeometry, ByRef rightGeom As IGeometry) Implements ITopologicalOperator.Cut
+            Dim shape = ToNts(), blade = NtsOf(cutter)
+            Dim pieces As New List(Of NG.Geometry)
+            If shape.Dimension = NG.Dimension.Surface Then
+                Dim polygonizer As New NetTopologySuite.Operation.Polygonize.Polygonizer()
+                polygonizer.Add(shape.Boundary.Union(blade))
+                For Each piece In polygonizer.GetPolygons()
+                    If shape.Contains(piece.InteriorPoint) Then pieces.Add(piece)
+                Next
+            Else
+                Dim noded = shape.Difference(blade)
+                For i = 0 To noded.NumGeometries - 1
+                    pieces.Add(noded.GetGeometryN(i))
+                Next
+            End If
+            If pieces.Count < 2 Then Throw New InvalidOperationException("The cutter does not split the shape")
+            Dim lefts As New List(Of NG.Geometry), rights As New List(Of NG.Geometry)
+            For Each piece In pieces
+                If SideOf(blade, If(shape.Dimension = NG.Dimension.Surface, piece.InteriorPoint.Coordinate, piece.Coordinates(piece.NumPoints \ 2))) > 0 Then lefts.Add(piece) Else rights.Add(piece)
+            Next
+            If lefts.Count = 0 OrElse rights.Count = 0 Then Throw New InvalidOperationException("The cutter does not split the shape")
+            leftGeom = FromNts(NetTopologySuite.Operation.Union.UnaryUnionOp.Union(lefts), ResultKind, m_sr)
+            rightGeom = FromNts(NetTopologySuite.Operation.Union.UnaryUnionOp.Union(rights), ResultKind, m_sr)
+        End Sub
+
+        ''' <summary>Positive when c lies left of the nearest segment of the line, negative when right.</summary>
+        Friend Shared Function SideOf(ByVal line As NG.Geometry, ByVal c As NG.Coordinate) As Double
+            Dim best = Double.MaxValue, side As Double = 0
+            For i = 0 To line.NumGeometries - 1
+                Dim pts = line.GetGeometryN(i).Coordinates
+                For k = 1 To pts.Length - 1
+                    Dim seg As New NG.LineSegment(pts(k - 1), pts(k))
+                    Dim d = seg.Distance(c)
+                    If d < best Then
+                        best = d
+                        side = (pts(k).X - pts(k - 1).X) * (c.Y - pts(k - 1).Y) - (pts(k).Y - pts(k - 1).Y) * (c.X - pts(k - 1).X)
+                    End If
+                Next
+            Next
+            Return side
+        End Function
+
+        Public Function Clone() As IClone Implements IClone.Clone
+            Return Copy()
         End Function
 
         Public Sub Move(ByVal dx As Double, ByVal dy As Double) Implements ITransform2D.Move
@@ -401,6 +529,14 @@ Namespace ESRI.ArcGIS.Geometry
             Coords.Insert(InsertIndex(Coords.Count, before, after), New NG.Coordinate(inPoint.X, inPoint.Y))
         End Sub
 
+        Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint) Implements IPointCollection.UpdatePoint
+            Coords(i) = New NG.Coordinate(p.X, p.Y)
+        End Sub
+
+        Public Sub RemovePoints(ByVal index As Integer, ByVal count As Integer) Implements IPointCollection.RemovePoints
+            Coords.RemoveRange(index, count)
+        End Sub
+
         Public Overrides Function ToNts() As NG.Geometry
             Return Factory.CreateMultiPointFromCoords(Coords.ToArray())
         End Function
@@ -428,10 +564,81 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    ''' <summary>What lines, paths, rings, polylines and polygons share as curves: measuring along
+    ''' them (handed on to NetTopologySuite's linear referencing).</summary>
+    Public MustInherit Class CurveBase
+        Inherits GeometryBase
+        Implements ICurve
+
+        Public MustOverride ReadOnly Property Length As Double Implements ICurve.Length
+        Public MustOverride Property FromPoint As IPoint Implements ICurve.FromPoint
+        Public MustOverride Property ToPoint As IPoint Implements ICurve.ToPoint
+        Public MustOverride Sub ReverseOrientation() Implements ICurve.ReverseOrientation
+
+        ''' <summary>The curve as lines (a polygon's rings closed).</summary>
+        Friend Overridable Function LineForm() As NG.Geometry
+            Return ToNts()
+        End Function
+
+        Public ReadOnly Property IsClosed As Boolean Implements ICurve.IsClosed
+            Get
+                Dim a = FromPoint, b = ToPoint
+                Return Not a.IsEmpty AndAlso a.X = b.X AndAlso a.Y = b.Y
+            End Get
+        End Property
+
+        ''' <summary>The first or last segment of the lines, for extending beyond an end.</summary>
+        Private Function EndSegment(ByVal atFrom As Boolean) As NG.LineSegment
+            Dim c = LineForm().Coordinates
+            Return If(atFrom, New NG.LineSegment(c(0), c(1)), New NG.LineSegment(c(c.Length - 2), c(c.Length - 1)))
+        End Function
+
+        Public Sub QueryPoint(ByVal extension As esriSegmentExtension, ByVal distanceAlongCurve As Double, ByVal asRatio As Boolean, ByVal outPoint As IPoint) Implements ICurve.QueryPoint
+            Dim len = Length
+            Dim d = If(asRatio, distanceAlongCurve * len, distanceAlongCurve)
+            Dim c As NG.Coordinate
+            If d < 0 AndAlso (extension And esriSegmentExtension.esriExtendAtFrom) <> 0 Then
+                Dim seg = EndSegment(True)
+                c = seg.PointAlong(d / seg.Length)
+            ElseIf d > len AndAlso (extension And esriSegmentExtension.esriExtendAtTo) <> 0 Then
+                Dim seg = EndSegment(False)
+                c = seg.PointAlong(1 + (d - len) / seg.Length)
+            Else
+                c = New LengthIndexedLine(LineForm()).ExtractPoint(Math.Max(0, Math.Min(len, d)))
+            End If
+            outPoint.PutCoords(c.X, c.Y)
+            outPoint.SpatialReference = SpatialReference
+        End Sub
+
+        Public Sub QueryPointAndDistance(ByVal extension As esriSegmentExtension, ByVal inPoint As IPoint, ByVal asRatio As Boolean, ByVal outPoint As IPoint, ByRef distanceAlongCurve As Double, ByRef distanceFromCurve As Double, ByRef bRightSide As Boolean) Implements ICurve.QueryPointAndDistance
+            Dim lines = LineForm(), here As New NG.Coordinate(inPoint.X, inPoint.Y), len = Length
+            Dim along = New LengthIndexedLine(lines).Project(here)
+            Dim c = New LengthIndexedLine(lines).ExtractPoint(along)
+            If along <= 0 AndAlso (extension And esriSegmentExtension.esriExtendAtFrom) <> 0 Then
+                Dim seg = EndSegment(True), f = seg.ProjectionFactor(here)
+                If f < 0 Then c = seg.PointAlong(f) : along = f * seg.Length
+            ElseIf along >= len AndAlso (extension And esriSegmentExtension.esriExtendAtTo) <> 0 Then
+                Dim seg = EndSegment(False), f = seg.ProjectionFactor(here)
+                If f > 1 Then c = seg.PointAlong(f) : along = len + (f - 1) * seg.Length
+            End If
+            outPoint.PutCoords(c.X, c.Y)
+            outPoint.SpatialReference = SpatialReference
+            distanceAlongCurve = If(asRatio AndAlso len > 0, along / len, along)
+            distanceFromCurve = c.Distance(here)
+            bRightSide = SideOf(lines, here) < 0
+        End Sub
+
+        Public Sub GetSubcurve(ByVal fromDistance As Double, ByVal toDistance As Double, ByVal asRatio As Boolean, ByRef outSubcurve As ICurve) Implements ICurve.GetSubcurve
+            Dim len = Length
+            Dim a = If(asRatio, fromDistance * len, fromDistance), b = If(asRatio, toDistance * len, toDistance)
+            outSubcurve = DirectCast(FromNts(New LengthIndexedLine(LineForm()).ExtractLine(a, b), esriGeometryType.esriGeometryPolyline, SpatialReference), ICurve)
+        End Sub
+    End Class
+
     ''' <summary>A path or a ring: one run of vertices, joined by straight segments.</summary>
     Public MustInherit Class PartBase
-        Inherits GeometryBase
-        Implements ICurve, IPointCollection, ISegmentCollection
+        Inherits CurveBase
+        Implements IPointCollection, ISegmentCollection
 
         Friend Coords As List(Of NG.Coordinate)
 
@@ -450,7 +657,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property Length As Double Implements ICurve.Length
+        Public Overrides ReadOnly Property Length As Double
             Get
                 Dim sum As Double = 0
                 For i = 1 To Coords.Count - 1
@@ -460,7 +667,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+        Public Overrides Property FromPoint As IPoint
             Get
                 Return If(Coords.Count = 0, New Point(), ESRI.ArcGIS.Geometry.Point.At(Coords(0), SpatialReference))
             End Get
@@ -470,7 +677,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+        Public Overrides Property ToPoint As IPoint
             Get
                 Return If(Coords.Count = 0, New Point(), ESRI.ArcGIS.Geometry.Point.At(Coords(Coords.Count - 1), SpatialReference))
             End Get
@@ -494,6 +701,32 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
             Coords.Insert(Multipoint.InsertIndex(Coords.Count, before, after), New NG.Coordinate(inPoint.X, inPoint.Y))
+        End Sub
+
+        Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint) Implements IPointCollection.UpdatePoint
+            Coords(i) = New NG.Coordinate(p.X, p.Y)
+        End Sub
+
+        Public Sub RemovePoints(ByVal index As Integer, ByVal count As Integer) Implements IPointCollection.RemovePoints
+            Coords.RemoveRange(index, count)
+        End Sub
+
+        Public ReadOnly Property SegmentCount As Integer Implements ISegmentCollection.SegmentCount
+            Get
+                Return Math.Max(0, Coords.Count - 1)
+            End Get
+        End Property
+
+        Public ReadOnly Property Segment(ByVal i As Integer) As ISegment Implements ISegmentCollection.Segment
+            Get
+                Dim l As New Line() With {.SpatialReference = SpatialReference}
+                l.PutCoords(ESRI.ArcGIS.Geometry.Point.At(Coords(i), Nothing), ESRI.ArcGIS.Geometry.Point.At(Coords(i + 1), Nothing))
+                Return l
+            End Get
+        End Property
+
+        Public Overrides Sub ReverseOrientation()
+            Coords.Reverse()
         End Sub
 
         Public Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements ISegmentCollection.AddSegment
@@ -574,6 +807,10 @@ Namespace ESRI.ArcGIS.Geometry
             Return Factory.CreatePolygon(c)
         End Function
 
+        Friend Overrides Function LineForm() As NG.Geometry
+            Return Factory.CreateLineString(Closed())
+        End Function
+
         Public ReadOnly Property Area As Double Implements IArea.Area
             Get
                 Return ToNts().Area
@@ -593,7 +830,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     ''' <summary>Polylines and polygons: a list of parts (paths or rings).</summary>
     Public MustInherit Class Polycurve
-        Inherits GeometryBase
+        Inherits CurveBase
         Implements IPolycurve2, IPointCollection, ISegmentCollection, IGeometryCollection
 
         Friend ReadOnly Parts As New List(Of PartBase)
@@ -606,13 +843,13 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property Length As Double Implements ICurve.Length
+        Public Overrides ReadOnly Property Length As Double
             Get
                 Return Parts.Sum(Function(p) If(TypeOf p Is Ring, New Path(DirectCast(p, Ring).Closed()).Length, p.Length))
             End Get
         End Property
 
-        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+        Public Overrides Property FromPoint As IPoint
             Get
                 Return If(Parts.Count = 0, New Point(), Parts(0).FromPoint)
             End Get
@@ -622,7 +859,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+        Public Overrides Property ToPoint As IPoint
             Get
                 Return If(Parts.Count = 0, New Point(), Parts(Parts.Count - 1).ToPoint)
             End Get
@@ -670,6 +907,60 @@ Namespace ESRI.ArcGIS.Geometry
             If Parts.Count = 0 Then Parts.Add(NewPart())
             Parts(Parts.Count - 1).AddPoint(inPoint, before, after)
         End Sub
+
+        ''' <summary>The part holding vertex i (over all parts) and the vertex's index in it.</summary>
+        Private Function Locate(ByVal i As Integer, ByRef index As Integer) As PartBase
+            For Each part In Parts
+                If i < part.Coords.Count Then index = i : Return part
+                i -= part.Coords.Count
+            Next
+            Throw New ArgumentOutOfRangeException(NameOf(i))
+        End Function
+
+        Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint) Implements IPointCollection.UpdatePoint
+            Dim k As Integer
+            Locate(i, k).Coords(k) = New NG.Coordinate(p.X, p.Y)
+        End Sub
+
+        Public Sub RemovePoints(ByVal index As Integer, ByVal count As Integer) Implements IPointCollection.RemovePoints
+            For n = 1 To count
+                Dim k As Integer
+                Locate(index, k).Coords.RemoveAt(k)
+            Next
+        End Sub
+
+        Public ReadOnly Property SegmentCount As Integer Implements ISegmentCollection.SegmentCount
+            Get
+                Return Parts.Sum(Function(p) p.SegmentCount)
+            End Get
+        End Property
+
+        Public ReadOnly Property Segment(ByVal i As Integer) As ISegment Implements ISegmentCollection.Segment
+            Get
+                For Each part In Parts
+                    If i < part.SegmentCount Then Return part.Segment(i)
+                    i -= part.SegmentCount
+                Next
+                Throw New ArgumentOutOfRangeException(NameOf(i))
+            End Get
+        End Property
+
+        Public Sub RemoveGeometries(ByVal index As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
+            Parts.RemoveRange(index, count)
+        End Sub
+
+        Public Overrides Sub ReverseOrientation()
+            For Each part In Parts
+                part.Coords.Reverse()
+            Next
+            Parts.Reverse()
+        End Sub
+
+        Friend Overrides Function LineForm() As NG.Geometry
+            Dim lines = Parts.Select(Function(p) If(TypeOf p Is Ring, DirectCast(p, Ring).Closed(), p.Coords.ToArray())).Where(Function(c) c.Length > 1).Select(Function(c) Factory.CreateLineString(c)).ToArray()
+            If lines.Length = 1 Then Return lines(0)
+            Return Factory.CreateMultiLineString(lines)
+        End Function
 
         Public Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements ISegmentCollection.AddSegment
             Dim pts = PartBase.SegmentCoords(inSegment)
@@ -816,7 +1107,7 @@ Namespace ESRI.ArcGIS.Geometry
     End Class
 
     Public Class Line
-        Inherits GeometryBase
+        Inherits CurveBase
         Implements ILine
 
         Private m_from As New Point(), m_to As New Point()
@@ -833,13 +1124,13 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property Length As Double Implements ICurve.Length
+        Public Overrides ReadOnly Property Length As Double
             Get
                 Return Math.Sqrt((m_to.X - m_from.X) ^ 2 + (m_to.Y - m_from.Y) ^ 2)
             End Get
         End Property
 
-        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+        Public Overrides Property FromPoint As IPoint
             Get
                 Return DirectCast(m_from.Copy(), IPoint)
             End Get
@@ -848,7 +1139,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+        Public Overrides Property ToPoint As IPoint
             Get
                 Return DirectCast(m_to.Copy(), IPoint)
             End Get
@@ -860,6 +1151,12 @@ Namespace ESRI.ArcGIS.Geometry
         Public Sub PutCoords(ByVal from As IPoint, ByVal [to] As IPoint) Implements ILine.PutCoords
             FromPoint = from
             ToPoint = [to]
+        End Sub
+
+        Public Overrides Sub ReverseOrientation()
+            Dim f = m_from
+            m_from = m_to
+            m_to = f
         End Sub
 
         Public Overrides Function ToNts() As NG.Geometry
@@ -882,7 +1179,7 @@ Namespace ESRI.ArcGIS.Geometry
     ''' <summary>A circular arc; here only whole circles are constructed. It is densified into
     ''' straight segments when added to a path, ring or polycurve.</summary>
     Public Class CircularArc
-        Inherits GeometryBase
+        Inherits CurveBase
         Implements ICircularArc, IConstructCircularArc
 
         Friend Const SegmentsPerCircle As Integer = 128
@@ -921,14 +1218,14 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property Length As Double Implements ICurve.Length
+        Public Overrides ReadOnly Property Length As Double
             Get
                 Return 2 * Math.PI * m_radius
             End Get
         End Property
 
         ''' <summary>A whole circle starts and ends due east of its centre.</summary>
-        Public Property FromPoint As IPoint Implements ICurve.FromPoint
+        Public Overrides Property FromPoint As IPoint
             Get
                 Return Point.At(New NG.Coordinate(m_center.X + m_radius, m_center.Y), SpatialReference)
             End Get
@@ -937,7 +1234,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Property ToPoint As IPoint Implements ICurve.ToPoint
+        Public Overrides Property ToPoint As IPoint
             Get
                 Return FromPoint
             End Get
@@ -945,6 +1242,10 @@ Namespace ESRI.ArcGIS.Geometry
                 FromPoint = value
             End Set
         End Property
+
+        Public Overrides Sub ReverseOrientation()
+            m_ccw = Not m_ccw
+        End Sub
 
         Friend Function Densified() As List(Of NG.Coordinate)
             Dim pts As New List(Of NG.Coordinate)

@@ -8,6 +8,10 @@ Namespace ESRI.ArcGIS.esriSystem
         Sub Reset()
     End Interface
 
+    Public Interface IClone
+        Function Clone() As IClone
+    End Interface
+
     Public Interface IUID
         Property Value As Object
     End Interface
