@@ -39,6 +39,21 @@ Namespace ArcMapHost
             Next
         End Sub
 
+        ''' <summary>Builds the application's command bars from the loaded bar and menu classes, as
+        ''' ArcMap does at start; ICommandBars.Find and CurrentTool then work on them.</summary>
+        Public Sub OpenBars()
+            Dim bars = DirectCast(Document.CommandBars, CommandBars).Bars
+            For Each t In CommandRegistry.Types
+                If Not GetType(BaseCommand).IsAssignableFrom(t) AndAlso Not bars.Any(Function(b) b.Type Is t) Then bars.Add(New CommandBar(t, Application))
+            Next
+        End Sub
+
+        ''' <summary>The item of a command class: its item on a bar, else one of its own (a class picked
+        ''' from the Commands list); the command is the host's one instance of the class.</summary>
+        Public Function ItemFor(ByVal t As Type) As CommandItem
+            Return If(TryCast(Document.CommandBars.Find(t.FullName), CommandItem), New CommandItem(t, CommandRegistry.Instance(t, Application)))
+        End Function
+
         Private Function WorkspaceFor(ByVal folder As String) As Workspace
             Dim ws As Workspace = Nothing
             If Not m_workspaces.TryGetValue(folder, ws) Then
