@@ -20,6 +20,7 @@ Imports System.Windows.Forms.MessageBoxButtons
 
 Imports GenFunRuntime
 
+Imports Support
 Imports Support.EditorAccess
 Imports Support.MapSession
 Imports Support.MapHelpers

@@ -235,6 +235,25 @@ Partial Public NotInheritable Class ETGRLayerCombo
 
     End Sub
 
+    ''' <summary>
+    ''' Takes the application's document and its focus map, whose layers the combo lists.
+    ''' </summary>
+    Private Sub GTextCommand_InitLayers()
+        Dim pApp As IApplication = MapSession.MxApplication
+        m_pDocument = CType(pApp.Document, IMxDocument)
+        m_map = m_pDocument.FocusMap
+    End Sub
+
+    ''' <summary>
+    ''' Fills the session's layer combo with the names of the map's layers, in map order.
+    ''' </summary>
+    Private Sub GTextCommand_RemplirCombo()
+        MapSession.Session.LayerCombo.Items.Clear()
+        For i As Integer = 0 To m_map.LayerCount - 1
+            MapSession.Session.LayerCombo.Items.Add(m_map.Layer(i).Name)
+        Next
+    End Sub
+
 
 End Class
 End Namespace

@@ -249,5 +249,27 @@ Public NotInheritable Class ETSmoothBSplineCommand
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' The command's texts: each holds its own name, except the separator of the two values the
+    ''' combo prompt returns (a tab). A class nested here is found before System.GC.
+    ''' </summary>
+    Private Const nortenix_ListSpliter As String = vbTab
+    Private Const nortenix_ErrorMSg As String = "nortenix_ErrorMSg"
+
+    Private NotInheritable Class GC
+        Public Const nortenix_category As String = "nortenix_category"
+        Public Const nortenix_Es_BSmooth As String = "nortenix_Es_BSmooth"
+        Public Const nortenix_Es_BSmooth_Msg As String = "nortenix_Es_BSmooth_Msg"
+        Public Const _nortenix_Es_BSmooth As String = "_nortenix_Es_BSmooth"
+        Public Const nortenix_Lic As String = "nortenix_Lic"
+        Public Const nortenix_ErrorDetail As String = "nortenix_ErrorDetail"
+        Public Const nortenix_NoFeaturesSelected As String = "nortenix_NoFeaturesSelected"
+        Public Const nortenix_BSmooth_Msg As String = "nortenix_BSmooth_Msg"
+        Public Const RenveTia_Smoothness As String = "RenveTia_Smoothness"
+        Public Const RenveTia_Smoothness_A As String = "RenveTia_Smoothness_A"
+        Public Const nortenix_NoEnteredParameters As String = "nortenix_NoEnteredParameters"
+        Public Const nortenix_ErrorParameter_5n As String = "nortenix_ErrorParameter_5n"
+    End Class
 End Class
 End Namespace

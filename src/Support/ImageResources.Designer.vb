@@ -1233,5 +1233,95 @@ Namespace Support
                 Return CType(obj,Byte())
             End Get
         End Property
+        
+        '''<summary>
+        '''  查詢類似 strBoxMakeRect 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strBoxMakeRect() As String
+            Get
+                Return ResourceManager.GetString("strBoxMakeRect", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strCMPEditSelected 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strCMPEditSelected() As String
+            Get
+                Return ResourceManager.GetString("strCMPEditSelected", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strETSquarePolygonCorners 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strETSquarePolygonCorners() As String
+            Get
+                Return ResourceManager.GetString("strETSquarePolygonCorners", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strEditValidateEdits 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strEditValidateEdits() As String
+            Get
+                Return ResourceManager.GetString("strEditValidateEdits", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strEnforcingPolyline 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strEnforcingPolyline() As String
+            Get
+                Return ResourceManager.GetString("strEnforcingPolyline", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strNullAngle 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strNullAngle() As String
+            Get
+                Return ResourceManager.GetString("strNullAngle", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strOnKeyUp 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strOnKeyUp() As String
+            Get
+                Return ResourceManager.GetString("strOnKeyUp", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strPolygonSquareCornerToolMessageNE 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strPolygonSquareCornerToolMessageNE() As String
+            Get
+                Return ResourceManager.GetString("strPolygonSquareCornerToolMessageNE", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strSquareParcelCorners 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strSquareParcelCorners() As String
+            Get
+                Return ResourceManager.GetString("strSquareParcelCorners", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  查詢類似 strValidateEdits 的當地語系化字串。
+        '''</summary>
+        Friend ReadOnly Property strValidateEdits() As String
+            Get
+                Return ResourceManager.GetString("strValidateEdits", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

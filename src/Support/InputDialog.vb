@@ -126,5 +126,28 @@ Partial Friend Class InputDialog
 
     End Function
 
+    ''' <summary>
+    ''' The course the dialog holds, as the traverse window reads it (GeometryHelper): fields split
+    ''' by resource 20923 holding sMethod (the kind), the chosen method, the first value, the
+    ''' second value's name and the second value; a curve adds the third value's name, the third
+    ''' value (its tangent direction) and the side, a tangent curve the side. The left side is
+    ''' resource 21474, the side the curve builders turn counter-clockwise to. Empty for another
+    ''' kind.
+    ''' </summary>
+    Private Function DoOKButton(ByVal sMethod As String) As String
+        Dim sSep As String = ResourceStrings.GetString(20923)
+        Dim sCourse As String = sMethod & sSep & MethodList.Text & sSep & FirstInput.Text & sSep & SecondLabelText.Text & sSep & SecondInput.Text
+        Dim sSide As String
+        If LeftOption.Checked Then sSide = ResourceStrings.GetString(21474) Else sSide = RightOption.Text
+        If sMethod = ResourceStrings.GetString(5673) Then
+            Return sCourse
+        ElseIf sMethod = ResourceStrings.GetString(21094) Then
+            Return sCourse & sSep & ThirdLabelText.Text & sSep & ThirdInput.Text & sSep & sSide
+        ElseIf sMethod = ResourceStrings.GetString(67198) Then
+            Return sCourse & sSep & sSide
+        End If
+        Return ""
+    End Function
+
 End Class
 End Namespace

@@ -126,5 +126,56 @@ Friend Module MapHelpers
 
 #End Region
 
+#Region "Search tolerance prompt"
+
+    ''' <summary>
+    ''' The S key of the tools that search with the Fuzzy setting: asks for the search tolerance
+    ''' in a numeric dialog placed at pEnv and saves it when it is above zero (zero or less keeps
+    ''' the stored value). Returns the setting as it then stands.
+    ''' </summary>
+    Private Function PromptFuzzy(ByVal pEnv As IEnvelope) As Double
+        Dim pForm As New NumericInputForm
+        Dim dFuzzy As Double = SettingsAccessor.Settings.Fuzzy
+        dFuzzy = pForm.getModalResult("Fuzzy", CStr(dFuzzy), ResourceStrings.GetString(6825), False, pEnv)
+        If dFuzzy > 0 Then
+            SettingsAccessor.Settings.Fuzzy = dFuzzy
+            SettingsAccessor.Settings.Save()
+        End If
+        Return SettingsAccessor.Settings.Fuzzy
+    End Function
+
+    Public Function asb(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function ET_ExtendGetLength(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function ET_Find_RT_Bias(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function ETLength(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function ETNearestVertexDistance(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function getFuzzyValue(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function GetTolerance(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function MeasureEnvelope(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function SelectFeaturesInEnvelope(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+    Public Function Snapping(ByVal pEnv As IEnvelope) As Double
+        Return PromptFuzzy(pEnv)
+    End Function
+
+#End Region
+
 End Module
 End Namespace

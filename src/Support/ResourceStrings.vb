@@ -62,6 +62,9 @@ Namespace Support
         Public Function ReadResString(ByVal id As Integer) As String
             Return GetString(id)
         End Function
+        Public Function Messages(ByVal id As Integer) As String
+            Return GetString(id)
+        End Function
 
         Private Function Named(ByVal name As String) As String
             Return "#" & name

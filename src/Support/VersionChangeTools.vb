@@ -308,5 +308,13 @@ Namespace Support
                 MsgBox(ResourceStrings.GetString(27888) & Err.Description)
             End Try
         End Sub
+
+        ''' <summary>
+        ''' True when the workspace is a geodatabase of an earlier release than the software's.
+        ''' </summary>
+        Private Function ETFun_JudgeGeoDatabaseVersion(ByVal pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace) As Boolean
+            Dim pRelease As ESRI.ArcGIS.Geodatabase.IGeodatabaseRelease = TryCast(pWorkspace, ESRI.ArcGIS.Geodatabase.IGeodatabaseRelease)
+            Return Not pRelease Is Nothing AndAlso Not pRelease.CurrentRelease
+        End Function
     End Module
 End Namespace

@@ -128,6 +128,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function FindVersion(ByVal name As String) As IVersion
     End Interface
 
+    ''' <summary>Implemented by geodatabase workspaces only; a shapefile folder has no release.</summary>
+    Public Interface IGeodatabaseRelease
+        ReadOnly Property CurrentRelease As Boolean
+    End Interface
+
     Public Interface ISelectionSet
         ReadOnly Property Count As Integer
         Sub Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean, ByRef cursor As ICursor)

@@ -65,15 +65,20 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits ISegment
         ReadOnly Property CenterPoint As IPoint
         ReadOnly Property Radius As Double
+        ReadOnly Property IsCounterClockwise As Boolean
     End Interface
 
     Public Interface IConstructCircularArc
         Sub ConstructCircle(ByVal center As IPoint, ByVal radius As Double, ByVal isCCW As Boolean)
+        ''' <summary>An arc from startPoint whose chord has the polar bearing inAngle (radians),
+        ''' with the given radius and central angle (radians).</summary>
+        Sub ConstructBearingRadiusAngle(ByVal startPoint As IPoint, ByVal inAngle As Double, ByVal isCCW As Boolean, ByVal inRadius As Double, ByVal CentralAngle As Double)
     End Interface
 
     Public Interface IPolycurve
         Inherits ICurve
         Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double)
+        Function Reshape(ByVal reshapePath As IPath) As Boolean
     End Interface
 
     Public Interface IPolycurve2
@@ -137,6 +142,10 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface ISpatialReference
         ReadOnly Property Name As String
+    End Interface
+
+    Public Interface ISpatialReferenceTolerance
+        ReadOnly Property XYTolerance As Double
     End Interface
 
     Public Interface IGeographicCoordinateSystem

@@ -645,6 +645,37 @@ Namespace ESRI.ArcGIS.Geometry
             Next
         End Sub
 
+        ''' <summary>Replaces the stretch of a polyline part between the first and the last place
+        ''' the path meets it (taken along the path) by the path between them; the path must meet
+        ''' the part at least twice. Polygons are not reshaped here.</summary>
+        Public Function Reshape(ByVal reshapePath As IPath) As Boolean Implements IPolycurve.Reshape
+            If Not TypeOf Me Is Polyline OrElse reshapePath Is Nothing OrElse reshapePath.IsEmpty Then Return False
+            Dim sketch = DirectCast(reshapePath, GeometryBase).ToNts()
+            Dim along As New NetTopologySuite.LinearReferencing.LengthIndexedLine(sketch)
+            For Each part In Parts
+                If part.Coords.Count < 2 Then Continue For
+                Dim line = Factory.CreateLineString(part.Coords.ToArray())
+                Dim hits = line.Intersection(sketch).Coordinates
+                If hits.Length < 2 Then Continue For
+                Dim s = hits.Select(Function(c) along.Project(c)).ToList()
+                Dim onLine As New NetTopologySuite.LinearReferencing.LengthIndexedLine(line)
+                Dim m1 = onLine.Project(hits(s.IndexOf(s.Min()))), m2 = onLine.Project(hits(s.IndexOf(s.Max())))
+                If m1 = m2 Then Continue For
+                Dim middle = along.ExtractLine(s.Min(), s.Max()).Coordinates.ToList()
+                If m1 > m2 Then
+                    middle.Reverse()
+                    Dim t = m1 : m1 = m2 : m2 = t
+                End If
+                Dim result As New List(Of NG.Coordinate)(onLine.ExtractLine(0, m1).Coordinates)
+                For Each c In middle.Concat(onLine.ExtractLine(m2, line.Length).Coordinates)
+                    If Not result(result.Count - 1).Equals2D(c) Then result.Add(c)
+                Next
+                part.Coords = result.Select(Function(c) New NG.Coordinate(c.X, c.Y)).ToList()
+                Return True
+            Next
+            Return False
+        End Function
+
         Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
             Get
                 Return Parts.Sum(Function(p) p.Coords.Count)
@@ -884,6 +915,10 @@ Namespace ESRI.ArcGIS.Geometry
         Private m_center As New Point()
         Private m_radius As Double
         Private m_ccw As Boolean
+        ''' <summary>Polar angle (radians) of the start as seen from the centre, and the central
+        ''' angle swept from there; a whole circle unless ConstructBearingRadiusAngle made it.</summary>
+        Private m_fromAngle As Double
+        Private m_central As Double = 2 * Math.PI
 
         Public Overrides ReadOnly Property GeometryType As esriGeometryType
             Get
@@ -901,8 +936,26 @@ Namespace ESRI.ArcGIS.Geometry
             m_center.PutCoords(center.X, center.Y)
             m_radius = radius
             m_ccw = isCCW
+            m_fromAngle = 0 : m_central = 2 * Math.PI
             SpatialReference = center.SpatialReference
         End Sub
+
+        Public Sub ConstructBearingRadiusAngle(ByVal startPoint As IPoint, ByVal inAngle As Double, ByVal isCCW As Boolean, ByVal inRadius As Double, ByVal CentralAngle As Double) Implements IConstructCircularArc.ConstructBearingRadiusAngle
+            Dim side = If(isCCW, 1, -1)
+            Dim toCenter = inAngle + side * (Math.PI / 2 - CentralAngle / 2)
+            m_center.PutCoords(startPoint.X + inRadius * Math.Cos(toCenter), startPoint.Y + inRadius * Math.Sin(toCenter))
+            m_radius = inRadius
+            m_ccw = isCCW
+            m_fromAngle = toCenter + Math.PI
+            m_central = CentralAngle
+            SpatialReference = startPoint.SpatialReference
+        End Sub
+
+        Public ReadOnly Property IsCounterClockwise As Boolean Implements ICircularArc.IsCounterClockwise
+            Get
+                Return m_ccw
+            End Get
+        End Property
 
         Public ReadOnly Property CenterPoint As IPoint Implements ICircularArc.CenterPoint
             Get
@@ -918,14 +971,14 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public ReadOnly Property Length As Double Implements ICurve.Length
             Get
-                Return 2 * Math.PI * m_radius
+                Return m_central * m_radius
             End Get
         End Property
 
         ''' <summary>A whole circle starts and ends due east of its centre.</summary>
         Public Property FromPoint As IPoint Implements ICurve.FromPoint
             Get
-                Return Point.At(New NG.Coordinate(m_center.X + m_radius, m_center.Y), SpatialReference)
+                Return Point.At(New NG.Coordinate(m_center.X + m_radius * Math.Cos(m_fromAngle), m_center.Y + m_radius * Math.Sin(m_fromAngle)), SpatialReference)
             End Get
             Set(ByVal value As IPoint)
                 m_radius = Math.Sqrt((value.X - m_center.X) ^ 2 + (value.Y - m_center.Y) ^ 2)
@@ -934,7 +987,9 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Property ToPoint As IPoint Implements ICurve.ToPoint
             Get
-                Return FromPoint
+                If m_central >= 2 * Math.PI Then Return FromPoint
+                Dim a = m_fromAngle + If(m_ccw, 1, -1) * m_central
+                Return Point.At(New NG.Coordinate(m_center.X + m_radius * Math.Cos(a), m_center.Y + m_radius * Math.Sin(a)), SpatialReference)
             End Get
             Set(ByVal value As IPoint)
                 FromPoint = value
@@ -944,8 +999,9 @@ Namespace ESRI.ArcGIS.Geometry
         Friend Function Densified() As List(Of NG.Coordinate)
             Dim pts As New List(Of NG.Coordinate)
             Dim sign = If(m_ccw, 1, -1)
-            For k = 0 To SegmentsPerCircle
-                Dim a = sign * 2 * Math.PI * k / SegmentsPerCircle
+            Dim n = Math.Max(1, CInt(Math.Ceiling(SegmentsPerCircle * m_central / (2 * Math.PI) - 0.000001)))
+            For k = 0 To n
+                Dim a = m_fromAngle + sign * m_central * k / n
                 pts.Add(New NG.Coordinate(m_center.X + m_radius * Math.Cos(a), m_center.Y + m_radius * Math.Sin(a)))
             Next
             Return pts
@@ -962,6 +1018,7 @@ Namespace ESRI.ArcGIS.Geometry
         Public Overrides Function Copy() As GeometryBase
             Dim a As New CircularArc()
             a.ConstructCircle(m_center, m_radius, m_ccw)
+            a.m_fromAngle = m_fromAngle : a.m_central = m_central
             a.SpatialReference = SpatialReference
             Return a
         End Function

@@ -8,6 +8,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class SpatialReferenceBase
         Implements ISpatialReference
+        Implements ISpatialReferenceTolerance
 
         Public ReadOnly Property Wkt As String
 
@@ -19,6 +20,14 @@ Namespace ESRI.ArcGIS.Geometry
             Get
                 Dim m = Text.RegularExpressions.Regex.Match(Wkt, "^\s*\w+\[""([^""]*)""")
                 Return If(m.Success, m.Groups(1).Value, "Unknown")
+            End Get
+        End Property
+
+        ''' <summary>ArcGIS's default XY tolerance: 0.001 units of a projected or unknown system,
+        ''' 8.983152841195214E-09 degrees (about a millimetre) in a geographic one.</summary>
+        Public ReadOnly Property XYTolerance As Double Implements ISpatialReferenceTolerance.XYTolerance
+            Get
+                Return If(TypeOf Me Is GeographicCoordinateSystem, 0.000000008983152841195214, 0.001)
             End Get
         End Property
     End Class
