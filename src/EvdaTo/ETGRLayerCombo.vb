@@ -82,10 +82,10 @@ Partial Public NotInheritable Class ETGRLayerCombo
 
                     ' The Session object in MapSession is shared, so this document and the later
                     ' application reference are visible outside this class.
-                    MapSession.Session.dwi = m_pDocument
+                    MapSession.Session.MapDocument = m_pDocument
                     GTextCommand_InitLayers()
                     GTextCommand_RemplirCombo()
-                    MapSession.Session.dwj = CType(hook, IApplication)
+                    MapSession.Session.Application = CType(hook, IApplication)
                 Else
                     m_enabled = False
                 End If
@@ -97,7 +97,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
     End Sub
 
     ''' <summary>
-    ''' ArcMap embeds whatever window this returns. Only dwh's handle is returned; the first read's
+    ''' ArcMap embeds whatever window this returns. Only LayerCombo's handle is returned; the first read's
     ''' value is replaced.
     ''' </summary>
     Public ReadOnly Property hWnd() As Integer Implements ESRI.ArcGIS.SystemUI.IToolControl.hWnd
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
             ' --> handles hwnd: a rajouter si ToolControl
             Dim mm As Integer
             mm = MapSession.Session.Handle.ToInt32
-            mm = MapSession.Session.dwh.Handle.ToInt32
+            mm = MapSession.Session.LayerCombo.Handle.ToInt32
             Return mm
 
         End Get

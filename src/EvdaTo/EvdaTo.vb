@@ -166,8 +166,8 @@ Public NotInheritable Class ETGRNameCombo
           ' The hook is stored in the shared MapSession so the add-in's other commands can reach
           ' the application through it.
           MapSession.MxApplication = hook
-          MapSession.Session.theDocument = mxDoc
-          MapSession.Session.theAppILMxApplication = hook
+          MapSession.Session.MapDocument = mxDoc
+          MapSession.Session.Application = hook
 
         Else
           m_enabled = False
@@ -182,14 +182,14 @@ Public NotInheritable Class ETGRNameCombo
   End Sub
 
   ''' <summary>
-  ''' The command bar embeds the window whose handle this returns, here theNameComboToolControl. In
+  ''' The command bar embeds the window whose handle this returns, here NameCombo. In
   ''' a 64-bit process IntPtr.ToInt32 throws OverflowException when the handle value does not fit in
   ''' 32 bits.
   ''' </summary>
   Public ReadOnly Property hWnd() As Integer Implements ESRI.ArcGIS.SystemUI.IToolControl.hWnd
     Get
       hWnd = MapSession.Session.Handle.ToInt32
-      hWnd = MapSession.Session.theNameComboToolControl.Handle.ToInt32
+      hWnd = MapSession.Session.NameCombo.Handle.ToInt32
     End Get
   End Property
 
