@@ -95,14 +95,14 @@ Public NotInheritable Class ETOpenSettingsDialog
     End Sub
 
     ''' <summary>
-    ''' The handle that is returned is MainControl's; the value assigned to hWnd on the line before
+    ''' The handle that is returned is RunPanel's; the value assigned to hWnd on the line before
     ''' is replaced by the Return. MapSession.CommandForm must exist before the framework asks for
     ''' this.
     ''' </summary>
     Public Shadows ReadOnly Property hWnd() As Integer Implements IToolControl.hWnd
         Get
             hWnd = MapSession.CommandForm.Handle.ToInt32
-            Return MapSession.CommandForm.MainControl.Handle.ToInt32
+            Return MapSession.CommandForm.RunPanel.Handle.ToInt32
 
         End Get
     End Property
