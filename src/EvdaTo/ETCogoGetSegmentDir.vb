@@ -261,8 +261,8 @@ Namespace EvdaTo
 
                 ' IsNumeric also accepts decimal text, which CType then rounds to an Integer, so
                 ' "3.6" gives 4. Text that is not a number falls back to 2.
-                If IsNumeric(MapSession.MapHandler.txtPrecision.Text) Then
-                    pPrecision = CType(MapSession.MapHandler.txtPrecision.Text, Integer)
+                If IsNumeric(MapSession.MapHandler.TxtLPrec.Text) Then
+                    pPrecision = CType(MapSession.MapHandler.TxtLPrec.Text, Integer)
                 Else
                     pPrecision = 2
                 End If
@@ -270,8 +270,8 @@ Namespace EvdaTo
 
                 ' Same rule for the angle precision, which sets how the reported direction is
                 ' rounded.
-                If IsNumeric(MapSession.MapHandler.txtPrecisionAngle.Text) Then
-                    pAnglePrecision = CType(MapSession.MapHandler.txtPrecisionAngle.Text, Integer)
+                If IsNumeric(MapSession.MapHandler.TxtAPrec.Text) Then
+                    pAnglePrecision = CType(MapSession.MapHandler.TxtAPrec.Text, Integer)
                 Else
                     pAnglePrecision = 2
                 End If

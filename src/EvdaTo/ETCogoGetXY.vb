@@ -281,18 +281,18 @@ Namespace EvdaTo
                 If Not (MapSession.MapHandler Is Nothing) Then
                     ' Text that is not numeric falls back to 2 decimals. CInt rounds fractions to
                     ' even, so "2.5" becomes 2 and "3.5" becomes 4.
-                    If IsNumeric(MapSession.MapHandler.frmtextBoxDecimalPos.Text) Then
-                        intDecimalPos = CInt(MapSession.MapHandler.frmtextBoxDecimalPos.Text)
+                    If IsNumeric(MapSession.MapHandler.TxtLPrec.Text) Then
+                        intDecimalPos = CInt(MapSession.MapHandler.TxtLPrec.Text)
                     Else
                         intDecimalPos = 2
                     End If
                     ' FormatNumber rounds and groups digits using the regional settings. For
                     ' example, 1234.5678 with 2 decimals gives "1,234.57" in a culture that groups
                     ' with commas.
-                    MapSession.MapHandler.frmtextBoxX.Text = FormatNumber(objPoint.X, intDecimalPos)
-                    MapSession.MapHandler.frmtextBoxY.Text = FormatNumber(objPoint.Y, intDecimalPos)
+                    MapSession.MapHandler.TxtS1.Text = FormatNumber(objPoint.X, intDecimalPos)
+                    MapSession.MapHandler.TxtS2.Text = FormatNumber(objPoint.Y, intDecimalPos)
                     ' The point can be added only after both fields have been filled from a click.
-                    MapSession.MapHandler.frmbuttonAddPoint.Enabled = True
+                    MapSession.MapHandler.CmdAdd.Enabled = True
                 End If
 
             Catch exc As Exception

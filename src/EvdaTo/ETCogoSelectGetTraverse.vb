@@ -270,14 +270,14 @@ Public NotInheritable Class ETCogoSelectGetTraverse
                 pGeo = pRecordFeature1.ShapeCopy
                 ' The grid is cleared first so rows from the previously picked feature do not
                 ' remain.
-                MapSession.MapHandler.dgTraverse.Rows.Clear()
+                MapSession.MapHandler.PFlexGrid.Rows.Clear()
                 bolOK = GeometryHelper.GetTraverseInformation(pGeo, txtIDCol, txtMeasCol)
                 Call Assign_Data_ToDataGridview(pRecordFeature1)
 
                 MapSession.MapHandler.lblFID.Text = ResourceStrings.GetETString(5664)
                 MapSession.MapHandler.btnKnownTraverseShape.Enabled = True
                 MapSession.MapHandler.btnAssignSelectedTraverse.Enabled = True
-                MapSession.MapHandler.lblFIDValue.Text = pRecordFeature1.OID.ToString
+                MapSession.MapHandler.LabFid.Text = pRecordFeature1.OID.ToString
 
                 ' The prompt and button text are set only when no known traverse ID is entered or
                 ' the button has no text.
@@ -362,13 +362,13 @@ FinishUp:
 
             ' Row 0 and the last row are never visited; column 0 holds the field name, column 1
             ' the checkbox and column 2 the value shown.
-            For i = 1 To MapSession.MapHandler.dgGetTraverseFields.RowCount - 1
+            For i = 1 To MapSession.MapHandler.PFlexGridAtt.RowCount - 1
 
-                m_strFieldsString = MapSession.MapHandler.dgGetTraverseFields.Rows(i).Cells(0).Value.ToString
+                m_strFieldsString = MapSession.MapHandler.PFlexGridAtt.Rows(i).Cells(0).Value.ToString
                 Dim q As Integer = pACADFeature.Fields.FindField(m_strFieldsString)
                 ' Names not found on the feature leave their row untouched.
                 If q <> -1 Then
-                    Dim cellValue As DataGridViewCheckBoxCell = CType(MapSession.MapHandler.dgGetTraverseFields.Rows(i).Cells(1), DataGridViewCheckBoxCell)
+                    Dim cellValue As DataGridViewCheckBoxCell = CType(MapSession.MapHandler.PFlexGridAtt.Rows(i).Cells(1), DataGridViewCheckBoxCell)
                     ' A checkbox cell that was never set converts to False, so it counts as
                     ' unchecked and its value cell is cleared.
                     Dim boolValue As Boolean = CType(cellValue.Value, Boolean)
@@ -378,12 +378,12 @@ FinishUp:
                         ' Null attributes show the resource placeholder text instead of an empty
                         ' cell.
                         If Not IsDBNull(pACADFeature.Value(q)) Then
-                            MapSession.MapHandler.dgGetTraverseFields.Rows(i).Cells(2).Value = Trim(s1)
+                            MapSession.MapHandler.PFlexGridAtt.Rows(i).Cells(2).Value = Trim(s1)
                         Else
-                            MapSession.MapHandler.dgGetTraverseFields.Rows(i).Cells(2).Value = ResourceStrings.GetETString(487)
+                            MapSession.MapHandler.PFlexGridAtt.Rows(i).Cells(2).Value = ResourceStrings.GetETString(487)
                         End If
                     Else
-                        MapSession.MapHandler.dgGetTraverseFields.Rows(i).Cells(2).Value = ""
+                        MapSession.MapHandler.PFlexGridAtt.Rows(i).Cells(2).Value = ""
                     End If
                 End If
             Next i

@@ -240,19 +240,19 @@ Public NotInheritable Class ETCogoSetStart
                 ' Falls back to 2 decimal places when the combo text is not a number. For example,
                 ' 2 places turn 1234.5678 into 1234.57, plus any grouping from the regional
                 ' settings.
-                If IsNumeric(MapSession.MapHandler.cboNumDecPlaces.Text) = True Then
-                    ent = CInt((MapSession.MapHandler.cboNumDecPlaces.Text))
+                If IsNumeric(MapSession.MapHandler.TxtLPrec.Text) = True Then
+                    ent = CInt((MapSession.MapHandler.TxtLPrec.Text))
                 Else
                     ent = 2
                 End If
-                MapSession.MapHandler.txtEsriFeatNew.Text = FormatNumber(pPoint.X, ent)
-                MapSession.MapHandler.txtEsriFeatNewY.Text = FormatNumber(pPoint.Y, ent)
+                MapSession.MapHandler.LabXCur.Text = FormatNumber(pPoint.X, ent)
+                MapSession.MapHandler.LabYCur.Text = FormatNumber(pPoint.Y, ent)
                 ' The start fields get the same values as the new-point fields above.
-                MapSession.MapHandler.txtEsriFeatStartX.Text = FormatNumber(pPoint.X, ent)
-                MapSession.MapHandler.txtEsriFeatStartY.Text = FormatNumber(pPoint.Y, ent)
+                MapSession.MapHandler.LabXStart.Text = FormatNumber(pPoint.X, ent)
+                MapSession.MapHandler.LabYStart.Text = FormatNumber(pPoint.Y, ent)
                 MapSession.MapHandler.chkLockStartSE.Enabled = True
                 ' The traverse is rebuilt only when the grid already has rows.
-                If MapSession.MapHandler.dtGrid.RowCount > 0 Then
+                If MapSession.MapHandler.PFlexGrid.RowCount > 0 Then
                     Dim g As IGeometry = MapSession.MapHandler.createTraverse(True, False)
                 End If
             End If

@@ -666,5 +666,665 @@ Public Function flexiAddCourse(ByVal sCourse As String, ByVal sDU As String) As 
     End With
 End Function
 
+    ' The course kinds, the methods of each kind and, for curves and tangent curves, the names of
+    ' the two values each method takes, in the order the export writes them.
+    Private Shared ReadOnly s_kinds As Integer() = {5673, 21094, 67198}
+    Private Shared ReadOnly s_lineMethods As Integer() = {67068, 67082, 67096, 67107}
+    Private Shared ReadOnly s_curveMethods As Integer() = {67123, 67141, 67155, 67162, 67177, 67184}
+    Private Shared ReadOnly s_tanMethods As Integer() = {67225, 67240, 67251, 67258, 67273, 67280}
+    Private Shared ReadOnly s_curveNames As Integer(,) = {{67120, 67138}, {67120, 67152}, {67120, 67117}, {67152, 67138}, {67152, 67117}, {67117, 67138}}
+    Private Shared ReadOnly s_dirTypes As Integer() = {21208, 21235, 21262, 21273}
+    Private Shared ReadOnly s_dirUnits As Integer() = {21306, 21321, 21352, 21399, 21416}
+    Private m_pAdjusted As IPolyline
+
+    Private Shared Function Sep() As String
+        Return ResourceStrings.GetString(20923)
+    End Function
+
+    ''' <summary>
+    ''' A course is its kind, then the method and first value, an empty field and the second value;
+    ''' a curve adds an empty field, its tangent direction and its side, a tangent curve its side.
+    ''' The method is field 1 when it is one of its kind's methods, otherwise there is none.
+    ''' </summary>
+    Private Function GetCourseMethod(ByVal sDir As String) As String
+        Dim sFields() As String = Split(sDir, Sep())
+        If sFields.Length < 5 Then Return ""
+        Dim methods As Integer() = Nothing
+        If sFields(0) = ResourceStrings.GetString(5673) Then methods = s_lineMethods
+        If sFields(0) = ResourceStrings.GetString(21094) Then methods = s_curveMethods
+        If sFields(0) = ResourceStrings.GetString(67198) Then methods = s_tanMethods
+        If methods Is Nothing Then Return ""
+        For Each id As Integer In methods
+            If sFields(1) = ResourceStrings.GetString(id) Then Return sFields(1)
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The course the visible frame describes, in the form GetCourseMethod reads. A left-hand
+    ''' curve keeps the side that createTraverse reads as resource 21474.
+    ''' </summary>
+    Private Function CourseFromInput() As String
+        Dim s As String = Sep()
+        Select Case CmbMethod.SelectedIndex
+            Case 0
+                Return ResourceStrings.GetString(5673) & s & CmbSMethod.Text & s & TxtS1.Text & s & s & TxtS2.Text
+            Case 1
+                Return ResourceStrings.GetString(21094) & s & CmbCMethod.Text & s & TxtC1.Text & s & s & TxtC2.Text & s & s & TxtC3.Text & s & _
+                    IIf(OpCLeft.Checked, ResourceStrings.GetString(21474), "")
+            Case 2
+                Return ResourceStrings.GetString(67198) & s & CmbTMethod.Text & s & TxtT1.Text & s & s & TxtT2.Text & s & _
+                    IIf(OpTLeft.Checked, ResourceStrings.GetString(21474), "")
+        End Select
+        Return ""
+    End Function
+
+    Private Function DirectionUnits() As String
+        Return CmbDirType.Text & Sep() & CmbAngType.Text
+    End Function
+
+    Private Sub Redraw()
+        If PFlexGrid.RowCount > 0 Then createTraverse(True, m_bIsOpenClosed)
+    End Sub
+
+    ''' <summary>
+    ''' Puts the COGO tool with this command id on the COGO bar and makes it the current tool; the
+    ''' tool takes itself off the bar again after one click.
+    ''' </summary>
+    Private Sub PickMapTool(ByVal iCommand As Integer)
+        Try
+            Dim pApp As ESRI.ArcGIS.Framework.IApplication = CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.IApplication)
+            Dim pBar As ESRI.ArcGIS.Framework.ICommandBar = CType(pApp.Document.CommandBars.Find(ResourceStrings.GetString(4867), False, False), ESRI.ArcGIS.Framework.ICommandBar)
+            If pBar Is Nothing Then Exit Sub
+            Dim pUID As New UID
+            pUID.Value = ResourceStrings.GetString(iCommand)
+            Dim pItem As ESRI.ArcGIS.Framework.ICommandItem = pBar.Find(pUID, False)
+            If pItem Is Nothing Then pItem = pBar.Add(pUID)
+            If Not pItem Is Nothing Then pApp.CurrentTool = pItem
+        Catch ex As Exception
+            MsgBox(Err.Description)
+        End Try
+    End Sub
+
+    Private Sub TraverseForm_Load(ByVal sender As Object, ByVal e As EventArgs)
+        For Each pair As Object() In New Object() {New Object() {CmbMethod, s_kinds}, New Object() {CmbSMethod, s_lineMethods}, _
+                New Object() {CmbCMethod, s_curveMethods}, New Object() {CmbTMethod, s_tanMethods}, _
+                New Object() {CmbDirType, s_dirTypes}, New Object() {CmbAngType, s_dirUnits}}
+            Dim combo As ComboBox = CType(pair(0), ComboBox)
+            combo.Items.Clear()
+            For Each id As Integer In CType(pair(1), Integer())
+                combo.Items.Add(ResourceStrings.GetString(id))
+            Next
+            combo.SelectedIndex = 0
+        Next
+        TxtAPrec.Text = SettingsAccessor.Settings.cogoAngPrec
+        TxtLPrec.Text = SettingsAccessor.Settings.cogoLinPrec
+        If Not m_pStartPnt Is Nothing Then
+            LabXStart.Text = m_pStartPnt.X
+            LabYStart.Text = m_pStartPnt.Y
+        End If
+        OpOpen.Checked = True
+        CmdAdd.Enabled = False
+        CmdFinish.Enabled = False
+    End Sub
+
+    Private Sub TraverseForm_Resize(ByVal sender As Object, ByVal e As EventArgs)
+        TabCogo.Size = Me.ClientSize
+    End Sub
+
+    ''' <summary>
+    ''' A closed window is gone, so MapSession forgets it and the next start opens a new one.
+    ''' </summary>
+    Private Sub TraverseForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+        m_bIsFormOpen = False
+        If MapSession.MapHandler Is Me Then MapSession.MapHandler = Nothing
+    End Sub
+
+    Private Sub CmdDrawStart_Click(ByVal sender As Object, ByVal e As EventArgs)
+        PickMapTool(5859)
+    End Sub
+
+    ''' <summary>
+    ''' The start point typed in: X, then Y. A value that is not a number leaves the start as it is.
+    ''' </summary>
+    Private Sub CmdEditStart_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim sX As String = InputBox(Label1.Text, Me.Text, LabXStart.Text)
+        Dim sY As String = InputBox(Label2.Text, Me.Text, LabYStart.Text)
+        If Not IsNumeric(sX) Or Not IsNumeric(sY) Then Exit Sub
+        LabXStart.Text = sX
+        LabYStart.Text = sY
+        LabXCur.Text = sX
+        LabYCur.Text = sY
+        chkLockStartSE.Enabled = True
+        Redraw()
+    End Sub
+
+    Private Sub CmbMethod_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        FrStraight.Visible = CmbMethod.SelectedIndex = 0
+        FrCurve.Visible = CmbMethod.SelectedIndex = 1
+        FrTanCurve.Visible = CmbMethod.SelectedIndex = 2
+        FrQuickDir.Visible = CmbMethod.SelectedIndex = 0
+        Course_TextChanged(sender, e)
+    End Sub
+
+    Private Sub CmbSMethod_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        CmdGetXy.Enabled = CmbSMethod.Text = ResourceStrings.GetString(67107)
+        FrQuickDir.Enabled = CmbSMethod.Text = ResourceStrings.GetString(67068)
+    End Sub
+
+    ''' <summary>
+    ''' The labels name the two values the chosen curve method takes.
+    ''' </summary>
+    Private Sub CmbCMethod_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If CmbCMethod.SelectedIndex < 0 Then Exit Sub
+        LabC1.Text = ResourceStrings.GetString(s_curveNames(CmbCMethod.SelectedIndex, 0))
+        LabC2.Text = ResourceStrings.GetString(s_curveNames(CmbCMethod.SelectedIndex, 1))
+    End Sub
+
+    Private Sub CmbTMethod_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If CmbTMethod.SelectedIndex < 0 Then Exit Sub
+        LabT1.Text = ResourceStrings.GetString(s_curveNames(CmbTMethod.SelectedIndex, 0))
+        LabT2.Text = ResourceStrings.GetString(s_curveNames(CmbTMethod.SelectedIndex, 1))
+    End Sub
+
+    Private Sub CmbAngType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        m_lDirUnitIdx = CmbAngType.SelectedIndex
+    End Sub
+
+    Private Sub CmbDirType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim pictures As Bitmap() = {ImageResources.ang_polar, ImageResources.ang_NA, ImageResources.ang_SA, ImageResources.ang_QB}
+        If CmbDirType.SelectedIndex >= 0 Then PicDir.Image = pictures(CmbDirType.SelectedIndex)
+    End Sub
+
+    ''' <summary>
+    ''' The lists are chosen from, not typed into.
+    ''' </summary>
+    Private Sub ComboBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Attributes are given for the fields of the current edit layer: a row per field, its name, a
+    ''' box to use it and its value. Rows already there for the same fields stay; without an edit
+    ''' layer the page stays as it is.
+    ''' </summary>
+    Private Sub TabPage4_Enter(ByVal sender As Object, ByVal e As EventArgs)
+        Dim pEditLayers As IEditLayers = EditorAccess.GetEditor()
+        If pEditLayers Is Nothing OrElse pEditLayers.CurrentLayer Is Nothing Then Exit Sub
+        Dim pFields As IFields = pEditLayers.CurrentLayer.FeatureClass.Fields
+        If PFlexGridAtt.RowCount = pFields.FieldCount Then Exit Sub
+        PFlexGridAtt.Rows.Clear()
+        For i As Integer = 0 To pFields.FieldCount - 1
+            PFlexGridAtt.Rows.Add(pFields.Field(i).Name, False, "")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A course can be added once both of its values are given.
+    ''' </summary>
+    Private Sub Course_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Select Case CmbMethod.SelectedIndex
+            Case 0
+                CmdAdd.Enabled = Len(Trim(TxtS1.Text)) > 0 And Len(Trim(TxtS2.Text)) > 0
+            Case 1
+                CmdAdd.Enabled = Len(Trim(TxtC1.Text)) > 0 And Len(Trim(TxtC2.Text)) > 0 And Len(Trim(TxtC3.Text)) > 0
+            Case 2
+                CmdAdd.Enabled = Len(Trim(TxtT1.Text)) > 0 And Len(Trim(TxtT2.Text)) > 0
+        End Select
+    End Sub
+
+    Private Sub TxtC1_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+    Private Sub TxtC2_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+    Private Sub TxtC3_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+    Private Sub TxtS1_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+    Private Sub TxtS2_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+    Private Sub TxtT1_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+    Private Sub TxtT2_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Course_TextChanged(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' Value boxes take digits, one decimal point and a leading minus sign.
+    ''' </summary>
+    Private Sub NumberBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        Dim box As TextBox = CType(sender, TextBox)
+        If Char.IsControl(e.KeyChar) Or Char.IsDigit(e.KeyChar) Then Exit Sub
+        If e.KeyChar = "."c And InStr(box.Text, ".") = 0 Then Exit Sub
+        If e.KeyChar = "-"c And box.SelectionStart = 0 Then Exit Sub
+        e.Handled = True
+    End Sub
+
+    Private Sub TxtC1_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        NumberBox_KeyPress(sender, e)
+    End Sub
+    Private Sub TxtC2_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        NumberBox_KeyPress(sender, e)
+    End Sub
+    Private Sub TxtS2_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        NumberBox_KeyPress(sender, e)
+    End Sub
+    Private Sub TxtT1_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        NumberBox_KeyPress(sender, e)
+    End Sub
+    Private Sub TxtT2_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        NumberBox_KeyPress(sender, e)
+    End Sub
+    Private Sub CoordinateBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        NumberBox_KeyPress(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' A direction is written in letters too (a bearing), kept in capitals.
+    ''' </summary>
+    Private Sub TxtC3_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        e.KeyChar = Char.ToUpper(e.KeyChar)
+    End Sub
+
+    ''' <summary>
+    ''' Enter in a value box adds the course.
+    ''' </summary>
+    Private Sub CourseBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.KeyCode = Keys.Enter And CmdAdd.Enabled Then
+            e.SuppressKeyPress = True
+            CmdAdd.PerformClick()
+        End If
+    End Sub
+
+    Private Sub TxtC1_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+    Private Sub TxtC2_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+    Private Sub TxtC3_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+    Private Sub TxtS1_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+    Private Sub TxtS2_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+    Private Sub TxtT1_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+    Private Sub TxtT2_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        CourseBox_KeyDown(sender, e)
+    End Sub
+
+    Private Sub TxtS1_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        TxtS1.SelectAll()
+    End Sub
+    Private Sub TxtC3_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        TxtC3.SelectAll()
+    End Sub
+
+    ''' <summary>
+    ''' A direction that has been left is rewritten in the standard form of the chosen type and
+    ''' units; one that cannot be read stays as typed.
+    ''' </summary>
+    Private Sub StandardizeBox(ByVal box As TextBox)
+        Dim sStanDir As String = ""
+        If Len(Trim(box.Text)) = 0 Then Exit Sub
+        If standardizeDir(box.Text, CmbDirType.Text, CmbAngType.Text, m_lAngPrec, sStanDir) Then box.Text = sStanDir
+    End Sub
+
+    Private Sub TxtS1_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If CmbSMethod.Text = ResourceStrings.GetString(67068) Then StandardizeBox(TxtS1)
+    End Sub
+    Private Sub TxtC3_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        StandardizeBox(TxtC3)
+    End Sub
+
+    Private Sub TxtAPrec_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If IsNumeric(TxtAPrec.Text) Then m_lAngPrec = CInt(TxtAPrec.Text)
+    End Sub
+    Private Sub TxtLPrec_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If IsNumeric(TxtLPrec.Text) Then m_lLinPrec = CInt(TxtLPrec.Text)
+    End Sub
+
+    ''' <summary>
+    ''' Precisions are whole numbers of decimal places.
+    ''' </summary>
+    Private Sub TxtAPrec_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        If Not Char.IsControl(e.KeyChar) And Not Char.IsDigit(e.KeyChar) Then e.Handled = True
+    End Sub
+    Private Sub TxtLPrec_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        TxtAPrec_KeyPress(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' Turns the direction typed in by a right angle, counter-clockwise or clockwise.
+    ''' </summary>
+    Private Sub TurnDirection(ByVal dDegrees As Double)
+        Dim dAz As Double = GeometryHelper.DirectionToAzimuth(TxtS1.Text, CmbDirType.Text, CmbAngType.Text)
+        If dAz = 99999999.0 Then Exit Sub
+        TxtS1.Text = GeometryHelper.AzimuthToDirection((dAz + dDegrees + 360) Mod 360, CmbDirType.Text, CmbAngType.Text, m_lAngPrec)
+    End Sub
+
+    Private Sub Cmd90Minus_Click(ByVal sender As Object, ByVal e As EventArgs)
+        TurnDirection(-90)
+    End Sub
+    Private Sub Cmd90Plus_Click(ByVal sender As Object, ByVal e As EventArgs)
+        TurnDirection(90)
+    End Sub
+    Private Sub CmdGetDir_Click(ByVal sender As Object, ByVal e As EventArgs)
+        PickMapTool(4894)
+    End Sub
+    Private Sub CmdGetXy_Click(ByVal sender As Object, ByVal e As EventArgs)
+        PickMapTool(5046)
+    End Sub
+    Private Sub CmdSelectInverse_Click(ByVal sender As Object, ByVal e As EventArgs)
+        PickMapTool(5690)
+    End Sub
+
+    Private Sub CmdAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
+        flexiAddCourse(CourseFromInput(), DirectionUnits())
+        createTraverse(True, m_bIsOpenClosed)
+    End Sub
+
+    ''' <summary>
+    ''' The selected course takes the values in the frame.
+    ''' </summary>
+    Private Sub CmdEditCourse_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If PFlexGrid.CurrentRow Is Nothing Then Exit Sub
+        PFlexGrid.CurrentRow.Cells(1).Value = CourseFromInput()
+        PFlexGrid.CurrentRow.Cells(2).Value = DirectionUnits()
+        Redraw()
+    End Sub
+
+    Private Sub CmdDeleteCourse_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If PFlexGrid.CurrentRow Is Nothing Then Exit Sub
+        PFlexGrid.Rows.Remove(PFlexGrid.CurrentRow)
+        For i As Integer = 0 To PFlexGrid.RowCount - 1
+            PFlexGrid.Rows(i).Cells(0).Value = i
+        Next
+        Redraw()
+    End Sub
+
+    Private Sub PFlexGrid_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        CmdEditCourse.Enabled = e.RowIndex >= 0
+        CmdDeleteCourse.Enabled = e.RowIndex >= 0
+    End Sub
+
+    ''' <summary>
+    ''' Starts over: no courses, the current point back at the start, nothing to finish.
+    ''' </summary>
+    Private Sub CmdCogoReset_Click(ByVal sender As Object, ByVal e As EventArgs)
+        clearFlexi()
+        m_pSegment = Nothing
+        m_pAdjusted = Nothing
+        LabXCur.Text = LabXStart.Text
+        LabYCur.Text = LabYStart.Text
+        CmdFinish.Enabled = False
+    End Sub
+
+    Private Sub CmdZoomToTraverse_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If PFlexGrid.RowCount = 0 Then Exit Sub
+        Dim pGeom As IGeometry = createTraverse(False, m_bIsOpenClosed)
+        If pGeom Is Nothing Then Exit Sub
+        Dim pEnv As IEnvelope = pGeom.Envelope
+        pEnv.Expand(1.1, 1.1, True)
+        m_pMxDoc.ActiveView.Extent = pEnv
+        m_pMxDoc.ActiveView.Refresh()
+    End Sub
+
+    ''' <summary>
+    ''' The courses go to the clipboard as text, one per line with their direction type and units.
+    ''' </summary>
+    Private Sub CmdCopyTraverse_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim sb As New System.Text.StringBuilder
+        For i As Integer = 0 To PFlexGrid.RowCount - 1
+            sb.AppendLine(PFlexGrid.Rows(i).Cells(1).Value & vbTab & PFlexGrid.Rows(i).Cells(2).Value)
+        Next
+        If sb.Length > 0 Then Clipboard.SetText(sb.ToString)
+    End Sub
+
+    Private Sub CmdExport_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Using dlg As New SaveFileDialog
+            If dlg.ShowDialog(Me) = DialogResult.OK Then exportTraverse(dlg.FileName)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reads a file written by exportTraverse back into the grid: the two header lines give the
+    ''' direction type and units, the start line the start point, each later line a course.
+    ''' </summary>
+    Private Sub CmdImport_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Using dlg As New OpenFileDialog
+            If dlg.ShowDialog(Me) = DialogResult.OK Then importTraverse(dlg.FileName)
+        End Using
+    End Sub
+
+    Friend Sub importTraverse(ByVal sFileName As String)
+        Dim typeLines As Integer() = {66977, 66988, 66999, 67008}
+        Dim unitLines As Integer() = {67019, 67028, 67039, 67052}
+        Dim s As String = Sep()
+        Dim f As String = ResourceStrings.GetString(10594)
+        Try
+            Dim lines As String() = System.IO.File.ReadAllLines(sFileName)
+            clearFlexi()
+            CmbDirType.SelectedIndex = Array.FindIndex(typeLines, Function(id) ResourceStrings.GetString(id) = lines(0))
+            CmbAngType.SelectedIndex = Array.FindIndex(unitLines, Function(id) ResourceStrings.GetString(id) = lines(1))
+            Dim v As String() = Split(Mid(lines(2), Len(ResourceStrings.GetString(67061)) + 1), f)
+            LabXStart.Text = v(0)
+            LabYStart.Text = v(1)
+            For j As Integer = 3 To lines.Length - 1
+                Dim sLine As String = lines(j)
+                Dim sCourse As String = ""
+                For Each prefix As Integer In New Integer() {67075, 67089, 67191, 67287}
+                    If sLine.StartsWith(ResourceStrings.GetString(prefix)) Then
+                        v = Split(Mid(sLine, Len(ResourceStrings.GetString(prefix)) + 1), f)
+                        Select Case prefix
+                            Case 67075
+                                sCourse = ResourceStrings.GetString(5673) & s & ResourceStrings.GetString(67068) & s & v(0) & s & s & v(1)
+                            Case 67089
+                                sCourse = ResourceStrings.GetString(5673) & s & ResourceStrings.GetString(67082) & s & v(0) & s & s & v(1)
+                            Case 67191
+                                sCourse = ResourceStrings.GetString(21094) & s & CurveMethod(s_curveMethods, v(0), v(2)) & s & v(1) & s & s & v(3) & s & s & v(5) & s & _
+                                    IIf(v(6) = ResourceStrings.GetString(67114), ResourceStrings.GetString(21474), "")
+                            Case 67287
+                                sCourse = ResourceStrings.GetString(67198) & s & CurveMethod(s_tanMethods, v(0), v(2)) & s & v(1) & s & s & v(3) & s & _
+                                    IIf(v(4) = ResourceStrings.GetString(67114), ResourceStrings.GetString(21474), "")
+                        End Select
+                        Exit For
+                    End If
+                Next
+                If Len(sCourse) > 0 Then flexiAddCourse(sCourse, DirectionUnits())
+            Next
+            Redraw()
+        Catch ex As Exception
+            MsgBox(Err.Description)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The curve method whose two value names are these, in this order.
+    ''' </summary>
+    Private Function CurveMethod(ByVal methods As Integer(), ByVal sName1 As String, ByVal sName2 As String) As String
+        For k As Integer = 0 To methods.Length - 1
+            If ResourceStrings.GetString(s_curveNames(k, 0)) = sName1 And ResourceStrings.GetString(s_curveNames(k, 1)) = sName2 Then Return ResourceStrings.GetString(methods(k))
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The traverse becomes a new feature of the current edit layer, with the attribute values
+    ''' ticked on the attributes page, in one edit operation; then the courses are cleared.
+    ''' </summary>
+    Private Sub CmdFinish_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim pGeom As IGeometry = m_pAdjusted
+        If pGeom Is Nothing Then pGeom = createTraverse(True, m_bIsOpenClosed)
+        If pGeom Is Nothing Then Exit Sub
+        Dim pEditor As IEditor = EditorAccess.GetEditor()
+        Dim pLayer As IFeatureLayer = CType(pEditor, IEditLayers).CurrentLayer
+        pEditor.StartOperation()
+        Try
+            Dim pFeature As IFeature = pLayer.FeatureClass.CreateFeature()
+            If m_bIsOpenClosed And pLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon And TypeOf pGeom Is IPolyline Then
+                pGeom = MapHelpers.CreatePolygon(pGeom)
+            End If
+            pFeature.Shape = pGeom
+            For i As Integer = 0 To PFlexGridAtt.RowCount - 1
+                If CBool(PFlexGridAtt.Rows(i).Cells(1).Value) Then
+                    pFeature.Value(pFeature.Fields.FindField(PFlexGridAtt.Rows(i).Cells(0).Value)) = PFlexGridAtt.Rows(i).Cells(2).Value
+                End If
+            Next
+            pFeature.Store()
+            pEditor.StopOperation(Me.Text)
+        Catch ex As Exception
+            pEditor.AbortOperation()
+            MsgBox(Err.Description)
+            Exit Sub
+        End Try
+        CmdCogoReset_Click(sender, e)
+        m_pMxDoc.ActiveView.Refresh()
+    End Sub
+
+    ''' <summary>
+    ''' Ticking a box takes effect at once, not when the cell is left.
+    ''' </summary>
+    Private Sub PFlexGridAtt_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        If e.ColumnIndex = 1 Then PFlexGridAtt.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
+    ''' <summary>
+    ''' A value typed for a field ticks that field.
+    ''' </summary>
+    Private Sub PFlexGridAtt_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs)
+        If PFlexGridAtt.CurrentCell.ColumnIndex = 2 Then PFlexGridAtt.CurrentRow.Cells(1).Value = True
+    End Sub
+
+    Private Sub PFlexGridAtt_CellMouseUp(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs)
+        If e.ColumnIndex = 1 Then PFlexGridAtt.EndEdit()
+    End Sub
+
+    Private Sub PFlexGridAtt_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        If e.RowIndex >= 0 And e.ColumnIndex = 2 Then PFlexGridAtt.BeginEdit(True)
+    End Sub
+
+    ''' <summary>
+    ''' A value picked from a list goes into the value of the current field.
+    ''' </summary>
+    Private Sub ListSubtype_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If Not PFlexGridAtt.CurrentRow Is Nothing And Not ListSubtype.SelectedItem Is Nothing Then
+            PFlexGridAtt.CurrentRow.Cells(2).Value = ListSubtype.SelectedItem.ToString
+            PFlexGridAtt.CurrentRow.Cells(1).Value = True
+        End If
+    End Sub
+    Private Sub ListDomain_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If Not PFlexGridAtt.CurrentRow Is Nothing And Not ListDomain.SelectedItem Is Nothing Then
+            PFlexGridAtt.CurrentRow.Cells(2).Value = ListDomain.SelectedItem.ToString
+            PFlexGridAtt.CurrentRow.Cells(1).Value = True
+        End If
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs)
+        For i As Integer = 0 To PFlexGridAtt.RowCount - 1
+            PFlexGridAtt.Rows(i).Cells(1).Value = True
+        Next
+    End Sub
+    Private Sub Button2_Click(ByVal sender As Object, ByVal e As EventArgs)
+        For i As Integer = 0 To PFlexGridAtt.RowCount - 1
+            PFlexGridAtt.Rows(i).Cells(1).Value = False
+            PFlexGridAtt.Rows(i).Cells(2).Value = ""
+        Next
+    End Sub
+
+    Private Sub OpOpen_Click(ByVal sender As Object, ByVal e As EventArgs)
+        m_bIsOpenClosed = False
+        Redraw()
+    End Sub
+    Private Sub OpClosed_Click(ByVal sender As Object, ByVal e As EventArgs)
+        m_bIsOpenClosed = True
+        Redraw()
+    End Sub
+
+    ''' <summary>
+    ''' The end of the traverse against the closing point (the start when the traverse is closed,
+    ''' else the point typed in): its X and Y offsets, their length, and the traverse length over
+    ''' that length.
+    ''' </summary>
+    Private Function Misclosure(ByRef dDx As Double, ByRef dDy As Double) As IPolyline
+        If PFlexGrid.RowCount = 0 Then Return Nothing
+        Dim pPath As IPolyline = CType(createTraverse(False, False), IPolyline)
+        If pPath Is Nothing Then Return Nothing
+        Dim dX As Double = IIf(m_bIsOpenClosed, CDbl(LabXStart.Text), Val(TxtDx.Text))
+        Dim dY As Double = IIf(m_bIsOpenClosed, CDbl(LabYStart.Text), Val(TxtDy.Text))
+        dDx = pPath.ToPoint.X - dX
+        dDy = pPath.ToPoint.Y - dY
+        Return pPath
+    End Function
+
+    Private Sub CmdCalcMis_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim dDx As Double, dDy As Double
+        Dim pPath As IPolyline = Misclosure(dDx, dDy)
+        If pPath Is Nothing Then Exit Sub
+        Dim dMis As Double = Sqrt(dDx * dDx + dDy * dDy)
+        LabDeltaX.Text = FormatNumber(dDx, m_lLinPrec)
+        LabDeltaY.Text = FormatNumber(dDy, m_lLinPrec)
+        LabDelta.Text = FormatNumber(dMis, m_lLinPrec)
+        LabAcc.Text = IIf(dMis > 0, FormatNumber(pPath.Length / IIf(dMis > 0, dMis, 1), 0), "")
+    End Sub
+
+    ''' <summary>
+    ''' Compass rule: each vertex moves back by the misclosure times its distance along the
+    ''' traverse over the traverse length. The adjusted traverse is drawn and waits for Accept or
+    ''' Reject.
+    ''' </summary>
+    Private Sub CmdAdjust_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim dDx As Double, dDy As Double
+        Dim pPath As IPolyline = Misclosure(dDx, dDy)
+        If pPath Is Nothing OrElse pPath.Length = 0 Then Exit Sub
+        Dim pPoints As IPointCollection = CType(pPath, IPointCollection)
+        Dim pAdjusted As IPointCollection = New Polyline
+        Dim dAlong As Double = 0
+        For i As Integer = 0 To pPoints.PointCount - 1
+            Dim pPt As IPoint = pPoints.Point(i)
+            If i > 0 Then
+                Dim pPrev As IPoint = pPoints.Point(i - 1)
+                dAlong = dAlong + Sqrt((pPt.X - pPrev.X) ^ 2 + (pPt.Y - pPrev.Y) ^ 2)
+            End If
+            Dim pNew As IPoint = New ESRI.ArcGIS.Geometry.Point
+            pNew.PutCoords(pPt.X - dDx * dAlong / pPath.Length, pPt.Y - dDy * dAlong / pPath.Length)
+            pAdjusted.AddPoint(pNew)
+        Next
+        m_pAdjusted = CType(pAdjusted, IPolyline)
+        m_pAdjusted.SpatialReference = pPath.SpatialReference
+        MapGraphics.ETS_DrawPl(m_pAdjusted, ResourceStrings.GetString(66893), True, ResourceStrings.GetString(26067), 1, 0)
+    End Sub
+
+    ''' <summary>
+    ''' The adjusted traverse replaces the courses: one to-point course per adjusted vertex.
+    ''' </summary>
+    Private Sub CmdAccept_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If m_pAdjusted Is Nothing Then Exit Sub
+        Dim pPoints As IPointCollection = CType(m_pAdjusted, IPointCollection)
+        Dim s As String = Sep()
+        clearFlexi()
+        For i As Integer = 1 To pPoints.PointCount - 1
+            flexiAddCourse(ResourceStrings.GetString(5673) & s & ResourceStrings.GetString(67107) & s & pPoints.Point(i).X & s & s & pPoints.Point(i).Y, DirectionUnits())
+        Next
+        m_pAdjusted = Nothing
+        Redraw()
+    End Sub
+
+    Private Sub CmdReject_Click(ByVal sender As Object, ByVal e As EventArgs)
+        m_pAdjusted = Nothing
+        Redraw()
+    End Sub
+
 End Class
 End Namespace
