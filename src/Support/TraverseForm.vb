@@ -1165,17 +1165,13 @@ End Function
     ''' ticked on the attributes page, in one edit operation; then the courses are cleared.
     ''' </summary>
     Private Sub CmdFinish_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim pGeom As IGeometry = m_pAdjusted
-        If pGeom Is Nothing Then pGeom = createTraverse(True, m_bIsOpenClosed)
+        Dim pGeom As IGeometry = createTraverse(True, m_bIsOpenClosed)
         If pGeom Is Nothing Then Exit Sub
         Dim pEditor As IEditor = EditorAccess.GetEditor()
         Dim pLayer As IFeatureLayer = CType(pEditor, IEditLayers).CurrentLayer
         pEditor.StartOperation()
         Try
             Dim pFeature As IFeature = pLayer.FeatureClass.CreateFeature()
-            If m_bIsOpenClosed And pLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon And TypeOf pGeom Is IPolyline Then
-                pGeom = MapHelpers.CreatePolygon(pGeom)
-            End If
             pFeature.Shape = pGeom
             For i As Integer = 0 To PFlexGridAtt.RowCount - 1
                 If CBool(PFlexGridAtt.Rows(i).Cells(1).Value) Then
