@@ -523,8 +523,25 @@ Namespace ESRI.ArcGIS.Display
         Public Overloads Sub AddPoint(ByVal point As IPoint) Implements INewBezierCurveFeedback.AddPoint
             MyBase.AddPoint(point)
         End Sub
+        ''' <summary>The curve through the points: a cubic Bezier span between each two neighbours,
+        ''' its control points set a sixth of the way along the neighbours' chords, held as vertices
+        ''' (eight to a span).</summary>
         Public Function [Stop]() As IPolyline Implements INewBezierCurveFeedback.Stop
-            Return Build(Of Polyline)()
+            Dim pts = Points.ToList(), curve = Build(Of Polyline)()
+            If pts.Count < 3 Then Return curve
+            curve.RemovePoints(0, curve.PointCount)
+            curve.AddPoint(pts(0))
+            For i = 0 To pts.Count - 2
+                Dim p0 = pts(Math.Max(i - 1, 0)), p1 = pts(i), p2 = pts(i + 1), p3 = pts(Math.Min(i + 2, pts.Count - 1))
+                Dim c1x = p1.X + (p2.X - p0.X) / 6, c1y = p1.Y + (p2.Y - p0.Y) / 6, c2x = p2.X - (p3.X - p1.X) / 6, c2y = p2.Y - (p3.Y - p1.Y) / 6
+                For k = 1 To 8
+                    Dim t = k / 8, u = 1 - t
+                    Dim p As New ESRI.ArcGIS.Geometry.Point()
+                    p.PutCoords(u ^ 3 * p1.X + 3 * u * u * t * c1x + 3 * u * t * t * c2x + t ^ 3 * p2.X, u ^ 3 * p1.Y + 3 * u * u * t * c1y + 3 * u * t * t * c2y + t ^ 3 * p2.Y)
+                    curve.AddPoint(p)
+                Next
+            Next
+            Return curve
         End Function
     End Class
 

@@ -889,8 +889,9 @@ Namespace ESRI.ArcGIS.Geometry
 
         ''' <summary>Replaces the stretch of a polyline part between the first and the last place
         ''' the path meets it (taken along the path) by the path between them; the path must meet
-        ''' the part at least twice. Polygons are not reshaped here.</summary>
+        ''' the part at least twice. Polygons: see ReshapeRing.</summary>
         Public Function Reshape(ByVal reshapePath As IPath) As Boolean Implements IPolycurve.Reshape
+            If TypeOf Me Is Polygon AndAlso reshapePath IsNot Nothing AndAlso Not reshapePath.IsEmpty Then Return ReshapeRing(DirectCast(reshapePath, GeometryBase).ToNts())
             If Not TypeOf Me Is Polyline OrElse reshapePath Is Nothing OrElse reshapePath.IsEmpty Then Return False
             Dim sketch = DirectCast(reshapePath, GeometryBase).ToNts()
             Dim along As New NetTopologySuite.LinearReferencing.LengthIndexedLine(sketch)
@@ -913,6 +914,41 @@ Namespace ESRI.ArcGIS.Geometry
                     If Not result(result.Count - 1).Equals2D(c) Then result.Add(c)
                 Next
                 part.Coords = result.Select(Function(c) New NG.Coordinate(c.X, c.Y)).ToList()
+                Return True
+            Next
+            Return False
+        End Function
+
+        ''' <summary>A polygon's reshape: the first ring the path meets twice gets the path between the
+        ''' first and the last meeting (along the path) in place of one of the two stretches of the
+        ''' ring between them; of the two rings this can make, the one of larger area is kept.</summary>
+        Private Function ReshapeRing(ByVal sketch As NG.Geometry) As Boolean
+            Dim along As New NetTopologySuite.LinearReferencing.LengthIndexedLine(sketch)
+            For Each part In Parts.OfType(Of Ring)()
+                Dim closed = part.Closed()
+                If closed.Length < 4 Then Continue For
+                Dim ring = Factory.CreateLineString(closed)
+                Dim hits = ring.Intersection(sketch).Coordinates
+                If hits.Length < 2 Then Continue For
+                Dim s = hits.Select(Function(c) along.Project(c)).ToList()
+                Dim onRing As New NetTopologySuite.LinearReferencing.LengthIndexedLine(ring)
+                Dim ma = onRing.Project(hits(s.IndexOf(s.Min()))), mb = onRing.Project(hits(s.IndexOf(s.Max())))
+                If ma = mb Then Continue For
+                Dim middle = along.ExtractLine(s.Min(), s.Max()).Coordinates
+                Dim around = Function(x As Double, y As Double) If(y >= x, onRing.ExtractLine(x, y).Coordinates, onRing.ExtractLine(x, ring.Length).Coordinates.Concat(onRing.ExtractLine(0, y).Coordinates).ToArray())
+                Dim best As List(Of NG.Coordinate) = Nothing, bestArea = -1.0
+                For Each candidate In {middle.Concat(around(mb, ma)), middle.Reverse().Concat(around(ma, mb))}
+                    Dim coords As New List(Of NG.Coordinate)
+                    For Each c In candidate
+                        If coords.Count = 0 OrElse Not coords(coords.Count - 1).Equals2D(c) Then coords.Add(New NG.Coordinate(c.X, c.Y))
+                    Next
+                    If Not coords(0).Equals2D(coords(coords.Count - 1)) Then coords.Add(coords(0).Copy())
+                    If coords.Count < 4 Then Continue For
+                    Dim area = Factory.CreatePolygon(coords.ToArray()).Area
+                    If area > bestArea Then best = coords : bestArea = area
+                Next
+                If best Is Nothing Then Continue For
+                part.Coords = best
                 Return True
             Next
             Return False
