@@ -177,7 +177,7 @@ Public NotInheritable Class ETDeleteVerices
     ''' 
     ''' <remarks></remarks>
     ''' -------------------------------------------------------------------------
-    Private Sub SetEnableValue()
+    Private Sub SetEnableValue() Handles m_pEditorEvents.OnStartEditing
         Try
 
 
@@ -202,7 +202,7 @@ Public NotInheritable Class ETDeleteVerices
     ''' Same check as SetEnableValue, but on error it leaves m_toolEnabled at its previous value
     ''' instead of forcing False.
     ''' </summary>
-    Private Sub SetEnableValue_Diff()
+    Private Sub SetEnableValue_Diff() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
 
             'Edit
@@ -226,11 +226,11 @@ Public NotInheritable Class ETDeleteVerices
     ''' 
     ''' <remarks></remarks>
     ''' -------------------------------------------------------------------------
-    Private Sub ActiveViewAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_LastOper = "" Then
+                m_LastOper = ResourceStrings.GetString(101)
                 m_pActiveView.Refresh()
-                m_LastOper = ""
             End If
         Catch ex As Exception
             Dim tempBoxResult As MsgBoxResult = MsgBox(RenveTiaLanguage102.GetLanguageInfo("ET_ErrMessage_0001") _

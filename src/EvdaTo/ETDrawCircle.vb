@@ -168,7 +168,7 @@ Public NotInheritable Class ETDrawCircle
         End Get
     End Property
 
-    Private Sub UpdateEnabled()
+    Private Sub UpdateEnabled() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_blnEnabled = GeoHelper.CheckLayerType(ResourceStrings.GetString(3078)) Or GeoHelper.CheckLayerTypeEx(ResourceStrings.GetString(2053), False, False)
@@ -196,7 +196,7 @@ Public NotInheritable Class ETDrawCircle
 
     End Sub
 
-    Private Sub UpdateOnResize()
+    Private Sub UpdateOnResize() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_blnEnabled = GeoHelper.CheckLayerType(ResourceStrings.GetString(3078)) Or GeoHelper.CheckLayerTypeEx(ResourceStrings.GetString(2053), False, False)
             If m_blnEnabled = True Then
@@ -217,7 +217,7 @@ Public NotInheritable Class ETDrawCircle
         End Try
     End Sub
 
-    Private Sub RefreshAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub RefreshAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The state string is reset after one refresh. Refresh causes another draw, so without
             ' the reset each draw would start a new one.

@@ -183,7 +183,7 @@ Public NotInheritable Class ETDrawCircleDonut
         End Get
     End Property
 
-    Private Sub CheckGeom()
+    Private Sub CheckGeom() Handles m_pEditorEvents.OnStartEditing
         Try
             pp_hasAccess = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
 
@@ -204,7 +204,7 @@ Public NotInheritable Class ETDrawCircleDonut
                    " - Error Source: " & Err.Source & ResourceStrings.GetString(4546))
         End Try
     End Sub
-    Private Sub CheckGeomSingle()
+    Private Sub CheckGeomSingle() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             pp_hasAccess = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
             If pp_hasAccess Then

@@ -158,7 +158,7 @@ Public NotInheritable Class ETDrawPieSegment
         End Get
     End Property
 
-    Private Sub EditorStateChanged()
+    Private Sub EditorStateChanged() Handles m_pEditorEvents.OnStartEditing
         Dim pEditLayers As IEditLayers
         Dim pFeatureClass As IFeatureClass
         Try
@@ -182,7 +182,7 @@ Public NotInheritable Class ETDrawPieSegment
         End Try
     End Sub
 
-    Private Sub EditorLayerChanged()
+    Private Sub EditorLayerChanged() Handles m_pEditorEvents.OnCurrentLayerChanged
         Dim pEditLayers As IEditLayers
         Dim pFeatureClass As IFeatureClass
         Try
@@ -202,7 +202,7 @@ Public NotInheritable Class ETDrawPieSegment
         End Try
     End Sub
 
-    Private Sub ActiveViewAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refresh causes another draw, so the state is switched afterwards to stop a refresh
             ' on every AfterDraw.

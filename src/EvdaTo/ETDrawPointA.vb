@@ -328,11 +328,11 @@ Public NotInheritable Class ETDrawPointA
                 editPoint.Project(layerReference)
                 Dim invalidArea As IInvalidArea = New InvalidAreaClass
                 invalidArea.Add(editPoint.Envelope)
+                Dim attributes As Object = SetAttributes()
 
                 ' StartOperation and StopOperation wrap the add in a single editor operation, so
                 ' it undoes as one step. Both also raise the operation events handled above.
                 pEditor.StartOperation()
-                Dim attributes As Object = SetAttributes()
                 Dim added As Boolean = MapSession.GenFunRunner.ET_AddPointA(currentEditLayer, editPoint, invalidArea, attributes, True, CType(MapSession.MxApplication, AppRef))
                 pEditor.StopOperation(ResourceStrings.GetString(1248))
                 TableRefresher.ET_RefreshTable(currentEditLayer)
@@ -510,13 +510,14 @@ Public NotInheritable Class ETDrawPointA
 
 
     Private Function SetAttributes() As Object
-        Dim attributeList As Object = CreateObject(ResourceStrings.GetString(517))
+        Dim attributeList As Object
         Dim checkCell As DataGridViewCheckBoxCell
         Dim flds As Integer
         Dim fieldName As String
         Dim fieldValue As String
 
         Try
+            attributeList = CreateObject(ResourceStrings.GetString(517))
 
             ' RefreshEdit reloads the cell in edit mode from its stored value, so text still being
             ' typed is not what gets read below.

@@ -126,7 +126,7 @@ Namespace EvdaTo
         End Property
 
 #End Region
-        Private Sub UpdateToolState()
+        Private Sub UpdateToolState() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_bEnabled = GeoHelper.CheckExtension(ResourceStrings.GetString(3078)) Or GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
                 If m_bEnabled Then
@@ -147,7 +147,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub UpdateLayerType()
+        Private Sub UpdateLayerType() Handles m_pEditorEvents.OnCurrentLayerChanged
             Try
                 m_bEnabled = GeoHelper.CheckExtension(ResourceStrings.GetString(3078)) Or GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
                 If m_bEnabled Then
@@ -165,7 +165,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub ActiveViewAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+        Private Sub ActiveViewAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Dim msg As MsgBoxResult
 
             Try

@@ -607,7 +607,7 @@ Public NotInheritable Class ETDrawPolygonA
     ''' returned.
     ''' </summary>
     Private Function CreateAndFillArrayFeatureFields() As Object
-        Dim arrInfo As Object = CreateObject(ResourceStrings.GetString(517))
+        Dim arrInfo As Object
         Dim i As Integer
 
         Dim pCheckbox As DataGridViewCheckBoxCell
@@ -621,6 +621,7 @@ Public NotInheritable Class ETDrawPolygonA
         Dim pValue As Object
 
         Try
+            arrInfo = CreateObject(ResourceStrings.GetString(517))
             For i = 0 To MapSession.LayerHandler.PFlexGridAtt.RowCount - 1
                 pCheckbox = MapSession.LayerHandler.PFlexGridAtt.Rows(i).Cells(1)
                 lRetVal = pCheckbox.Value

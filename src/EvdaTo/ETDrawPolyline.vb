@@ -178,7 +178,7 @@ Public NotInheritable Class ETDrawPolyline
         End Get
     End Property
 
-    Private Sub checkEnabled()
+    Private Sub checkEnabled() Handles m_pEditorEvents.OnStartEditing
         Dim pEdLayers As IEditLayers
         Dim pFC As IFeatureClass
         Try
@@ -200,7 +200,7 @@ Public NotInheritable Class ETDrawPolyline
         End Try
     End Sub
 
-    Private Sub checkEnabled2()
+    Private Sub checkEnabled2() Handles m_pEditorEvents.OnCurrentLayerChanged
         Dim pEdLayers As IEditLayers
         Dim pFC As IFeatureClass
         Try

@@ -601,9 +601,9 @@ Public NotInheritable Class ETDrawPolylineA
         Dim pCheckCells As DataGridViewCheckBoxCell
         ' The collection is created late-bound from a resource ProgID and used through ContainsKey
         ' and Add.
-        GetETCreateArcDefaultValues = CreateObject(ResourceStrings.GetString(517), "")
 
         Try
+            GetETCreateArcDefaultValues = CreateObject(ResourceStrings.GetString(517), "")
             MapSession.LayerHandler.PFlexGridAtt.RefreshEdit()
 
             For i As Integer = 0 To MapSession.LayerHandler.PFlexGridAtt.RowCount - 1

@@ -190,7 +190,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub moCommand_EnableButtons()
+        Private Sub moCommand_EnableButtons() Handles m_pEditorEvents.OnStartEditing
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass
 
@@ -223,7 +223,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub moCommand_EnableButtonsPopupComponent()
+        Private Sub moCommand_EnableButtonsPopupComponent() Handles m_pEditorEvents.OnCurrentLayerChanged
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass
 

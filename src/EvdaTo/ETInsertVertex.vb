@@ -124,7 +124,7 @@ Public NotInheritable Class ETInsertVertex
         End Get
     End Property
 
-    Private Sub RefreshEnabled()
+    Private Sub RefreshEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = GeoHelper.CheckIntegrity(ResourceStrings.LoadResString(4537))
         Catch e As Exception
@@ -132,7 +132,7 @@ Public NotInheritable Class ETInsertVertex
             MsgBox((ResourceStrings.LoadResString(339) & Err.Number & ResourceStrings.LoadResString(352) & Err.Description & ResourceStrings.LoadResString(357) & Err.Source & ResourceStrings.LoadResString(4546)), MsgBoxStyle.OkOnly)
         End Try
     End Sub
-    Private Sub CheckEnabled()
+    Private Sub CheckEnabled() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_enabled = GeoHelper.CheckIntegrity(ResourceStrings.LoadResString(4537))
         Catch e As Exception
@@ -140,7 +140,7 @@ Public NotInheritable Class ETInsertVertex
             m = MsgBox((ResourceStrings.LoadResString(339) & Err.Number & ResourceStrings.LoadResString(352) & Err.Description & ResourceStrings.LoadResString(357) & Err.Source & ResourceStrings.LoadResString(4629)), MsgBoxStyle.OkOnly)
         End Try
     End Sub
-    Private Sub ET_OnDrawPhase(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal Phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ET_OnDrawPhase(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal Phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             ' The flag is switched after one refresh, so the redraw that Refresh causes does not

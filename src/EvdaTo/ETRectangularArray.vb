@@ -113,7 +113,7 @@ Public NotInheritable Class ETRectangularArray
         End Get
     End Property
 
-    Private Sub setModuleEnabled()
+    Private Sub setModuleEnabled() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_blEnabled = GeoHelper.FindFieldType(ResourceStrings.GetTransString(64))
 
@@ -232,6 +232,38 @@ Public NotInheritable Class ETRectangularArray
             End If
 
             Dim dResults As System.Windows.Forms.DialogResult = frmOffset.ShowDialog
+
+            ' OK repeats the feature over rows by columns: each column the column offset further
+            ' along x, each row the row offset further along y (negative offsets go the other
+            ' way), the feature itself in the first row and column. The copies keep its attributes.
+            If dResults = System.Windows.Forms.DialogResult.OK Then
+                Dim iRows As Integer = CInt(frmOffset.RowsTextBox.Text)
+                Dim iCols As Integer = CInt(frmOffset.ColsTextBox.Text)
+                Dim dRowOffset As Double = CDbl(frmOffset.RowOffsetTextBox.Text)
+                Dim dColOffset As Double = CDbl(frmOffset.ColOffsetTextBox.Text)
+                pMouseCursor = New MouseCursor
+                pMouseCursor.SetCursor(2)
+                pIArea = New InvalidArea
+                m_pEditor.StartOperation()
+                For iRow As Integer = 0 To iRows - 1
+                    For iCol As Integer = 0 To iCols - 1
+                        If iRow = 0 And iCol = 0 Then Continue For
+                        Dim pCopy As IFeature = pFClass.CreateFeature
+                        Dim pShape As IGeometry = pFeature.ShapeCopy
+                        CType(pShape, ITransform2D).Move(iCol * dColOffset, iRow * dRowOffset)
+                        pCopy.Shape = pShape
+                        For i As Integer = 0 To pFeature.Fields.FieldCount - 1
+                            If pFeature.Fields.Field(i).Type <> esriFieldType.esriFieldTypeOID And pFeature.Fields.Field(i).Type <> esriFieldType.esriFieldTypeGeometry Then pCopy.Value(i) = pFeature.Value(i)
+                        Next
+                        pCopy.Store()
+                        pIArea.Add(pCopy)
+                    Next
+                Next
+                m_pEditor.StopOperation(ResourceStrings.GetTransString(59011))
+                TableRefresher.ET_RefreshTable(pFLayer)
+                pIArea.Display = m_pEditor.Display
+                pIArea.Invalidate(-2)
+            End If
 
         Catch ex As Exception
             Dim bt As MsgBoxResult = MsgBox(ResourceStrings.GetTransString(339) & Err.Number & ResourceStrings.GetTransString(352) & Err.Description & ResourceStrings.GetTransString(357) & Err.Source & ResourceStrings.GetTransString(4329))

@@ -172,7 +172,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
         End Get
     End Property
 
-    Private Sub SaveEnabled()
+    Private Sub SaveEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
 
             m_bEnabled = Support.GeoHelper.ReadEnabledFlag(Support.ResourceStrings.GetString(2053), False, False)
@@ -188,7 +188,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
     End Sub
 
 
-    Private Sub GetEnabled()
+    Private Sub GetEnabled() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
 
             m_bEnabled = Support.GeoHelper.ReadEnabledFlag(Support.ResourceStrings.GetString(2053), False, False)
@@ -203,7 +203,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
 
 #Region "Editing Tools"
 
-    Private Sub RefreshEverything(ByVal o As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub RefreshEverything(ByVal o As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim sError() As String
         Try
             ' Refreshes the view once when m_sName matches resource 94, then sets it to resource

@@ -142,7 +142,7 @@ Public NotInheritable Class ETReshapePolyline
         End Get
     End Property
 
-    Private Sub UpdateEnabledState()
+    Private Sub UpdateEnabledState() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.IsToolEnabled(ResourceStrings.getString(3078))
         Catch ex As Exception
@@ -156,7 +156,7 @@ Public NotInheritable Class ETReshapePolyline
         End Try
     End Sub
 
-    Private Sub RefreshEnabledState()
+    Private Sub RefreshEnabledState() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_bEnabled = GeoHelper.IsToolEnabled(ResourceStrings.getString(3078))
         Catch ex As Exception
@@ -167,7 +167,7 @@ Public NotInheritable Class ETReshapePolyline
         End Try
     End Sub
 
-    Private Sub ActiveViewAfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The refresh runs only once per request; switching the state stops it from triggering
             ' again on the next after-draw event.
