@@ -153,7 +153,7 @@ Public NotInheritable Class ETDrawArrows
     ''' Only the enabled state is refreshed here. The checked state and the map event hook stay as
     ''' they were.
     ''' </summary>
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             'Get the Enabled state
             m_bEnabled = GeoHelper.GetExtCheck(ResourceStrings.GetString(3078))
@@ -199,7 +199,7 @@ Public NotInheritable Class ETDrawArrows
     ''' <summary>
     ''' Called for every draw phase. Arrows are drawn only in the geography phase.
     ''' </summary>
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim lngCount As Long
         Dim pGeoDataset As IGeoDataset
         Dim pPtColl As IPointCollection

@@ -203,7 +203,7 @@ Public NotInheritable Class ETDrawDupPoints : Inherits BaseCommand
 
     End Sub
 
-    Private Sub DrawDupVertices(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub DrawDupVertices(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim pMxDoc As IMxDocument = Nothing
         Dim pActiveView As IActiveView = Nothing
         Dim pMap As ESRI.ArcGIS.Carto.IMap = Nothing

@@ -219,7 +219,7 @@ Public NotInheritable Class ETDrawGaps
             pGeom.Project(pSpatialRef)
 
             'If there is overlaping, then prompt the message.
-            P_V_Return = GeoHelper.CountFeatures(pGeom, pFeatClass, pSpatialRef, ResourceStrings.GetString(266))
+            P_V_Return = GeoHelper.ETBooleanReturn(pGeom, pFeatClass, pSpatialRef, ResourceStrings.GetString(266))
             ' Only a positive result stops here. Zero or less goes on to the gap search.
             If P_V_Return > 0 Then
                 Exit Sub

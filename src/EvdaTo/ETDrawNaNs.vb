@@ -178,7 +178,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub OnAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub OnAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim hr As Long
         Dim mxdoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = Nothing
         Dim mapdoc As IMap = Nothing

@@ -253,7 +253,7 @@ Public NotInheritable Class ETDrawNodes
     ''' esriViewGeography, drawing is switched on and an edit session is active; any other call
     ''' draws nothing.
     ''' </summary>
-    Private Sub DrawNodesOnDisplay(ByVal pDisplay As IDisplay, ByVal ShiftDown As esriViewDrawPhase)
+    Private Sub DrawNodesOnDisplay(ByVal pDisplay As IDisplay, ByVal ShiftDown As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim pErrLine As Long
         Dim pDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing

@@ -164,7 +164,7 @@ Public NotInheritable Class ETDrawOverlaps
 
 #Region "自定义事件"
 
-    Private Sub ActiveViewDrawn(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ActiveViewDrawn(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The marker is switched after one refresh. Refreshing raises another draw event, and
             ' without the switch this would refresh again on every draw.

@@ -223,7 +223,7 @@ Inherits BaseCommand
     ''' draw phase and only while drawing is on. If the layer is not found, is hidden, or no
     ''' vertices come back, it draws nothing.
     ''' </summary>
-    Private Sub ET_DrawVertices(ByVal pDisp As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ET_DrawVertices(ByVal pDisp As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Dim lSubPhase As Long
         Dim pEnvelope As IEnvelope

@@ -171,7 +171,7 @@ Namespace EvdaTo
 
     Private m_DisplayType As String
     ' Called on each paint event 
-    Private Sub pScrnDsp_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub pScrnDsp_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_DisplayType = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()

@@ -194,6 +194,21 @@ Friend Module GeoHelper
     End Function
 
     ''' <summary>
+    ''' The number of the features the geometry meets that overlap another of them (share some area
+    ''' with it); 0 when none do.
+    ''' </summary>
+    Public Function ETBooleanReturn(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, ByVal pSpatialReference As ISpatialReference, ByVal sMode As String) As Integer
+        Dim pShapes As New List(Of IGeometry)
+        Dim pCursor As IFeatureCursor = pFeatureClass.Search(GetSpatialFilter(pGeometry, pFeatureClass, pSpatialReference), False)
+        Dim pFeature As IFeature = pCursor.NextFeature()
+        While pFeature IsNot Nothing
+            pShapes.Add(pFeature.ShapeCopy)
+            pFeature = pCursor.NextFeature()
+        End While
+        Return pShapes.Where(Function(a) pShapes.Any(Function(b) b IsNot a AndAlso Not CType(a, ITopologicalOperator).Intersect(b, esriGeometryDimension.esriGeometry2Dimension).IsEmpty)).Count()
+    End Function
+
+    ''' <summary>
     ''' A cursor over the features CountFeatures counts for the same arguments, in the same order, or
     ''' Nothing when there are none. Its callers call the cursor of tag 474 an update cursor; any other
     ''' tag only names the cursor for its caller.

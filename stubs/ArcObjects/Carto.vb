@@ -136,6 +136,7 @@ Namespace ESRI.ArcGIS.Carto
                 Return m_class
             End Get
             Set(ByVal value As IFeatureClass)
+                If value Is m_class Then Exit Property
                 m_class = value
                 m_selection = If(value Is Nothing, Nothing, New SelectionSet(DirectCast(value, FeatureClass)))
             End Set

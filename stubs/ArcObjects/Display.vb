@@ -71,6 +71,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Interface IArrowMarkerSymbol
+        Property Angle As Double
         Property Color As IRgbColor
         Property Size As Double
         Property Style As esriArrowMarkerStyle
@@ -195,6 +196,8 @@ Namespace ESRI.ArcGIS.Display
 
     Public Class ArrowMarkerSymbol
         Implements IArrowMarkerSymbol, IMarkerSymbol, ISymbol
+        ''' <summary>Degrees counter-clockwise from east, the way the arrow points.</summary>
+        Public Property Angle As Double Implements IArrowMarkerSymbol.Angle
         Public Property Color As IRgbColor Implements IArrowMarkerSymbol.Color
         Public Property Size As Double = 8 Implements IArrowMarkerSymbol.Size
         Public Property Style As esriArrowMarkerStyle Implements IArrowMarkerSymbol.Style
@@ -376,7 +379,13 @@ Namespace ESRI.ArcGIS.Display
                     Dim part = nts.GetGeometryN(i)
                     If TypeOf part Is NetTopologySuite.Geometries.Point Then
                         Dim p = toPixel(part.Coordinate)
-                        gr.FillEllipse(brush, p.X - size / 2, p.Y - size / 2, size, size)
+                        If TypeOf sym Is ArrowMarkerSymbol Then
+                            Dim a = -DirectCast(sym, ArrowMarkerSymbol).Angle * Math.PI / 180
+                            Dim corner = Function(t As Double, r As Double) New PointF(CSng(p.X + r * Math.Cos(a + t)), CSng(p.Y + r * Math.Sin(a + t)))
+                            gr.FillPolygon(brush, {corner(0, size), corner(2.5, size * 0.6), corner(-2.5, size * 0.6)})
+                        Else
+                            gr.FillEllipse(brush, p.X - size / 2, p.Y - size / 2, size, size)
+                        End If
                     ElseIf TypeOf part Is NetTopologySuite.Geometries.Polygon Then
                         Using path As New Drawing2D.GraphicsPath(Drawing2D.FillMode.Alternate)
                             Dim poly = DirectCast(part, NetTopologySuite.Geometries.Polygon)
@@ -388,7 +397,9 @@ Namespace ESRI.ArcGIS.Display
                             gr.DrawPath(pen, path)
                         End Using
                     ElseIf part.NumPoints > 1 Then
-                        gr.DrawLines(pen, part.Coordinates.Select(toPixel).ToArray())
+                        ' Vertices with NaN coordinates have no place on the screen.
+                        Dim pixels = part.Coordinates.Where(Function(c) Not Double.IsNaN(c.X) AndAlso Not Double.IsNaN(c.Y)).Select(toPixel).ToArray()
+                        If pixels.Length > 1 Then gr.DrawLines(pen, pixels)
                     End If
                 Next
             End Using

@@ -119,6 +119,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IRing
         Inherits ICurve
+        ReadOnly Property IsExterior As Boolean
     End Interface
 
     Public Interface IPath
@@ -135,6 +136,10 @@ Namespace ESRI.ArcGIS.Geometry
         Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
         Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint)
         Sub RemovePoints(ByVal index As Integer, ByVal count As Integer)
+    End Interface
+
+    Public Interface IPointIDAware
+        Property PointIDAware As Boolean
     End Interface
 
     Public Interface ISegmentCollection

@@ -498,8 +498,11 @@ Namespace ESRI.ArcGIS.Geometry
     Public Class Multipoint
         Inherits GeometryBase
         Implements IMultipoint, IPointCollection
+        Implements IPointIDAware
 
         Friend ReadOnly Coords As New List(Of NG.Coordinate)
+        ''' <summary>Whether the points keep their IDs (held in the coordinates' M).</summary>
+        Public Property PointIDAware As Boolean Implements IPointIDAware.PointIDAware
 
         Public Overrides ReadOnly Property GeometryType As esriGeometryType
             Get
@@ -521,12 +524,14 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public ReadOnly Property Point(ByVal i As Integer) As IPoint Implements IPointCollection.Point
             Get
-                Return ESRI.ArcGIS.Geometry.Point.At(Coords(i), SpatialReference)
+                Dim p = ESRI.ArcGIS.Geometry.Point.At(Coords(i), SpatialReference)
+                If PointIDAware AndAlso Not Double.IsNaN(Coords(i).M) Then p.ID = CInt(Coords(i).M)
+                Return p
             End Get
         End Property
 
         Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
-            Coords.Insert(InsertIndex(Coords.Count, before, after), New NG.Coordinate(inPoint.X, inPoint.Y))
+            Coords.Insert(InsertIndex(Coords.Count, before, after), If(PointIDAware, New NG.CoordinateM(inPoint.X, inPoint.Y, inPoint.ID), New NG.Coordinate(inPoint.X, inPoint.Y)))
         End Sub
 
         Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint) Implements IPointCollection.UpdatePoint
@@ -548,7 +553,7 @@ Namespace ESRI.ArcGIS.Geometry
         End Sub
 
         Public Overrides Function Copy() As GeometryBase
-            Dim m As New Multipoint()
+            Dim m As New Multipoint() With {.PointIDAware = PointIDAware}
             For Each c In Coords
                 m.Coords.Add(c.Copy())
             Next
@@ -820,6 +825,13 @@ Namespace ESRI.ArcGIS.Geometry
         Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
             Get
                 Return DirectCast(FromNts(ToNts().Centroid, esriGeometryType.esriGeometryPoint, SpatialReference), IPoint)
+            End Get
+        End Property
+
+        ''' <summary>Exterior rings run clockwise, holes counter-clockwise.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(Closed())
             End Get
         End Property
 
@@ -1328,6 +1340,32 @@ Namespace ESRI.ArcGIS.Geometry
             a.SpatialReference = SpatialReference
             Return a
         End Function
+    End Class
+
+    ''' <summary>A bag of geometries of any kind, held as they are added.</summary>
+    Public Class GeometryBag
+        Implements IGeometryCollection
+        Private ReadOnly m_items As New List(Of IGeometry)
+
+        Public ReadOnly Property GeometryCount As Integer Implements IGeometryCollection.GeometryCount
+            Get
+                Return m_items.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Geometry(ByVal index As Integer) As IGeometry Implements IGeometryCollection.Geometry
+            Get
+                Return m_items(index)
+            End Get
+        End Property
+
+        Public Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IGeometryCollection.AddGeometry
+            m_items.Insert(Multipoint.InsertIndex(m_items.Count, before, after), inGeometry)
+        End Sub
+
+        Public Sub RemoveGeometries(ByVal index As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
+            m_items.RemoveRange(index, count)
+        End Sub
     End Class
 
 End Namespace
