@@ -60,7 +60,7 @@ Public Class MainForm
         selection.DropDownItems.Add(m_selectTool)
         selection.DropDownItems.Add("Clear Selected Features", Nothing, Sub() Guarded(Sub()
                                                                                           Session.Map.ClearSelection()
-                                                                                          Session.Map.Refresh()
+                                                                                          Session.Map.SelectionChanged()
                                                                                       End Sub))
         menu.Items.Add(selection)
         Dim view As New ToolStripMenuItem("View")

@@ -61,6 +61,7 @@ Namespace ESRI.ArcGIS.Editor
         Public Event OnCurrentLayerChanged()
         Public Event OnCurrentTaskChanged()
         Public Event OnSetSnapping()
+        Public Event OnSelectionChanged()
 
         Private Enum Happening
             StartEditing
@@ -68,6 +69,7 @@ Namespace ESRI.ArcGIS.Editor
             StartOperation
             StopOperation
             CurrentLayerChanged
+            SelectionChanged
         End Enum
 
         Public Sub New()
@@ -102,6 +104,7 @@ Namespace ESRI.ArcGIS.Editor
                 Case Happening.StartOperation : RaiseEvent OnStartOperation()
                 Case Happening.StopOperation : RaiseEvent OnStopOperation()
                 Case Happening.CurrentLayerChanged : RaiseEvent OnCurrentLayerChanged()
+                Case Happening.SelectionChanged : RaiseEvent OnSelectionChanged()
             End Select
         End Sub
 
@@ -145,6 +148,12 @@ Namespace ESRI.ArcGIS.Editor
             s_state.CurrentLayer = EditableLayers().FirstOrDefault()
             Fire(Happening.StartEditing)
             Fire(Happening.CurrentLayerChanged)
+        End Sub
+
+        ''' <summary>The map's selection changed (ISelectionEvents.SelectionChanged): while editing,
+        ''' that is the edit selection.</summary>
+        Friend Shared Sub NotifySelectionChanged()
+            If s_state.Editing Then Fire(Happening.SelectionChanged)
         End Sub
 
         Public Sub StopEditing(ByVal saveChanges As Boolean) Implements IEditor.StopEditing

@@ -109,6 +109,19 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits IPolycurve
     End Interface
 
+    Public Enum esriConstructOffsetEnum
+        esriConstructOffsetSimple = 1
+        esriConstructOffsetMitered = 2
+        esriConstructOffsetBevelled = 4
+        esriConstructOffsetRounded = 8
+    End Enum
+
+    Public Interface IConstructCurve
+        ''' <summary>The curve offset by a distance: positive to the right of inCurve, negative to
+        ''' its left; outer corners joined as offsetHow (esriConstructOffsetEnum) says.</summary>
+        Sub ConstructOffset(ByVal inCurve As IPolycurve, ByVal Offset As Double, Optional ByRef offsetHow As Object = Nothing, Optional ByRef bevelRatio As Object = Nothing)
+    End Interface
+
     Public Interface IPolyline
         Inherits IPolycurve
     End Interface

@@ -1038,6 +1038,19 @@ Namespace ESRI.ArcGIS.Geometry
     Public Class Polyline
         Inherits Polycurve
         Implements IPolyline
+        Implements IConstructCurve
+
+        Public Sub ConstructOffset(ByVal inCurve As IPolycurve, ByVal Offset As Double, Optional ByRef offsetHow As Object = Nothing, Optional ByRef bevelRatio As Object = Nothing) Implements IConstructCurve.ConstructOffset
+            Dim how = If(offsetHow Is Nothing OrElse TypeOf offsetHow Is Reflection.Missing, 0, CInt(offsetHow))
+            Dim join = If((how And esriConstructOffsetEnum.esriConstructOffsetRounded) <> 0, NetTopologySuite.Operation.Buffer.JoinStyle.Round,
+                          If((how And esriConstructOffsetEnum.esriConstructOffsetBevelled) <> 0, NetTopologySuite.Operation.Buffer.JoinStyle.Bevel, NetTopologySuite.Operation.Buffer.JoinStyle.Mitre))
+            Dim limit = If(bevelRatio Is Nothing OrElse TypeOf bevelRatio Is Reflection.Missing, NetTopologySuite.Operation.Buffer.BufferParameters.DefaultMitreLimit, CDbl(bevelRatio))
+            ' NetTopologySuite offsets to the left for a positive distance.
+            Dim g = NetTopologySuite.Operation.Buffer.OffsetCurve.GetCurve(NtsOf(inCurve), -Offset, NetTopologySuite.Operation.Buffer.BufferParameters.DefaultQuadrantSegments, join, limit)
+            Parts.Clear()
+            Parts.AddRange(DirectCast(FromNts(g, esriGeometryType.esriGeometryPolyline, inCurve.SpatialReference), Polyline).Parts)
+            SpatialReference = inCurve.SpatialReference
+        End Sub
 
         Public Overrides ReadOnly Property GeometryType As esriGeometryType
             Get

@@ -138,6 +138,7 @@ Namespace ArcMapHost
             layer.ClearSelection()
             Dim sel = DirectCast(layer.SelectionSet, SelectionSet)
             sel.Ids.UnionWith(oids)
+            Map.SelectionChanged()
         End Sub
 
         ''' <summary>Selects the features the envelope meets, as the host's select tool does.</summary>
@@ -149,7 +150,7 @@ Namespace ArcMapHost
                     l.SelectFeatures(New SpatialFilter() With {.Geometry = env}, esriSelectionResultEnum.esriSelectionResultNew, False)
                 End If
             Next
-            Map.Refresh()
+            Map.SelectionChanged()
         End Sub
 
         ''' <summary>Makes a command or tool as the host does: created, then hooked to the application.</summary>
