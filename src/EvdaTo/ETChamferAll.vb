@@ -120,7 +120,7 @@ Public NotInheritable Class ETChamferAll
     End Property
 
 #Region "DrawReferenceBox"
-    Private Sub DrawReferenceBox()
+    Private Sub DrawReferenceBox() Handles m_pEditorEvents.OnStartEditing
         Try
             bMatched = GeoHelper.da(ResourceStrings.atr(4537))
         Catch ex As Exception
@@ -131,7 +131,7 @@ Public NotInheritable Class ETChamferAll
     End Sub
 #End Region
 #Region "ClearReferenceBox"
-    Private Sub ClearReferenceBox()
+    Private Sub ClearReferenceBox() Handles m_pEditorEvents.OnStopEditing
         Try
             bMatched = GeoHelper.da(ResourceStrings.atr(4537))
         Catch ex As Exception
@@ -141,7 +141,7 @@ Public NotInheritable Class ETChamferAll
     End Sub
 #End Region
 #Region "DrawTheBox"
-    Private Sub DrawTheBox(ByVal theDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase)
+    Private Sub DrawTheBox(ByVal theDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If drawType = ResourceStrings.atr(94) Then
                 pActiveView.Refresh()

@@ -148,7 +148,7 @@ Public NotInheritable Class ETChamferSingle
         End Get
     End Property
 
-    Private Sub OnPropertyChange()
+    Private Sub OnPropertyChange() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.IsAuthorized(ResourceStrings.GetString(4537))
 
@@ -164,7 +164,7 @@ Public NotInheritable Class ETChamferSingle
     End Sub
 
 
-    Private Sub ETRefresh()
+    Private Sub ETRefresh() Handles m_pEditorEvents.OnStopEditing
 #Region "ETRefresh"
         Try
             m_bEnabled = GeoHelper.IsAuthorized(ResourceStrings.GetString(4537))

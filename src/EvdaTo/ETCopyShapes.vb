@@ -157,7 +157,7 @@ Namespace EvdaTo
     ''' Enables the tool only when the editor has a current layer with a feature class and at least
     ''' one selected feature.
     ''' </summary>
-    Private Sub ETSetBoolValueEdit_Copy()
+    Private Sub ETSetBoolValueEdit_Copy() Handles m_pEditorEvents.OnStartEditing
         Dim ETTmpEditLayer As ESRI.ArcGIS.Editor.IEditLayers
         Dim ETTmpFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim ETTmpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -194,7 +194,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub ETSetBoolValueEdit_Point()
+    Private Sub ETSetBoolValueEdit_Point() Handles m_pEditorEvents.OnStopEditing
         Dim ETTmpEditLayer As ESRI.ArcGIS.Editor.IEditLayers
         Dim ETTmpFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim ETTmpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -228,7 +228,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub ETSetBoolValueEdit_Line()
+    Private Sub ETSetBoolValueEdit_Line() Handles m_pEditorEvents.OnSelectionChanged
         Dim ETTmpEditLayer As ESRI.ArcGIS.Editor.IEditLayers
         Dim ETTmpFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim ETTmpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -262,7 +262,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub ETAddTempGraphic(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal pPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ETAddTempGraphic(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal pPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             ' A one-time refresh: after it runs, the command changes to another value, so later

@@ -131,7 +131,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
             Return m_EnableTool
         End Get
     End Property
-    Private Sub sets()
+    Private Sub sets() Handles m_pEditorEvents.OnStartEditing
         Try
             m_EnableTool = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 
@@ -141,7 +141,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
         End Try
     End Sub
 
-    Private Sub sethighlight()
+    Private Sub sethighlight() Handles m_pEditorEvents.OnStopEditing
         Try
             m_EnableTool = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 

@@ -135,7 +135,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
 
 #Region "Document Events"
 
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_Enabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch
@@ -144,7 +144,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
         End Try
     End Sub
 
-    Private Sub m_pEditorEvents_OnStopEditing()
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_Enabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch
@@ -154,7 +154,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
 
 #End Region
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hdc As ESRI.ArcGIS.Display.IDisplay, ByVal ViewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hdc As ESRI.ArcGIS.Display.IDisplay, ByVal ViewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_Event = ResourceStrings.GetString(94) Then 'localize text
                 m_pActiveView.Refresh()

@@ -106,7 +106,7 @@ Namespace EvdaTo
         End Get
     End Property
 
-    Private Sub UpdateEditableState()
+    Private Sub UpdateEditableState() Handles m_pEditorEvents.OnStartEditing
         Try
             m_isEditable = GeoHelper.IsEditableVersion(ResourceStrings.GetString(4537))
         Catch ex As Exception
@@ -115,7 +115,7 @@ Namespace EvdaTo
             emt = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546), , Nothing)
         End Try
     End Sub
-    Private Sub CheckEditableVersion()
+    Private Sub CheckEditableVersion() Handles m_pEditorEvents.OnStopEditing
         Try
             m_isEditable = GeoHelper.IsEditableVersion(ResourceStrings.GetString(4537))
         Catch ex As Exception

@@ -89,7 +89,7 @@ Public NotInheritable Class ETFlip
     ''' Sets availability from whether the command named by resource string 3078 is registered. If
     ''' the query throws, the tool is disabled and the error is shown.
     ''' </summary>
-    Private Sub Interroga_Def_Flip()
+    Private Sub Interroga_Def_Flip() Handles m_pEditorEvents.OnStartEditing
         Try
             m_Enabla_Flio = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
         Catch
@@ -105,7 +105,7 @@ Public NotInheritable Class ETFlip
     ''' This runs the same query as Interroga_Def_Flip, but on failure the flag keeps its previous
     ''' value instead of being cleared.
     ''' </summary>
-    Private Sub Disabilita_Def_Flip()
+    Private Sub Disabilita_Def_Flip() Handles m_pEditorEvents.OnStopEditing
         Try
             m_Enabla_Flio = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
         Catch
@@ -133,7 +133,7 @@ Public NotInheritable Class ETFlip
     ''' The view is refreshed only while StopPaint holds resource string 94. Resetting it to string
     ''' 101 afterwards means one request gives one refresh rather than one per draw.
     ''' </summary>
-    Private Sub my_refresh(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub my_refresh(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             If StopPaint = Support.ResourceStrings.GetString(94) Then

@@ -80,7 +80,7 @@ Public NotInheritable Class ETFlipCommand
     ''' <summary>
     ''' If the registration query throws, the command is disabled and the error is shown.
     ''' </summary>
-    Private Sub Interroga_Def_Flip()
+    Private Sub Interroga_Def_Flip() Handles m_pEditorEvents.OnStartEditing
         Try
             m_flipEnabled = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
         Catch
@@ -94,7 +94,7 @@ Public NotInheritable Class ETFlipCommand
     ''' <summary>
     ''' On failure m_flipEnabled keeps its previous value.
     ''' </summary>
-    Private Sub Disabilita_Def_Flip()
+    Private Sub Disabilita_Def_Flip() Handles m_pEditorEvents.OnStopEditing
         Try
             m_flipEnabled = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
         Catch

@@ -139,7 +139,7 @@ Public NotInheritable Class ETMergePolygons
             Return m_paused
         End Get
     End Property
-    Private Sub m_pause_state()
+    Private Sub m_pause_state() Handles m_pEditorEvents.OnStartEditing
         Try
             'paused
             m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
@@ -151,7 +151,7 @@ Public NotInheritable Class ETMergePolygons
                    Err.Source & ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly)
         End Try
     End Sub
-    Private Sub m_resume_state()
+    Private Sub m_resume_state() Handles m_pEditorEvents.OnStopEditing
         Try
             'paused
             m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)

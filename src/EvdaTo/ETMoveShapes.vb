@@ -148,7 +148,7 @@ Public NotInheritable Class ETMoveShapes
     ''' The tool may be used only while the edit layer has a feature class and at least one selected
     ''' feature. Any error leaves it disabled.
     ''' </summary>
-    Private Sub F_Enable_Disable()
+    Private Sub F_Enable_Disable() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = False
 
@@ -176,7 +176,7 @@ Public NotInheritable Class ETMoveShapes
         End Try
     End Sub
 
-    Private Sub F_Enable_Disable_Point()
+    Private Sub F_Enable_Disable_Point() Handles m_pEditorEvents.OnStopEditing
         Try
 
             m_enabled = False
@@ -207,7 +207,7 @@ Public NotInheritable Class ETMoveShapes
     End Sub
 
 
-    Private Sub F_Enable_Disable_Node()
+    Private Sub F_Enable_Disable_Node() Handles m_pEditorEvents.OnSelectionChanged
         Try
 
             m_enabled = False
@@ -238,7 +238,7 @@ Public NotInheritable Class ETMoveShapes
     End Sub
 
 
-	Private Sub F_Draw_Feedback(ByVal hookDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal PLD As esriViewDrawPhase)
+	Private Sub F_Draw_Feedback(ByVal hookDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal PLD As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 		Try
 			' Refreshes the view once. Switching the marker value stops repeated refreshes on
 			' later draw phases.

@@ -164,7 +164,7 @@ Public NotInheritable Class ETMoveSharedNode
     ''' Re-checks the edit session and the current layer's shape type. success enables the tool and
     ''' PolygonNode selects the polygon or polyline path. Any error disables the tool.
     ''' </summary>
-    Private Sub WhenEditOpLowered()
+    Private Sub WhenEditOpLowered() Handles m_pEditorEvents.OnStartEditing
         Dim edit As IEditLayers
         Dim fc As IFeatureClass
 
@@ -191,7 +191,7 @@ Public NotInheritable Class ETMoveSharedNode
     ''' Performs the same check as WhenEditOpLowered. On an error it reports the problem but leaves
     ''' success unchanged.
     ''' </summary>
-    Private Sub WhenEditOpRaised()
+    Private Sub WhenEditOpRaised() Handles m_pEditorEvents.OnStopEditing
         Dim edit As IEditLayers
         Dim fc As IFeatureClass
 
@@ -213,7 +213,7 @@ Public NotInheritable Class ETMoveSharedNode
             i = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629))
         End Try
     End Sub
-    Private Sub Class1_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub Class1_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If edittool = ResourceStrings.GetString(94) Then
                 m_activeview.Refresh()

@@ -107,7 +107,7 @@ Public NotInheritable Class ETOffsetDouble
                     ' events.
                     m_pEditorEvents = m_pEditor
 
-                    ' Enabled is decided once, at creation. It is True only if an edit session is
+                    ' At creation Enabled is True only if an edit session is
                     ' already running and the license check passes.
                     If m_pEditor.EditState = esriEditState.esriStateEditing Then
                         m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
@@ -130,7 +130,7 @@ Public NotInheritable Class ETOffsetDouble
             Return m_bEnabled
         End Get
     End Property
-    Private Sub ETRefreshLicenseStatus()
+    Private Sub ETRefreshLicenseStatus() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
         Catch
@@ -141,7 +141,7 @@ Public NotInheritable Class ETOffsetDouble
     ''' <summary>
     ''' Unlike ETRefreshLicenseStatus, a failed check here leaves m_bEnabled unchanged.
     ''' </summary>
-    Private Sub ETRefreshLicenseStatus1()
+    Private Sub ETRefreshLicenseStatus1() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
@@ -152,7 +152,7 @@ Public NotInheritable Class ETOffsetDouble
     End Sub
 
     Private Sub UpdateSketchCollection(ByVal display As IDisplay, _
-                                       ByVal phase As esriViewDrawPhase)
+                                       ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             ' Refreshes only once per message 94, then switches to message 101 so the refresh does

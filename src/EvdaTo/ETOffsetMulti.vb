@@ -130,7 +130,7 @@ Namespace EvdaTo
         End Get
     End Property
 
-    Private Sub RefreshLayer()
+    Private Sub RefreshLayer() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_LayerEnabled = GeoHelper.ET_LayerCheck(ResourceStrings.GetString(3078))
@@ -141,7 +141,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub RefreshLayer2()
+    Private Sub RefreshLayer2() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_LayerEnabled = GeoHelper.ET_LayerCheck(ResourceStrings.GetString(3078))

@@ -103,7 +103,7 @@ Public NotInheritable Class ETOffsetSingle
 
                     ' The tool is enabled only if an edit session is already running when the tool
                     ' is created, and the GeoHelper check passes. Enabled returns this cached flag
-                    ' and does not recheck later.
+                    ' until the editor's start and stop events recheck it.
                     m_Editor = EditorAccess.getEditor()
                     m_pEditorEvents = m_Editor
                     If m_Editor.EditState = esriEditState.esriStateEditing Then
@@ -125,7 +125,7 @@ Public NotInheritable Class ETOffsetSingle
         End Get
     End Property
 
-    Private Sub get_ExtDistUnit()
+    Private Sub get_ExtDistUnit() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.get_EtGeoTool(ResourceStrings.GetString(3078))
         Catch
@@ -134,7 +134,7 @@ Public NotInheritable Class ETOffsetSingle
         End Try
     End Sub
 
-    Private Sub get_ActivViewContent()
+    Private Sub get_ActivViewContent() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.get_EtGeoTool(ResourceStrings.GetString(3078))
         Catch

@@ -144,7 +144,7 @@ Public NotInheritable Class ETQuickDelete
     ''' <summary>
     ''' On failure this forces the tool off, which differs from RefreshEnabledState.
     ''' </summary>
-    Private Sub UpdateEnabledState()
+    Private Sub UpdateEnabledState() Handles m_pEditorEvents.OnStartEditing
         Try
             Me.m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(64))
         Catch
@@ -157,7 +157,7 @@ Public NotInheritable Class ETQuickDelete
     ''' <summary>
     ''' On failure this keeps the previous m_bEnabled value and only reports the error.
     ''' </summary>
-    Private Sub RefreshEnabledState()
+    Private Sub RefreshEnabledState() Handles m_pEditorEvents.OnStopEditing
         Try
             Me.m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(64))
         Catch
@@ -170,7 +170,7 @@ Public NotInheritable Class ETQuickDelete
     ''' Refresh causes another draw. Switching m_drawStatus away from the trigger value before the
     ''' next draw limits this to one refresh per request, so it cannot loop.
     ''' </summary>
-    Private Sub ActiveViewAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_drawStatus = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
