@@ -137,9 +137,9 @@ Namespace GenFunRuntime
                 Dim pc As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
                 Dim l As New List(Of IPoint)
                 For k As Integer = 0 To pc.PointCount - 1
-                    If l.Count = 0 OrElse Not SamePoint(l(l.Count - 1), pc.Point(k)) Then l.Add(pc.Point(k))
+                    If l.Count = 0 OrElse Not SameXY(l(l.Count - 1), pc.Point(k)) Then l.Add(pc.Point(k))
                 Next
-                If bRing AndAlso l.Count > 1 AndAlso SamePoint(l(0), l(l.Count - 1)) Then l.RemoveAt(l.Count - 1)
+                If bRing AndAlso l.Count > 1 AndAlso SameXY(l(0), l(l.Count - 1)) Then l.RemoveAt(l.Count - 1)
                 Dim t(l.Count - 1) As Double
                 For k As Integer = 0 To l.Count - 1
                     If bRing OrElse (k > 0 And k < l.Count - 1) Then t(k) = TurnAngle(l((k - 1 + l.Count) Mod l.Count), l(k), l((k + 1) Mod l.Count))
@@ -157,13 +157,13 @@ Namespace GenFunRuntime
                     If Math.Abs(turn(i)(k)) < 0.000000001 Then Continue For
                     Dim dCut As Double = If(bFillet, dDistance * Math.Tan(Math.Abs(turn(i)(k)) / 2), dDistance)
                     Dim kPrev = (k - 1 + n) Mod n, kNext = (k + 1) Mod n
-                    Dim dPrev = Dist(l(kPrev), l(k)) / If(pPick Is Nothing AndAlso turn(i)(kPrev) <> 0, 2, 1)
-                    Dim dNext = Dist(l(k), l(kNext)) / If(pPick Is Nothing AndAlso turn(i)(kNext) <> 0, 2, 1)
+                    Dim dPrev = DistanceXY(l(kPrev), l(k)) / If(pPick Is Nothing AndAlso turn(i)(kPrev) <> 0, 2, 1)
+                    Dim dNext = DistanceXY(l(k), l(kNext)) / If(pPick Is Nothing AndAlso turn(i)(kNext) <> 0, 2, 1)
                     If dCut > dPrev OrElse dCut > dNext Then Continue For
                     If pPick Is Nothing Then
                         c(k) = dCut
-                    ElseIf Dist(l(k), pPick) < dBest Then
-                        dBest = Dist(l(k), pPick) : iPick = i : kPick = k
+                    ElseIf DistanceXY(l(k), pPick) < dBest Then
+                        dBest = DistanceXY(l(k), pPick) : iPick = i : kPick = k
                         c(k) = dCut
                     End If
                 Next
@@ -194,10 +194,10 @@ Namespace GenFunRuntime
                 For k As Integer = 1 To kEnd
                     Dim pCorner As ISegment = corners(k Mod n)
                     If pCorner Is Nothing Then
-                        AddLine(pPart, pLast, l(k Mod n))
+                        AddLineSegment(pPart, pLast, l(k Mod n))
                         pLast = l(k Mod n)
                     Else
-                        AddLine(pPart, pLast, pCorner.FromPoint)
+                        AddLineSegment(pPart, pLast, pCorner.FromPoint)
                         pPart.AddSegment(pCorner)
                         pLast = pCorner.ToPoint
                     End If
@@ -215,7 +215,7 @@ Namespace GenFunRuntime
         ''' <summary>What replaces the corner at pAt between pPrev and pNext: a line between the points
         ''' dCut back along both sides, or the arc of radius dRadius that touches both sides there.</summary>
         Private Shared Function CornerSegment(ByVal pPrev As IPoint, ByVal pAt As IPoint, ByVal pNext As IPoint, ByVal dCut As Double, ByVal dRadius As Double, ByVal bFillet As Boolean) As ISegment
-            Dim dIn = Dist(pPrev, pAt), dOut = Dist(pAt, pNext)
+            Dim dIn = DistanceXY(pPrev, pAt), dOut = DistanceXY(pAt, pNext)
             Dim p1 As IPoint = New Point, p2 As IPoint = New Point
             p1.PutCoords(pAt.X - (pAt.X - pPrev.X) / dIn * dCut, pAt.Y - (pAt.Y - pPrev.Y) / dIn * dCut)
             p2.PutCoords(pAt.X + (pNext.X - pAt.X) / dOut * dCut, pAt.Y + (pNext.Y - pAt.Y) / dOut * dCut)
@@ -230,8 +230,8 @@ Namespace GenFunRuntime
             Return CType(pArc, ISegment)
         End Function
 
-        Private Shared Sub AddLine(ByVal pPart As ISegmentCollection, ByVal pFrom As IPoint, ByVal pTo As IPoint)
-            If SamePoint(pFrom, pTo) Then Exit Sub
+        Private Shared Sub AddLineSegment(ByVal pPart As ISegmentCollection, ByVal pFrom As IPoint, ByVal pTo As IPoint)
+            If SameXY(pFrom, pTo) Then Exit Sub
             Dim pLine As ILine = New Line
             pLine.PutCoords(pFrom, pTo)
             pPart.AddSegment(pLine)
@@ -244,11 +244,11 @@ Namespace GenFunRuntime
             Return Math.Atan2(ax * by - ay * bx, ax * bx + ay * by)
         End Function
 
-        Private Shared Function Dist(ByVal a As IPoint, ByVal b As IPoint) As Double
+        Private Shared Function DistanceXY(ByVal a As IPoint, ByVal b As IPoint) As Double
             Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2)
         End Function
 
-        Private Shared Function SamePoint(ByVal a As IPoint, ByVal b As IPoint) As Boolean
+        Private Shared Function SameXY(ByVal a As IPoint, ByVal b As IPoint) As Boolean
             Return a.X = b.X AndAlso a.Y = b.Y
         End Function
 
@@ -263,10 +263,10 @@ Namespace GenFunRuntime
                 Dim pFeature As IFeature = pCursor.NextFeature()
                 Dim pLine As IPolyline = TryCast(pFeature.ShapeCopy, IPolyline)
                 If pLine Is Nothing OrElse pLine.IsEmpty Then Return False
-                Dim bAtFrom As Boolean = Dist(pLine.FromPoint, pEnd) < Dist(pLine.ToPoint, pEnd)
+                Dim bAtFrom As Boolean = DistanceXY(pLine.FromPoint, pEnd) < DistanceXY(pLine.ToPoint, pEnd)
                 Dim pEndPoint As IPoint = If(bAtFrom, pLine.FromPoint, pLine.ToPoint)
                 Dim pExtent As IEnvelope = CType(pLayer.FeatureClass, IGeoDataset).Extent
-                Dim dReach As Double = pExtent.Width + pExtent.Height + Dist(pEndPoint, pEnd) + dFuzzy
+                Dim dReach As Double = pExtent.Width + pExtent.Height + DistanceXY(pEndPoint, pEnd) + dFuzzy
                 Dim pFar As IPoint = New Point
                 If bAtFrom Then
                     pLine.QueryPoint(esriSegmentExtension.esriExtendTangentAtFrom, -dReach, False, pFar)
@@ -286,7 +286,7 @@ Namespace GenFunRuntime
                     If pTarget.OID = pFeature.OID Then Continue For
                     Dim pPoints As IPointCollection = CType(CType(pRay, ITopologicalOperator).Intersect(pTarget.Shape, esriGeometryDimension.esriGeometry0Dimension), IPointCollection)
                     For k As Integer = 0 To pPoints.PointCount - 1
-                        Dim d As Double = Dist(pEndPoint, pPoints.Point(k))
+                        Dim d As Double = DistanceXY(pEndPoint, pPoints.Point(k))
                         If d > dFuzzy AndAlso d < dBest Then dBest = d : pMeet = pPoints.Point(k)
                     Next
                 Next
@@ -341,15 +341,15 @@ Namespace GenFunRuntime
                     Dim pc As IPointCollection = CType(pRings.Geometry(i), IPointCollection)
                     Dim q As New List(Of IPoint)
                     For k As Integer = 0 To pc.PointCount - 1
-                        If q.Count = 0 OrElse Not SamePoint(q(q.Count - 1), pc.Point(k)) Then q.Add(pc.Point(k))
+                        If q.Count = 0 OrElse Not SameXY(q(q.Count - 1), pc.Point(k)) Then q.Add(pc.Point(k))
                     Next
-                    If q.Count > 1 AndAlso SamePoint(q(0), q(q.Count - 1)) Then q.RemoveAt(q.Count - 1)
+                    If q.Count > 1 AndAlso SameXY(q(0), q(q.Count - 1)) Then q.RemoveAt(q.Count - 1)
                     Dim n As Integer = q.Count
                     ' Side k runs from vertex k to vertex k+1; a corner k is between sides k-1 and k.
                     Dim nearRight(n - 1) As Boolean, dirs(n - 1) As Double, lens(n - 1) As Double
                     For k As Integer = 0 To n - 1
                         dirs(k) = Math.Atan2(q((k + 1) Mod n).Y - q(k).Y, q((k + 1) Mod n).X - q(k).X)
-                        lens(k) = Dist(q(k), q((k + 1) Mod n))
+                        lens(k) = DistanceXY(q(k), q((k + 1) Mod n))
                         nearRight(k) = n > 2 AndAlso Math.Abs(Math.Abs(TurnAngle(q((k - 1 + n) Mod n), q(k), q((k + 1) Mod n))) - Math.PI / 2) <= dTol
                     Next
                     Dim sumC, sumS As Double
@@ -368,8 +368,8 @@ Namespace GenFunRuntime
                     For k As Integer = 0 To n - 1
                         Dim kPrev As Integer = (k - 1 + n) Mod n
                         Dim pNew As IPoint = q(k)
-                        If snapped(kPrev) Or snapped(k) Then pNew = Meet(SideMiddle(q, kPrev), dirs(kPrev), SideMiddle(q, k), dirs(k), q(k))
-                        If Dist(pNew, q(k)) > 0.000000001 Then bDone = True Else pNew = q(k)
+                        If snapped(kPrev) Or snapped(k) Then pNew = LinesMeet(SideMiddle(q, kPrev), dirs(kPrev), SideMiddle(q, k), dirs(k), q(k))
+                        If DistanceXY(pNew, q(k)) > 0.000000001 Then bDone = True Else pNew = q(k)
                         pRing.AddPoint(pNew)
                     Next
                     If n > 0 Then pRing.AddPoint(pRing.Point(0))
@@ -395,7 +395,7 @@ Namespace GenFunRuntime
 
         ''' <summary>Where the line through pA in direction dA meets the one through pB in direction
         ''' dB; pKeep when they run parallel.</summary>
-        Private Shared Function Meet(ByVal pA As IPoint, ByVal dA As Double, ByVal pB As IPoint, ByVal dB As Double, ByVal pKeep As IPoint) As IPoint
+        Private Shared Function LinesMeet(ByVal pA As IPoint, ByVal dA As Double, ByVal pB As IPoint, ByVal dB As Double, ByVal pKeep As IPoint) As IPoint
             Dim d As Double = Math.Cos(dA) * Math.Sin(dB) - Math.Sin(dA) * Math.Cos(dB)
             If Math.Abs(d) < 0.000000001 Then Return pKeep
             Dim t As Double = ((pB.X - pA.X) * Math.Sin(dB) - (pB.Y - pA.Y) * Math.Cos(dB)) / d
@@ -411,8 +411,8 @@ Namespace GenFunRuntime
         ''' </summary>
         Public Function ET_MergePolygons(ByVal pLayer As IFeatureLayer, ByVal pOrigin As IPoint, ByVal pDestination As IPoint, ByVal pInvalidArea As IInvalidArea, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_MergePolygons
             Try
-                Dim pKeep As IFeature = PolygonAt(pLayer.FeatureClass, pOrigin)
-                Dim pTaken As IFeature = PolygonAt(pLayer.FeatureClass, pDestination)
+                Dim pKeep As IFeature = PolygonUnder(pLayer.FeatureClass, pOrigin)
+                Dim pTaken As IFeature = PolygonUnder(pLayer.FeatureClass, pDestination)
                 If pKeep Is Nothing OrElse pTaken Is Nothing OrElse pKeep.OID = pTaken.OID Then Return False
                 Dim pUnion As IGeometry = CType(pKeep.ShapeCopy, ITopologicalOperator).Union(pTaken.ShapeCopy)
                 CType(pUnion, ITopologicalOperator).Simplify()
@@ -428,7 +428,7 @@ Namespace GenFunRuntime
             End Try
         End Function
 
-        Private Shared Function PolygonAt(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
+        Private Shared Function PolygonUnder(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
             Dim pFilter As ISpatialFilter = New SpatialFilter
             pFilter.Geometry = pPoint
             pFilter.GeometryField = pFC.ShapeFieldName
