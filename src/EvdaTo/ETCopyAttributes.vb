@@ -208,7 +208,7 @@ Public NotInheritable Class ETCopyAttributes
 
     End Sub
 
-    Private Sub GetActiveLayer()
+    Private Sub GetActiveLayer() Handles m_pEditorEvents.OnStartEditing
         Try
             Dim pEditor As IEditor = EditorAccess.FindExtension()
 
@@ -234,7 +234,7 @@ Public NotInheritable Class ETCopyAttributes
         End Try
     End Sub
 
-    Private Sub GetCurrentLayer()
+    Private Sub GetCurrentLayer() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             Dim pEditor As IEditor = EditorAccess.FindExtension()
             Dim plyr As IEditLayers = pEditor
@@ -270,7 +270,7 @@ Public NotInheritable Class ETCopyAttributes
         Catch : End Try
     End Sub
 
-    Private Sub pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             ' Refresh causes another draw and so another AfterDraw. Switching m_sAction to string

@@ -115,7 +115,7 @@ Namespace EvdaTo
                         m_pEditor = EditorAccess.GetEditor()
                         m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
                         If m_pEditor.EditState = esriEditState.esriStateEditing Then
-                            editOK = editOK = GeoHelper.IsEditWorkspace(ResourceStrings.ReadResString(3078)) Or GeoHelper.EditWorkspaceEditing(ResourceStrings.ReadResString(2053), False, False)
+                            editOK = GeoHelper.IsEditWorkspace(ResourceStrings.ReadResString(3078)) Or GeoHelper.EditWorkspaceEditing(ResourceStrings.ReadResString(2053), False, False)
                         End If
                         MyBase.m_enabled = editOK
 
@@ -138,7 +138,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub SetSnapEnvironment()
+        Private Sub SetSnapEnvironment() Handles m_pEditorEvents.OnStartEditing
 
             Dim featureClass As IFeatureClass
 
@@ -164,7 +164,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub SetCancelSnapEnvironment()
+        Private Sub SetCancelSnapEnvironment() Handles m_pEditorEvents.OnStopEditing
 
             Dim featureClass As IFeatureClass
 
@@ -184,7 +184,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub TurnOff(ByVal pDisp As IDisplay, ByVal phase As esriViewDrawPhase)
+        Private Sub TurnOff(ByVal pDisp As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
                 If pOldPS = "Hold" Then
                     'if oldPS is hold and was actually drawing or editing
