@@ -811,6 +811,13 @@ Namespace ESRI.ArcGIS.Geometry
             Return Factory.CreateLineString(Closed())
         End Function
 
+        ''' <summary>An exterior ring runs clockwise, a hole counter-clockwise.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(Closed())
+            End Get
+        End Property
+
         Public ReadOnly Property Area As Double Implements IArea.Area
             Get
                 Return ToNts().Area
