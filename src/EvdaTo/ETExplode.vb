@@ -180,7 +180,7 @@ Namespace EvdaTo
     End Property
     '
     '==========================================================================
-    Private Sub ET_IsEnabled()
+    Private Sub ET_IsEnabled() Handles m_pEditorEvents.OnStartEditing
 
         '=============================================================
         'Enable when Edit Task (etixExplodeGeometries) of active application

@@ -127,7 +127,7 @@ Public NotInheritable Class ETExplodeCommand
         End Get
     End Property
 
-    Private Sub UpdateEnabled()
+    Private Sub UpdateEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
 

@@ -127,7 +127,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub RefreshGlobleVariable()
+        Private Sub RefreshGlobleVariable() Handles m_pEditorEvents.OnStartEditing
             Try
                 blnEnabled = GeoHelper.ETGetSysSetting(ResourceStrings.GetLangStr(3078))
             Catch ex As Exception
@@ -269,7 +269,7 @@ Namespace EvdaTo
 
                 dbSearchTol = SettingsAccessor.Settings.Fuzzy
                 REM USE MAXX value if fuzzy tolerance setting is 0
-                If dbSearchTol <= 0 Then dbSearchTol = MapHelpers.ETGetMaxXValue(pFeatureClass)
+                If dbSearchTol <= 0 Then dbSearchTol = MapHelpers.ETGetMaxXValue(pEditLayers.CurrentLayer.FeatureClass)
 
                 pcurrentPoint = pView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
 

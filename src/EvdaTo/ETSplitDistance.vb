@@ -122,7 +122,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub m_pEditEvents_OnCurrentTaskChanged()
+        Private Sub m_pEditEvents_OnCurrentTaskChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
             Try
                 ' The enabled state is recomputed from whether the required layer is present; on
                 ' failure the tool is disabled.
@@ -142,7 +142,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+        Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
                 ' The refresh is run once and the key state reset, so the redraw it causes does
                 ' not trigger another refresh.
@@ -259,7 +259,7 @@ Namespace EvdaTo
                 pEditLayers = CType(mEditor, IEditLayers)
                 Fuzzy = SettingsAccessor.Settings.Fuzzy
                 If Fuzzy <= 0 Then
-                    Fuzzy = MapHelpers.ETClusterTolerance(pFeatureClass)
+                    Fuzzy = MapHelpers.ETClusterTolerance(pEditLayers.CurrentLayer.FeatureClass)
                 End If
 
                 ptUSerInput = pMapDocDu.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)

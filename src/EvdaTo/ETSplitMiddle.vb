@@ -135,7 +135,7 @@ Public NotInheritable Class ETSplitMiddle
         End Get
     End Property
 
-    Private Sub OnStartEditing()
+    Private Sub OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             Me.m_bEnabled = GeoHelper.ETIsEditStateEnable(ResourceStrings.GetString(3078))
         Catch
@@ -144,7 +144,7 @@ Public NotInheritable Class ETSplitMiddle
         End Try
     End Sub
 
-    Private Sub OnStopEditing()
+    Private Sub OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             Me.m_bEnabled = GeoHelper.ETIsEditStateEnable(ResourceStrings.GetString(3078))
         Catch
@@ -153,7 +153,7 @@ Public NotInheritable Class ETSplitMiddle
 
     End Sub
 
-    Private Sub OnAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub OnAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The state changes after one refresh, so the redraw that Refresh causes does not
             ' trigger yet another refresh here.
@@ -245,7 +245,7 @@ Public NotInheritable Class ETSplitMiddle
             ' A setting of zero or below means no user tolerance, so the snap distance is used
             ' instead.
             If aFuzzy <= 0 Then
-                aFuzzy = MapHelpers.ETGetSnapDistance(pFeatClass)
+                aFuzzy = MapHelpers.ETGetSnapDistance(pEditLayers.CurrentLayer.FeatureClass)
             End If
 
             Dim pPoint As IPoint

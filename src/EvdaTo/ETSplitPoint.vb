@@ -114,7 +114,7 @@ Public NotInheritable Class ETSplitPoint
             Return m_isEnabled
         End Get
     End Property
-    Private Sub EditorStartEditing()
+    Private Sub EditorStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_isEnabled = GeoHelper.da(ResourceStrings.atr(3078))
         Catch
@@ -123,7 +123,7 @@ Public NotInheritable Class ETSplitPoint
         End Try
 
     End Sub
-    Private Sub EditorStopEditing()
+    Private Sub EditorStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_isEnabled = GeoHelper.da(ResourceStrings.atr(3078))
         Catch
@@ -131,7 +131,7 @@ Public NotInheritable Class ETSplitPoint
         End Try
 
     End Sub
-    Private Sub ActiveViewAfterDraw(ByVal DISPLAY As IDisplay, ByVal PHASE As esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal DISPLAY As IDisplay, ByVal PHASE As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
 
@@ -250,7 +250,7 @@ Public NotInheritable Class ETSplitPoint
 
             'set default if fuzzy = 0 ie not set.
             If fuzzy <= 0.0# Then
-                fuzzy = MapHelpers.art(feat_class)
+                fuzzy = MapHelpers.art(editLayers.CurrentLayer.FeatureClass)
             End If
             pnt = activeView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
 

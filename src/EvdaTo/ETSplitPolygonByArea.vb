@@ -119,7 +119,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         End Get
     End Property
 
-    Private Sub UpdateEnabledState()
+    Private Sub UpdateEnabledState() Handles m_pEditorEvents.OnStartEditing
         Try
 
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
@@ -129,7 +129,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             Dim e As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546))
         End Try
     End Sub
-    Private Sub RefreshEnabledState()
+    Private Sub RefreshEnabledState() Handles m_pEditorEvents.OnStopEditing
         Try
 
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
@@ -138,7 +138,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629))
         End Try
     End Sub
-    Private Sub RefreshAfterDraw(ByVal pDisplay As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub RefreshAfterDraw(ByVal pDisplay As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The state is switched after the refresh, so one refresh follows each time the state
             ' is set to the first value.
@@ -438,6 +438,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Dim bd As Boolean = (Not (MapSession.CommandHandler Is Nothing))
         If bd Then
             MapSession.CommandHandler.Close()
+            MapSession.CommandHandler = Nothing
         End If
         Return True
     End Function

@@ -166,7 +166,7 @@ Public NotInheritable Class ETSplitVertex
         End Get
     End Property
 
-    Private Sub UpdateEnabledState()
+    Private Sub UpdateEnabledState() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_toolEnabled = GeoHelper.IsToolEnabled(ResourceStrings.GetString(3078))
@@ -179,7 +179,7 @@ Public NotInheritable Class ETSplitVertex
 
     End Sub
 
-    Private Sub CheckEnabledState()
+    Private Sub CheckEnabledState() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_toolEnabled = GeoHelper.IsToolEnabled(ResourceStrings.GetString(3078))
@@ -192,7 +192,7 @@ Public NotInheritable Class ETSplitVertex
 
     End Sub
 
-    Private Sub ActiveViewAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Changing the state after the refresh keeps the redraw that Refresh causes from
             ' refreshing again.
@@ -301,7 +301,7 @@ Public NotInheritable Class ETSplitVertex
 
             If tolerance <= 0 Then
 
-                tolerance = MapHelpers.GetTolerance(pFeatureClass)
+                tolerance = MapHelpers.GetTolerance(pEditLayers.CurrentLayer.FeatureClass)
 
             End If
 
