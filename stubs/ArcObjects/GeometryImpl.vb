@@ -816,6 +816,13 @@ Namespace ESRI.ArcGIS.Geometry
             Return Factory.CreateLineString(Closed())
         End Function
 
+        ''' <summary>An exterior ring runs clockwise, a hole counter-clockwise.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(Closed())
+            End Get
+        End Property
+
         Public ReadOnly Property Area As Double Implements IArea.Area
             Get
                 Return ToNts().Area
@@ -825,13 +832,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
             Get
                 Return DirectCast(FromNts(ToNts().Centroid, esriGeometryType.esriGeometryPoint, SpatialReference), IPoint)
-            End Get
-        End Property
-
-        ''' <summary>Exterior rings run clockwise, holes counter-clockwise.</summary>
-        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
-            Get
-                Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(Closed())
             End Get
         End Property
 
