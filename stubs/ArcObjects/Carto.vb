@@ -110,6 +110,9 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IGraphicsContainerSelect
         ReadOnly Property ElementSelectionCount As Integer
         ReadOnly Property SelectedElement(ByVal index As Integer) As IElement
+        Sub SelectElement(ByVal element As IElement)
+        Sub UnselectElement(ByVal element As IElement)
+        Sub UnselectAllElements()
     End Interface
 
     Public Interface IMapAdmin2
@@ -460,8 +463,16 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        Public Sub SelectElement(ByVal element As IElement)
+        Public Sub SelectElement(ByVal element As IElement) Implements IGraphicsContainerSelect.SelectElement
             If Not m_selectedElements.Contains(element) Then m_selectedElements.Add(element)
+        End Sub
+
+        Public Sub UnselectElement(ByVal element As IElement) Implements IGraphicsContainerSelect.UnselectElement
+            m_selectedElements.Remove(element)
+        End Sub
+
+        Public Sub UnselectAllElements() Implements IGraphicsContainerSelect.UnselectAllElements
+            m_selectedElements.Clear()
         End Sub
 
         Public Sub FireChangeFeatureClass(ByVal oldClass As ITable, ByVal newClass As ITable) Implements IMapAdmin2.FireChangeFeatureClass

@@ -119,6 +119,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IRing
         Inherits ICurve
+        ReadOnly Property IsExterior As Boolean
     End Interface
 
     Public Interface IPath

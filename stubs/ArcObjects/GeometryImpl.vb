@@ -794,6 +794,14 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
+        ''' <summary>An outer ring runs clockwise, a hole counter-clockwise.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Dim c = Closed()
+                Return c.Length >= 4 AndAlso Not NetTopologySuite.Algorithm.Orientation.IsCCW(c)
+            End Get
+        End Property
+
         ''' <summary>The vertices with the ring closed.</summary>
         Friend Function Closed() As NG.Coordinate()
             Dim list As New List(Of NG.Coordinate)(Coords)
