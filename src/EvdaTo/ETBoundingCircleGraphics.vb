@@ -151,7 +151,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
     End Property
 
     Private Sub m_FrameWork_OnDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, _
-                                ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+                                ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             If Me.strCmdStatus = ETGeneral_Fixed_bbox_btn_Clicked Then

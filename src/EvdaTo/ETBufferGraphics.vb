@@ -133,7 +133,7 @@ Public NotInheritable Class ETBufferGraphics
     End Property
 
 
-    Private Sub ETSetCursor(ByVal hookCursor As ESRI.ArcGIS.Display.IDisplay, ByVal X As esriViewDrawPhase)
+    Private Sub ETSetCursor(ByVal hookCursor As ESRI.ArcGIS.Display.IDisplay, ByVal X As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refreshes the view once after the extent prompt, then clears the message so later
             ' calls do nothing.

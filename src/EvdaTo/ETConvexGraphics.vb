@@ -146,7 +146,7 @@ Public NotInheritable Class ETConvexGraphics
 			Return bEnable
 		End Get
 	End Property
-	Private Sub RefreshMapExtent(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase)
+	Private Sub RefreshMapExtent(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 		Try
 			' The refresh runs once each time the flag is set to Yes. Resetting it to No stops
 			' later draw events from refreshing again.

@@ -258,7 +258,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
 
     End Property
     '
-    Private Sub ET_ShowDrawing(ByVal pDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase)
+    Private Sub ET_ShowDrawing(ByVal pDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         '
         Dim aryMsg() As String
 

@@ -145,7 +145,7 @@ Namespace EvdaTo
         End Get
     End Property
 
-    Private Sub RefreshAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub RefreshAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The view refreshes only while the mode equals this resource string. Switching the
             ' mode afterwards stops later draws from refreshing again.

@@ -157,7 +157,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
     End Property
 
 	Private Sub refreshGraphicsContainer(ByVal pScrDis As IDisplay, _
-	 ByVal phase As esriViewDrawPhase)
+	 ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 		Try
 
 			' Refreshes once per change of LastSymbol. Resetting it afterwards stops each later
