@@ -132,7 +132,7 @@ Public NotInheritable Class ETGraphicsToShapes
     End Property
 
 
-    Private Sub ET_AdjustEnable()
+    Private Sub ET_AdjustEnable() Handles m_pEditorEvents.OnStartEditing
         Try
             ' The command is available if any one of the three checks passes. An exception forces
             ' it to unavailable and shows the error.
@@ -148,7 +148,7 @@ Public NotInheritable Class ETGraphicsToShapes
     ''' This repeats the ET_AdjustEnable test, but on an exception it leaves m_bAvailable unchanged
     ''' instead of resetting it to False.
     ''' </summary>
-    Private Sub ET_AdjustHide()
+    Private Sub ET_AdjustHide() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bAvailable = GeoHelper.CheckLicense(ResourceStrings.atr(64), False, False) Or GeoHelper.da(ResourceStrings.atr(3078)) Or GeoHelper.da(ResourceStrings.atr(1146))
         Catch ex As Exception
@@ -229,6 +229,14 @@ Public NotInheritable Class ETGraphicsToShapes
 
             pCursor = New MouseCursor
             pCursor.SetCursor(2)
+
+            ' OK turns the chosen graphics into features of the current layer, in one operation.
+            If pTitle.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                m_editor.StartOperation()
+                ET_GraphicsToFeatures(m_pCurrentLayer, pInvalidArea)
+                m_editor.StopOperation(ResourceStrings.atr(9228))
+                pInvalidArea.Invalidate(-2)
+            End If
 
         Catch ex As Exception
             Dim mSG As MsgBoxResult
@@ -347,6 +355,40 @@ ET_Error:
 
     End Function
 
+
+    ''' <summary>
+    ''' Adds a feature to the layer for each chosen graphic whose shape is of the layer's kind: the
+    ''' selected graphics, or all of them when none is selected. The graphics are in the map's
+    ''' spatial reference and the features get their shapes in the layer's.
+    ''' </summary>
+    Private Sub ET_GraphicsToFeatures(ByVal pLayer As IFeatureLayer, ByVal pInvalidArea As IInvalidArea)
+        Dim pMap As IMap = CType(CType(MapSession.MxApplication, IApplication).Document, IMxDocument).FocusMap
+        Dim pGrSel As IGraphicsContainerSelect = pMap
+        Dim pGr As IGraphicsContainer = pMap
+        Dim pElements As New List(Of IElement)
+        For l As Integer = 0 To pGrSel.ElementSelectionCount - 1
+            pElements.Add(pGrSel.SelectedElement(l))
+        Next
+        If pElements.Count = 0 Then
+            pGr.Reset()
+            Dim pElem As IElement = pGr.Next
+            Do Until pElem Is Nothing
+                pElements.Add(pElem)
+                pElem = pGr.Next
+            Loop
+        End If
+        Dim pFeatureClass As IFeatureClass = pLayer.FeatureClass
+        For Each pElem In pElements
+            If pElem.Geometry Is Nothing OrElse pElem.Geometry.GeometryType <> pFeatureClass.ShapeType Then Continue For
+            Dim pShape As IGeometry = CType(CType(pElem.Geometry, IClone).Clone(), IGeometry)
+            If pShape.SpatialReference Is Nothing Then pShape.SpatialReference = pMap.SpatialReference
+            pShape.Project(CType(pFeatureClass, IGeoDataset).SpatialReference)
+            Dim pFeature As IFeature = pFeatureClass.CreateFeature()
+            pFeature.Shape = pShape
+            pFeature.Store()
+            pInvalidArea.Add(pFeature)
+        Next
+    End Sub
 
     ''' <summary>
     ''' With bSel True this counts the selected elements; with False it walks every element in the

@@ -33,6 +33,22 @@ Namespace Support
         End Function
 
         ''' <summary>
+        ''' True when the element is of the kind the graphics dialog lists it under (the first of
+        ''' its tests the element passes names it), or when sType is the dialog's entry for every
+        ''' kind (25752) or for the shape kinds: circle, ellipse, rectangle and polygon (25743).
+        ''' </summary>
+        Public Function ET_IsElementOfType(ByVal pElement As IElement, ByVal sType As String) As Boolean
+            Dim pKinds As Type() = {GetType(ICircleElement), GetType(IEllipseElement), GetType(IRectangleElement), GetType(IPictureElement), GetType(ILineElement), _
+                GetType(IMarkerElement), GetType(IPolygonElement), GetType(IGroupElement), GetType(IInkGraphic), GetType(ITextElement)}
+            Dim iIds As Integer() = {13217, 25655, 25724, 25640, 25702, 25711, 9138, 25670, 25681, 10597}
+            Dim iKind As Integer = Array.FindIndex(pKinds, Function(t) t.IsInstanceOfType(pElement))
+            Dim sKind As String = ResourceStrings.atr(If(iKind < 0, 25898, iIds(iKind)))
+            If sType = ResourceStrings.atr(25752) Then Return True
+            If sType = ResourceStrings.atr(25743) Then Return iKind = 0 OrElse iKind = 1 OrElse iKind = 2 OrElse iKind = 6
+            Return sKind = sType
+        End Function
+
+        ''' <summary>
         ''' The symbol graphics of a kind are drawn with: a marker for resource 9170, a fill for
         ''' 9138 and a line for 9153 (the kinds the draw routines ask for); Nothing otherwise.
         ''' </summary>
