@@ -799,6 +799,14 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
+        ''' <summary>An outer ring runs clockwise, a hole counter-clockwise.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Dim c = Closed()
+                Return c.Length >= 4 AndAlso Not NetTopologySuite.Algorithm.Orientation.IsCCW(c)
+            End Get
+        End Property
+
         ''' <summary>The vertices with the ring closed.</summary>
         Friend Function Closed() As NG.Coordinate()
             Dim list As New List(Of NG.Coordinate)(Coords)
@@ -815,13 +823,6 @@ Namespace ESRI.ArcGIS.Geometry
         Friend Overrides Function LineForm() As NG.Geometry
             Return Factory.CreateLineString(Closed())
         End Function
-
-        ''' <summary>An exterior ring runs clockwise, a hole counter-clockwise.</summary>
-        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
-            Get
-                Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(Closed())
-            End Get
-        End Property
 
         Public ReadOnly Property Area As Double Implements IArea.Area
             Get
