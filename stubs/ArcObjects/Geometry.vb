@@ -102,11 +102,13 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IPolycurve
         Inherits ICurve
         Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double)
+        Sub Generalize(ByVal maxAllowableOffset As Double)
         Function Reshape(ByVal reshapePath As IPath) As Boolean
     End Interface
 
     Public Interface IPolycurve2
         Inherits IPolycurve
+        Sub DensifyByAngle(ByVal maxSegmentLength As Double, ByVal maxAngleDeviation As Double)
     End Interface
 
     Public Interface IPolyline

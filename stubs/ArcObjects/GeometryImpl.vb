@@ -887,6 +887,24 @@ Namespace ESRI.ArcGIS.Geometry
             Next
         End Sub
 
+        ''' <summary>The stand-in's parts hold straight segments only (arcs are densified when they are
+        ''' added), whose tangent never turns, so only the length bounds the new segments.</summary>
+        Public Sub DensifyByAngle(ByVal maxSegmentLength As Double, ByVal maxAngleDeviation As Double) Implements IPolycurve2.DensifyByAngle
+            Densify(maxSegmentLength, 0)
+        End Sub
+
+        ''' <summary>Douglas-Peucker on each part, a ring taken from its first vertex round to it
+        ''' again; a ring that would keep fewer than three vertices stays as it is.</summary>
+        Public Sub Generalize(ByVal maxAllowableOffset As Double) Implements IPolycurve.Generalize
+            For Each part In Parts
+                Dim ring = TryCast(part, Ring)
+                Dim line = If(ring Is Nothing, part.Coords.ToArray(), ring.Closed())
+                If line.Length < 3 Then Continue For
+                Dim kept = NetTopologySuite.Simplify.DouglasPeuckerLineSimplifier.Simplify(line, maxAllowableOffset)
+                If ring Is Nothing OrElse kept.Length >= 4 Then part.Coords = kept.Select(Function(c) New NG.Coordinate(c.X, c.Y)).ToList()
+            Next
+        End Sub
+
         ''' <summary>Replaces the stretch of a polyline part between the first and the last place
         ''' the path meets it (taken along the path) by the path between them; the path must meet
         ''' the part at least twice. Polygons are not reshaped here.</summary>
