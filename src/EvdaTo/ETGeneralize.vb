@@ -120,7 +120,7 @@ Public NotInheritable Class ETGeneralize
             Return m_enabled
         End Get
     End Property
-    Private Sub GetEnableState()
+    Private Sub GetEnableState() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = Support.GeoHelper.CheckEnabled(Support.ResourceStrings.GetString(3078))
 

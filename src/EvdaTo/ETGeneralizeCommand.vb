@@ -119,7 +119,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' Enables the command only while a feature layer is selected for editing. Any error disables
     ''' it and is reported.
     ''' </summary>
-    Private Sub RegisterEditorEvents()
+    Private Sub RegisterEditorEvents() Handles m_pEditorEvents.OnStartEditing
         Try
             m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537))
         Catch ex As Exception
@@ -135,7 +135,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' <summary>
     ''' Unlike RegisterEditorEvents, a failure here leaves the flag at its previous value.
     ''' </summary>
-    Private Sub UnRegisterEditorEvents()
+    Private Sub UnRegisterEditorEvents() Handles m_pEditorEvents.OnStopEditing
         Try
             m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537))
         Catch ex As Exception

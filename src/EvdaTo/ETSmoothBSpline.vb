@@ -154,7 +154,7 @@ Public NotInheritable Class ETSmoothBSpline
         End Get
     End Property
 
-    Private Sub Se_Altera()
+    Private Sub Se_Altera() Handles m_pEditorEvents.OnStartEditing
         Try
             ' If the check fails, the tool is disabled.
             Enabled_BT = GeoHelper.CheckExtension(ETMsg(3078))
@@ -166,7 +166,7 @@ Public NotInheritable Class ETSmoothBSpline
         End Try
     End Sub
 
-    Private Sub Ep_Altera()
+    Private Sub Ep_Altera() Handles m_pEditorEvents.OnStopEditing
         Try
             ' Here a failed check leaves Enabled_BT at its previous value.
             Enabled_BT = GeoHelper.CheckExtension(ETMsg(3078))
@@ -177,7 +177,7 @@ Public NotInheritable Class ETSmoothBSpline
         End Try
     End Sub
 
-    Private Sub Update_Map(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub Update_Map(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             '--------- Upadate na área do desenho, de seguida
             If Sinais_Desenho = ETMsg(94) Then 'Se os dados alteraram confirmado

@@ -82,13 +82,13 @@ Public NotInheritable Class ETSmoothBezierCommand
 
     Public Overloads Overrides ReadOnly Property Enabled() As Boolean
         Get
-            ' This value changes only when the editor task changes, so it stays False until the
-            ' first change event.
+            ' This value changes when editing starts or the editor task changes, so it stays
+            ' False until the first of these events.
             Return mcapEnabled
         End Get
     End Property
 
-    Private Sub EventsAAAAA()
+    Private Sub EventsAAAAA() Handles m_pEditorEvents.OnStartEditing
         Try
             mcapEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch

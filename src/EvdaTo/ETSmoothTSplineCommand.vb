@@ -133,7 +133,7 @@ Namespace EvdaTo
         ''' This checks manual-edit authorization. Any error disables the command and reports the
         ''' error details.
         ''' </summary>
-        Private Sub checkForManualEdit()
+        Private Sub checkForManualEdit() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_bEnabled = GeoHelper.CheckLicense(myAuthorization.ETManualEdit)
 
@@ -156,7 +156,7 @@ Namespace EvdaTo
         ''' Unlike checkForManualEdit, an error here only shows a message and leaves m_bEnabled
         ''' unchanged.
         ''' </summary>
-        Private Sub checkForManualEditWarning()
+        Private Sub checkForManualEditWarning() Handles m_pEditorEvents.OnStopEditing
 
             Try
                 m_bEnabled = GeoHelper.CheckLicense(myAuthorization.ETManualEdit)

@@ -165,7 +165,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         End Get
     End Property
 
-    Private Sub CheckEdit_State_Started()
+    Private Sub CheckEdit_State_Started() Handles m_pEditorEvents.OnStartEditing
         ' -- Called for the OnEditorStartedEditingClass event
         Try
             ''Enable or Disable the Control according to the current Edit State
@@ -178,7 +178,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         End Try
     End Sub
 
-    Private Sub CheckEdit_State_Stopped()
+    Private Sub CheckEdit_State_Stopped() Handles m_pEditorEvents.OnStopEditing
         Try
             ''Enable or Disable the Control according to the current Edit State
             m_bEnabled = GeoHelper.ETGetEditState(ResourceStrings.GetString(3078))
@@ -189,7 +189,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         End Try
     End Sub
 
-    Private Sub ETPostDrawPhaseGUID(ByVal hookHelper As IDisplay, ByVal Phase As esriViewDrawPhase)
+    Private Sub ETPostDrawPhaseGUID(ByVal hookHelper As IDisplay, ByVal Phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim er As String()
         Dim dummy As MsgBoxResult
         Try

@@ -311,9 +311,9 @@ Public NotInheritable Class ValsaDex
             Dim Tol2 As Double
             Tol1 = SettingsAccessor.Settings.DenTol1
             Tol2 = SettingsAccessor.Settings.DenTol2
-            ' When GenParEach is set, the stored tolerances are offered as defaults on every drag,
+            ' When DenParEach is set, the stored tolerances are offered as defaults on every drag,
             ' and accepted values replace them in the settings.
-            Dim ganswer As Boolean = SettingsAccessor.Settings.GenParEach
+            Dim ganswer As Boolean = SettingsAccessor.Settings.DenParEach
             If ganswer = True Then
                 Dim dr As New DualInputDialog
                 Dim results As String = dr.getModalResult(ResourceStrings.desc(12344), CStr(Tol1), CStr(Tol2), ResourceStrings.desc(12359), ResourceStrings.desc(12382), ResourceStrings.desc(6825), ResourceStrings.desc(6825), False, False, env_dis)

@@ -306,9 +306,9 @@ Public NotInheritable Class ValsaDexByAngle
             dblXY = SettingsAccessor.Settings.DenATol1
             dblZ = SettingsAccessor.Settings.DenATol2
 
-            ' GenParEach decides whether to prompt on every drag. When it is off, the stored
+            ' DenAParEach decides whether to prompt on every drag. When it is off, the stored
             ' tolerances are used as they are. This overwrites the value taken from LicSim.
-            Ldgn = SettingsAccessor.Settings.GenParEach
+            Ldgn = SettingsAccessor.Settings.DenAParEach
             If Ldgn = True Then
                 Dim mrb As New DualInputDialog
                 Dim dialin As String = mrb.getModalResult(ResourceStrings.GetString(35302), dblXY, dblZ, ResourceStrings.GetString(12359), ResourceStrings.GetString(35335), ResourceStrings.GetString(6825), ResourceStrings.GetString(6825), False, False, pEnvelope)

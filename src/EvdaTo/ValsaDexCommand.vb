@@ -100,7 +100,7 @@ Public NotInheritable Class ValsaDexCommand
 
     End Property
 
-    Private Sub bind()
+    Private Sub bind() Handles m_pEditorEvents.OnStopEditing
         Try
             'Get the Enabled state
             m_bEnabled = GeoHelper.GetExtCheck(ResourceStrings.GetString(4537))
@@ -117,7 +117,7 @@ Public NotInheritable Class ValsaDexCommand
     ''' Re-reads the enabled state each time an edit session starts. On failure m_bEnabled keeps its
     ''' previous value and a message is shown.
     ''' </summary>
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             'Get the Enabled state
             m_bEnabled = GeoHelper.GetExtCheck(ResourceStrings.GetString(4537))

@@ -112,7 +112,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
         End Get
     End Property
 
-    Private Sub OpenRegistry()
+    Private Sub OpenRegistry() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_EditorEnabled = GeoHelper.CheckLicense(GC.nortenix_Lic)
@@ -123,7 +123,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
 
     End Sub
 
-    Private Sub ETReadLicence()
+    Private Sub ETReadLicence() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_EditorEnabled = GeoHelper.CheckLicense(GC.nortenix_Lic)
