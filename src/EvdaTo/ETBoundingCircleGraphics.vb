@@ -139,7 +139,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
                     ' m_bEnabled.
                     Exit Property
                 Else
-                    m_bEnabled = GeoHelper.CheckLicense(ETGeneral_ETSelectedFeatures, pFLayer)
+                    m_bEnabled = GeoHelper.ET_IsFeatureWithShapeLyr(ETGeneral_ETSelectedFeatures, pFLayer)
                 End If
             Else
                 m_bEnabled = False

@@ -182,7 +182,7 @@ Public NotInheritable Class ETDeleteVerices
 
 
             'Edit
-            m_toolEnabled = GeoHelper.CheckLicense(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
+            m_toolEnabled = GeoHelper.CheckCurrentLayer(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
 
         Catch ex As Exception
             ' Any failure in the check disables the tool before the message is shown.
@@ -206,7 +206,7 @@ Public NotInheritable Class ETDeleteVerices
         Try
 
             'Edit
-            m_toolEnabled = GeoHelper.CheckLicense(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
+            m_toolEnabled = GeoHelper.CheckCurrentLayer(RenveTiaLanguage102.GetLanguageInfo("ET_CanEdit_01"))
 
         Catch ex As Exception
 

@@ -1,6 +1,7 @@
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
@@ -275,6 +276,24 @@ Friend Module GeoHelper
     ''' </summary>
     Public Function LayerHasField(ByVal sFieldName As String, ByVal pFeatureLayer As IFeatureLayer) As Boolean
         Return pFeatureLayer.FeatureClass.FindField(sFieldName) >= 0
+    End Function
+
+    ''' <summary>
+    ''' The shape check of the graphics tools: the layer's feature class has its shape field.
+    ''' </summary>
+    Public Function ET_IsFeatureWithShapeLyr(ByVal sTag As String, ByVal pFeatureLayer As IFeatureLayer) As Boolean
+        Return pFeatureLayer.FeatureClass IsNot Nothing AndAlso LayerHasField(pFeatureLayer.FeatureClass.ShapeFieldName, pFeatureLayer)
+    End Function
+
+    ''' <summary>
+    ''' Whether the current layer can be edited: an edit session runs and the editor has a current
+    ''' layer it can edit.
+    ''' </summary>
+    Public Function CheckCurrentLayer(ByVal sKey As String) As Boolean
+        Dim pEditor As IEditor = EditorAccess.GetEditor()
+        If pEditor Is Nothing OrElse pEditor.EditState <> esriEditState.esriStateEditing Then Return False
+        Dim pLayer As IFeatureLayer = CType(pEditor, IEditLayers).CurrentLayer
+        Return pLayer IsNot Nothing AndAlso CType(pEditor, IEditLayers).IsEditable(pLayer)
     End Function
 
     ''' <summary>
