@@ -295,7 +295,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
             pExt.Project(pSpatRef)
 
 
-            dblTolerance = GeoHelper.CountFeatures(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266))
+            dblTolerance = GeoHelper.ET_GetMinSnappingTolerance(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266))
             ' A tolerance of 1 or less ends the tool quietly before StartOperation, so nothing is
             ' edited and no undo entry is created.
             If dblTolerance <= 1 Then

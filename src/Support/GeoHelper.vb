@@ -286,6 +286,13 @@ Friend Module GeoHelper
     End Function
 
     ''' <summary>
+    ''' The smallest snapping tolerance, in pixels: the editor's snap tolerance.
+    ''' </summary>
+    Public Function ET_GetMinSnappingTolerance(ByVal pEnvelope As IEnvelope, ByVal pFeatureClass As IFeatureClass, ByVal pSpatialReference As ISpatialReference, ByVal sMode As String) As Integer
+        Return CInt(CType(EditorAccess.GetEditor(), ISnapEnvironment).SnapTolerance)
+    End Function
+
+    ''' <summary>
     ''' Whether the current layer can be edited: an edit session runs and the editor has a current
     ''' layer it can edit.
     ''' </summary>

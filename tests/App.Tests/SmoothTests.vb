@@ -202,6 +202,10 @@ Public Class SmoothTests
         s.Drag(s.CreateCommand(Of EvdaTo.ETRemoveRedundant)(), {{-1.0, -1.0}, {21.0, 11.0}})
         Assert.Equal(3, Vertices(layer, 0).Count)
         Assert.Equal(2, Vertices(layer, 1).Count)
+        ' A box over one line works too: the gate is the snapping tolerance, not a count.
+        Dim oneLine = EditLayer(esriGeometryType.esriGeometryPolyline, "LINESTRING(0 0,5 0,10 0)")
+        s.Drag(s.CreateCommand(Of EvdaTo.ETRemoveRedundant)(), {{-1.0, -1.0}, {11.0, 1.0}})
+        Assert.Equal(2, Vertices(oneLine, 0).Count)
     End Sub
 
     <Fact>
