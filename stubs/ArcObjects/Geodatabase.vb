@@ -32,6 +32,14 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property Type As esriFieldType
     End Interface
 
+    ''' <summary>Sets up a new field before it is added to a class.</summary>
+    Public Interface IFieldEdit
+        WriteOnly Property Name_2 As String
+        WriteOnly Property Type_2 As esriFieldType
+        WriteOnly Property Length_2 As Integer
+        WriteOnly Property Scale_2 As Integer
+    End Interface
+
     Public Interface IFields
         ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(ByVal index As Integer) As IField
@@ -107,6 +115,11 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IDataset
         ReadOnly Property Name As String
         ReadOnly Property Workspace As IWorkspace
+    End Interface
+
+    ''' <summary>The schema side of a feature class: a field added to it.</summary>
+    Public Interface IClass
+        Sub AddField(ByVal Field As IField)
     End Interface
 
     Public Interface IFeatureClass

@@ -8,14 +8,40 @@ Imports System.Text.RegularExpressions
 Namespace ESRI.ArcGIS.Geodatabase
 
     Public Class Field
-        Implements IField
-        Private ReadOnly m_name As String
-        Private ReadOnly m_type As esriFieldType
+        Implements IField, IFieldEdit
+        Private m_name As String
+        Private m_type As esriFieldType
         Public Sub New(ByVal name As String, ByVal type As esriFieldType, Optional ByVal length As Integer = 50)
             m_name = name
             m_type = type
             Me.Length = length
         End Sub
+        ''' <summary>A field to be set up through IFieldEdit.</summary>
+        Public Sub New()
+            Me.New("", esriFieldType.esriFieldTypeString)
+        End Sub
+        Public WriteOnly Property Name_2 As String Implements IFieldEdit.Name_2
+            Set(ByVal value As String)
+                m_name = value
+            End Set
+        End Property
+        Public WriteOnly Property Type_2 As esriFieldType Implements IFieldEdit.Type_2
+            Set(ByVal value As esriFieldType)
+                m_type = value
+            End Set
+        End Property
+        Public WriteOnly Property Length_2 As Integer Implements IFieldEdit.Length_2
+            Set(ByVal value As Integer)
+                Length = value
+            End Set
+        End Property
+        Public WriteOnly Property Scale_2 As Integer Implements IFieldEdit.Scale_2
+            Set(ByVal value As Integer)
+                Scale = value
+            End Set
+        End Property
+        ''' <summary>The decimals a numeric field keeps.</summary>
+        Public Property Scale As Integer
         Public ReadOnly Property Name As String Implements IField.Name
             Get
                 Return m_name
@@ -26,7 +52,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return m_type
             End Get
         End Property
-        Public ReadOnly Property Length As Integer
+        Public Property Length As Integer
     End Class
 
     Public Class Fields
@@ -188,7 +214,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     ''' <summary>A feature class in memory: fields, records by object id, and the shapefile it was
     ''' read from (if any).</summary>
     Public Class FeatureClass
-        Implements IFeatureClass, IGeoDataset, IDataset, ITable
+        Implements IFeatureClass, IGeoDataset, IDataset, ITable, IClass
 
         Private ReadOnly m_name As String
         Private ReadOnly m_shapeType As esriGeometryType
@@ -220,6 +246,16 @@ Namespace ESRI.ArcGIS.Geodatabase
                 ReDim Preserve v(m_fields.List.Count - 1)
                 m_records(key) = v
             Next
+        End Sub
+
+        ''' <summary>A schema change: existing features get a null value, and a class read from a
+        ''' shapefile is written back at once.</summary>
+        Private Sub AddFieldToClass(ByVal Field As IField) Implements IClass.AddField
+            AddField(DirectCast(Field, Field))
+            For Each v In m_records.Values
+                v(v.Length - 1) = DBNull.Value
+            Next
+            If SourcePath IsNot Nothing Then ShapefileIO.Save(Me, SourcePath)
         End Sub
 
         Public ReadOnly Property Name As String Implements IDataset.Name
