@@ -159,7 +159,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub RefreshEditState()
+        Private Sub RefreshEditState() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_EditorEnabled = GeoHelper.GetEditState(ResourceStrings.ResolveResString(4537))
             Catch exc As Exception
@@ -167,7 +167,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub UpdateEditState()
+        Private Sub UpdateEditState() Handles m_pEditorEvents.OnStopEditing
             Try
                 m_EditorEnabled = GeoHelper.GetEditState(ResourceStrings.ResolveResString(4537))
             Catch exc As Exception
@@ -175,7 +175,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub ActiveView_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+        Private Sub ActiveView_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
                 ' Refresh causes another draw. m_SnapType is moved off the value of resource 94,
                 ' so the next AfterDraw does not refresh again.

@@ -175,7 +175,7 @@ Namespace EvdaTo
         ''' <summary>
         ''' If the check fails, the tool is disabled before the error is shown.
         ''' </summary>
-        Private Sub copydata()
+        Private Sub copydata() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 
@@ -190,7 +190,7 @@ Namespace EvdaTo
         ''' <summary>
         ''' Unlike copydata, a failure here keeps the previous enabled value.
         ''' </summary>
-        Private Sub SDECopyData()
+        Private Sub SDECopyData() Handles m_pEditorEvents.OnStopEditing
             Try
                 m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 

@@ -112,7 +112,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
         End Get
     End Property
 
-    Private Sub ETCogoSelectGetTraverse_OnUpdateState()
+    Private Sub ETCogoSelectGetTraverse_OnUpdateState() Handles m_pEditorEvents.OnStartEditing
         Try
             ' A failed connection check disables the tool here, while the solution explorer
             ' handler below keeps the previous state on failure.
@@ -124,7 +124,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
         End Try
     End Sub
 
-    Private Sub ETCogoSelectGetTraverse_OnSolutionExplorerChange()
+    Private Sub ETCogoSelectGetTraverse_OnSolutionExplorerChange() Handles m_pEditorEvents.OnStopEditing
         Try
             m_enbl = GeoHelper.SetConnection(ResourceStrings.GetETString(4537))
         Catch ex As Exception
@@ -135,7 +135,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
     End Sub
 
 
-    Private Sub ETCogoSelectGetTraverse_OnAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ETCogoSelectGetTraverse_OnAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             ' The stored name is changed right after the refresh, so the next draw does not

@@ -129,7 +129,7 @@ Public NotInheritable Class ETCogoSetStart
         End Get
     End Property
 
-    Private Sub UpdateEnabledState()
+    Private Sub UpdateEnabledState() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.CheckFeatureExists(ResourceStrings.GetString(4537))
         Catch ex As Exception
@@ -137,7 +137,7 @@ Public NotInheritable Class ETCogoSetStart
         End Try
     End Sub
 
-    Private Sub UpdateEnabledStateAlt()
+    Private Sub UpdateEnabledStateAlt() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.CheckFeatureExists(ResourceStrings.GetString(4537))
         Catch ex As Exception
@@ -145,7 +145,7 @@ Public NotInheritable Class ETCogoSetStart
         End Try
     End Sub
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_sDragState = ResourceStrings.GetString(94) Then    ' Finished the dragging
                 m_pActiveView.Refresh()

@@ -125,7 +125,7 @@ Public NotInheritable Class ETCogoStart
     ''' so the next click builds a new one. On failure the command is disabled and the error is
     ''' reported.
     ''' </summary>
-    Private Sub CheckSentry()
+    Private Sub CheckSentry() Handles m_pEditorEvents.OnStartEditing
         Dim sRecord() As String
         Try
             CmdEnabled = GeoHelper.da(ResourceStrings.atr(4537))
@@ -145,7 +145,7 @@ Public NotInheritable Class ETCogoStart
     ''' Same as CheckSentry, except that a failure leaves CmdEnabled unchanged and ends the message
     ''' with a different resource string.
     ''' </summary>
-    Private Sub CheckSentry_1()
+    Private Sub CheckSentry_1() Handles m_pEditorEvents.OnStopEditing
         Dim sRecord() As String
         Try
             CmdEnabled = GeoHelper.da(ResourceStrings.atr(4537))

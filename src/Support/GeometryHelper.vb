@@ -348,30 +348,41 @@ Namespace Support
         End Function
 
         ''' <summary>
-        ''' Lists the courses of a shape in the traverse window's grid, one row each: its number,
-        ''' its azimuth, the ID of its end vertex in column lIDCol and its length in column
-        ''' lMeasCol. False for a shape without courses.
+        ''' The window's linear or angular precision box as a number of decimals, 2 when it holds
+        ''' none.
+        ''' </summary>
+        Private Function Decimals(ByVal pBox As System.Windows.Forms.TextBox) As Integer
+            If IsNumeric(pBox.Text) Then Return CInt(pBox.Text)
+            Return 2
+        End Function
+
+        ''' <summary>
+        ''' Loads the courses of a shape into the traverse window: its first vertex becomes the
+        ''' start point and each course a direction-distance line in the window's direction type
+        ''' and units, to the window's precisions, so that the window rebuilds the shape. The
+        ''' window's grid has no ID or measure column, so lIDCol and lMeasCol name none. False for a
+        ''' shape without courses.
         ''' </summary>
         Public Function GetTraverseInformation(ByVal pGeo As IGeometry, ByVal lIDCol As Integer, ByVal lMeasCol As Integer) As Boolean
             Dim pCourses As List(Of IPoint()) = Courses(pGeo)
             If pCourses.Count = 0 Then Return False
-            ' Late-bound: the grid belongs to the traverse window.
-            Dim pWindow As Object = MapSession.MapHandler
+            Dim pWindow As TraverseForm = MapSession.MapHandler
+            Dim sSep As String = ResourceStrings.GetString(20923)
+            pWindow.LabXStart.Text = pCourses(0)(0).X
+            pWindow.LabYStart.Text = pCourses(0)(0).Y
             For i As Integer = 0 To pCourses.Count - 1
                 Dim pLine As ISegment = NewLine(pCourses(i)(0).X, pCourses(i)(0).Y, pCourses(i)(1).X, pCourses(i)(1).Y)
-                Dim iRow As Integer = pWindow.dgTraverse.Rows.Add()
-                Dim pCells As Object = pWindow.dgTraverse.Rows(iRow).Cells
-                pCells(0).Value = i + 1
-                pCells(1).Value = MapHelpers.GetLineAzimuth(pLine)
-                pCells(lIDCol).Value = pCourses(i)(1).ID
-                pCells(lMeasCol).Value = pLine.Length
+                Dim sDir As String = AzimuthToDirection(MapHelpers.GetLineAzimuth(pLine), pWindow.CmbDirType.Text, pWindow.CmbAngType.Text, Decimals(pWindow.TxtAPrec))
+                pWindow.flexiAddCourse(ResourceStrings.GetString(5673) & sSep & ResourceStrings.GetString(67068) & sSep & sDir & sSep & sSep & _
+                    Math.Round(pLine.Length, Decimals(pWindow.TxtLPrec)), pWindow.CmbDirType.Text & sSep & pWindow.CmbAngType.Text)
             Next
             Return True
         End Function
 
         ''' <summary>
-        ''' Shows the azimuth of the course of pGeo nearest to pOnePnt (map coordinates), rounded
-        ''' to lAnglePrecision decimals. False when the shape has no courses.
+        ''' Shows the direction of the course of pGeo nearest to pOnePnt (map coordinates) in the
+        ''' traverse window's direction box, in its direction type and units with lAnglePrecision
+        ''' decimals. False when the shape has no courses.
         ''' </summary>
         Public Function ShowSegmentDirection(ByVal pGeo As IGeometry, ByVal pOnePnt As IPoint, ByVal lAnglePrecision As Integer) As Boolean
             Dim pCourses As List(Of IPoint()) = Courses(pGeo)
@@ -390,7 +401,8 @@ Namespace Support
                     pNearest = pLine
                 End If
             Next
-            MsgBox(FormatNumber(MapHelpers.GetLineAzimuth(pNearest), lAnglePrecision))
+            Dim pWindow As TraverseForm = MapSession.MapHandler
+            pWindow.TxtS1.Text = AzimuthToDirection(MapHelpers.GetLineAzimuth(pNearest), pWindow.CmbDirType.Text, pWindow.CmbAngType.Text, lAnglePrecision)
             Return True
         End Function
 
