@@ -290,6 +290,9 @@ Partial Friend Module MapHelpers
     Public Function GetRowTime(ByVal pFeatureClass As IFeatureClass) As Double
         Return ET_GetFeatureCount(pFeatureClass)
     End Function
+    Public Function ET_GetViewedHeight(ByVal pFeatureClass As IFeatureClass) As Double
+        Return ET_GetFeatureCount(pFeatureClass)
+    End Function
 
     ''' <summary>
     ''' A count as a whole number (the callers take one off for the last index).
@@ -298,6 +301,9 @@ Partial Friend Module MapHelpers
         Return CInt(dCount)
     End Function
     Public Function GetRowCount(ByVal dCount As Double) As Integer
+        Return CInt(dCount)
+    End Function
+    Public Function ET_GetImaxRef(ByVal dCount As Double) As Integer
         Return CInt(dCount)
     End Function
 
@@ -448,6 +454,9 @@ Partial Friend Module MapHelpers
     ''' </summary>
     Public Function ETArea(ByVal pEnv As IEnvelope) As Double
         Return pEnv.Width * pEnv.Height
+    End Function
+    Public Function ET_GetTotalArea(ByVal pEnv As IEnvelope) As Double
+        Return ETArea(pEnv)
     End Function
 
     ''' <summary>

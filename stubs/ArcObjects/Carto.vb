@@ -477,6 +477,7 @@ Namespace ESRI.ArcGIS.Carto
         End Sub
 
         Public Sub SelectionChanged() Implements ISelectionEvents.SelectionChanged
+            ESRI.ArcGIS.Editor.Editor.FireSelectionChanged()
             Refresh()
         End Sub
     End Class

@@ -61,6 +61,7 @@ Namespace ESRI.ArcGIS.Editor
         Public Event OnCurrentLayerChanged()
         Public Event OnCurrentTaskChanged()
         Public Event OnSetSnapping()
+        Public Event OnSelectionChanged()
 
         Private Enum Happening
             StartEditing
@@ -68,6 +69,7 @@ Namespace ESRI.ArcGIS.Editor
             StartOperation
             StopOperation
             CurrentLayerChanged
+            SelectionChanged
         End Enum
 
         Public Sub New()
@@ -95,6 +97,11 @@ Namespace ESRI.ArcGIS.Editor
             Next
         End Sub
 
+        ''' <summary>The map's selection changed (ISelectionEvents.SelectionChanged).</summary>
+        Friend Shared Sub FireSelectionChanged()
+            Fire(Happening.SelectionChanged)
+        End Sub
+
         Private Sub Raise(ByVal what As Happening)
             Select Case what
                 Case Happening.StartEditing : RaiseEvent OnStartEditing()
@@ -102,6 +109,7 @@ Namespace ESRI.ArcGIS.Editor
                 Case Happening.StartOperation : RaiseEvent OnStartOperation()
                 Case Happening.StopOperation : RaiseEvent OnStopOperation()
                 Case Happening.CurrentLayerChanged : RaiseEvent OnCurrentLayerChanged()
+                Case Happening.SelectionChanged : RaiseEvent OnSelectionChanged()
             End Select
         End Sub
 

@@ -1096,7 +1096,7 @@ Namespace ESRI.ArcGIS.Geometry
             For i = 0 To rings.Count - 1
                 Dim container = -1
                 For j = i - 1 To 0 Step -1
-                    If NetTopologySuite.Algorithm.PointLocation.IsInRing(rings(i).Coordinates(0), rings(j).Coordinates) Then container = j : Exit For
+                    If rings(i).Coordinates.Any(Function(c) NetTopologySuite.Algorithm.PointLocation.LocateInRing(c, rings(j).Coordinates) = NG.Location.Interior) Then container = j : Exit For
                 Next
                 Dim shell = container < 0 OrElse Not isShell(container)
                 isShell.Add(shell)
