@@ -104,7 +104,7 @@ Public NotInheritable Class ETBuildPolygons
             Enabled = m_bEnabled
         End Get
     End Property
-    Private Sub ETchangedDataSetting()
+    Private Sub ETchangedDataSetting() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(cConst.csOutLinkerActivatedIsSet, False, False)
         Catch
@@ -114,7 +114,7 @@ Public NotInheritable Class ETBuildPolygons
         End Try
     End Sub ''ETchangedDataSetting
 
-    Private Sub ETchangedDataStart()
+    Private Sub ETchangedDataStart() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(cConst.csOutLinkerActivatedIsSet, False, False)
         Catch ex As Exception

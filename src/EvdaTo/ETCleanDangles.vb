@@ -169,7 +169,7 @@ Public NotInheritable Class ETCleanDangles
     ''' <summary>
     ''' On failure this disables the tool, while updateEnabled keeps the previous value.
     ''' </summary>
-    Private Sub evaluateEnabled()
+    Private Sub evaluateEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_pActiveViewEvents_Enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
         Catch ex As Exception
@@ -177,7 +177,7 @@ Public NotInheritable Class ETCleanDangles
             Dim result As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546), , Nothing)
         End Try
     End Sub
-    Private Sub updateEnabled()
+    Private Sub updateEnabled() Handles m_pEditorEvents.OnStopEditing
         Try
             m_pActiveViewEvents_Enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
         Catch ex As Exception
@@ -196,7 +196,7 @@ Public NotInheritable Class ETCleanDangles
     Private m_mouseY As Integer
     Private m_tracking As Boolean
 
-    Private Sub refreshAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub refreshAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' This is a one-shot refresh: switching m_viewType afterwards stops the refresh from
             ' triggering again on every draw.

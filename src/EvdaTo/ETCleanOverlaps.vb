@@ -141,7 +141,7 @@ Namespace EvdaTo
         ''' Reads the enabling registry flag. On any error the tool is disabled before the message
         ''' is shown.
         ''' </summary>
-        Private Sub CheckIfEditingStarted()
+        Private Sub CheckIfEditingStarted() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_IsEnabled = GeoHelper.ETGetRegistryKey(ResourceStrings.GetString(2053), False, False)
             Catch ex As Exception
@@ -154,7 +154,7 @@ Namespace EvdaTo
         ''' <summary>
         ''' Same registry read, but on error m_IsEnabled keeps its previous value.
         ''' </summary>
-        Private Sub CheckIfEditingStarted2()
+        Private Sub CheckIfEditingStarted2() Handles m_pEditorEvents.OnStopEditing
             Try
                 m_IsEnabled = GeoHelper.ETGetRegistryKey(ResourceStrings.GetString(2053), False, False)
             Catch ex As Exception

@@ -109,7 +109,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub CheckIfEditingStarted()
+        Private Sub CheckIfEditingStarted() Handles m_pEditorEvents.OnStartEditing
             Try
                 ' On error the command is disabled before the message is shown.
                 m_IsEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053))
@@ -119,7 +119,7 @@ Namespace EvdaTo
                 Reply = MsgBox(ResourceStrings.GetString(339) + CStr(Err.Number) + ResourceStrings.GetString(352) + Err.Description + ResourceStrings.GetString(357) + Err.Source + ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly)
             End Try
         End Sub
-        Private Sub CheckIfEditingStarted2()
+        Private Sub CheckIfEditingStarted2() Handles m_pEditorEvents.OnStopEditing
             Try
                 ' On error m_IsEnabled keeps its previous value.
                 m_IsEnabled = GeoHelper.ETGetRegistryKey(ResourceStrings.GetString(2053), False, False)

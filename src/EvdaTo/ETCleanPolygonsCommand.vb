@@ -121,10 +121,10 @@ Public NotInheritable Class ETCleanPolygonsCommand
     End Get
   End Property
 
-  Private Sub CheckSelected()
+  Private Sub CheckSelected() Handles m_pEditorEvents.OnStartEditing
 
     Try
-      m_pEnabled = CheckLayerSelection(GetString(2053))
+      m_pEnabled = CheckLicense(GetString(2053))
     Catch
       ' If the check fails, the command is disabled rather than left in its previous state.
       m_pEnabled = False
@@ -132,10 +132,10 @@ Public NotInheritable Class ETCleanPolygonsCommand
     End Try
   End Sub
 
-  Private Sub CheckToolbar()
+  Private Sub CheckToolbar() Handles m_pEditorEvents.OnStopEditing
 
     Try
-      m_pEnabled = CheckToolAdded(GetString(2053), False, False)
+      m_pEnabled = CheckLicense(GetString(2053), False, False)
     Catch
       ' Unlike CheckSelected, a failure here leaves m_pEnabled as it was.
       MsgBox(GetString(339) & Err.Number & GetString(352) & Err.Description & GetString(357) & Err.Source & GetString(4629))

@@ -119,10 +119,10 @@ Public NotInheritable Class ETCleanPolylinesCommand
     End Get
   End Property
 
-  Private Sub CheckSelected()
+  Private Sub CheckSelected() Handles m_pEditorEvents.OnStartEditing
 
     Try
-      m_pEnabled = CheckLayerSelection(GetString(3078))
+      m_pEnabled = CheckLicense(GetString(3078))
     Catch
       ' If the check fails, the command is disabled.
       m_pEnabled = False
@@ -130,9 +130,9 @@ Public NotInheritable Class ETCleanPolylinesCommand
     End Try
   End Sub
 
-  Private Sub CheckToolbar()
+  Private Sub CheckToolbar() Handles m_pEditorEvents.OnStopEditing
     Try
-      m_pEnabled = CheckToolAdded(GetString(3078), False, False)
+      m_pEnabled = CheckLicense(GetString(3078), False, False)
     Catch
       ' A failure here leaves m_pEnabled unchanged.
       MsgBox(GetString(339) & Err.Number & GetString(352) & Err.Description & GetString(357) & Err.Source & GetString(4629))

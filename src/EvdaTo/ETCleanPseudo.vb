@@ -133,7 +133,7 @@ Namespace EvdaTo
         ''' checkLicense
         ''' </summary>
         ''' <remarks></remarks>
-        Private Sub CheckLicense()
+        Private Sub CheckLicense() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_toolEnabled = GeoHelper.IsLicensed(ResourceStrings.GetString(3078))
             Catch
@@ -147,7 +147,7 @@ Namespace EvdaTo
         ''' checkLicense
         ''' </summary>
         ''' <remarks></remarks>
-        Private Sub m_pEditorEvents_OnSelectionChanged()
+        Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
             Try
                 ' The license is re-checked on every selection change. A failure keeps the
                 ' previous enabled state and only reports the error.
@@ -157,7 +157,7 @@ Namespace EvdaTo
             End Try
         End Sub
 
-        Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+        Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
                 ' After refreshing, the state is switched away from the refresh value. Without
                 ' that, the redraw that Refresh causes would raise AfterDraw again and refresh in

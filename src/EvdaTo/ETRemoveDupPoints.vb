@@ -134,7 +134,7 @@ Public NotInheritable Class ETRemoveDupPoints
     ''' 连续编辑时工具是否可用
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub RefreshEnabled()
+    Private Sub RefreshEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             p_Enable = GeoHelper.CheckLicense(ResourceStrings.GetText(1146))
         Catch ex As Exception
@@ -147,7 +147,7 @@ Public NotInheritable Class ETRemoveDupPoints
         End Try
     End Sub
 
-    Private Sub RefreshAll()
+    Private Sub RefreshAll() Handles m_pEditorEvents.OnStopEditing
         Try
             p_Enable = GeoHelper.CheckLicense(ResourceStrings.GetText(1146))
         Catch ex As Exception
@@ -158,7 +158,7 @@ Public NotInheritable Class ETRemoveDupPoints
         End Try
     End Sub
 
-    Private Sub pScreenDisplay_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub pScreenDisplay_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The flag allows one refresh per request. Resetting it keeps the redraw caused by
             ' Refresh from refreshing again.

@@ -146,7 +146,7 @@ Public NotInheritable Class ETRemoveDupPolylines
         End Get
     End Property
 
-    Private Sub initStius()
+    Private Sub initStius() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(TXT_REMOVE_DUP_POLYLINE_MSG)
 
@@ -159,7 +159,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     End Sub
 
-    Private Sub initStius1()
+    Private Sub initStius1() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(TXT_REMOVE_DUP_POLYLINE_MSG)
 
@@ -169,7 +169,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     End Sub
 
 
-    Private Sub glRefresh_Info(ByVal hDC As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub glRefresh_Info(ByVal hDC As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             ' The "Fast" flag allows a single refresh. Clearing it stops the next draw from

@@ -122,7 +122,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     End Property
 
 
-    Private Sub GetViewStatus()
+    Private Sub GetViewStatus() Handles m_pEditorEvents.OnStartEditing
 
         Try
 
@@ -136,7 +136,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     End Sub
 
 
-    Private Sub Check4Lic()
+    Private Sub Check4Lic() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.TextStr(3078))
@@ -147,7 +147,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     End Sub
 
 
-    Private Sub Check4MapChange(ByVal Display As IDisplay, ByVal viewDrawPhase As esriViewDrawPhase)
+    Private Sub Check4MapChange(ByVal Display As IDisplay, ByVal viewDrawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refresh only once per pending status; switching sondStatus stops later draw events
             ' from refreshing again.

@@ -127,7 +127,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
         End Get
     End Property
 
-    Private Sub GetDocumentPermissions()
+    Private Sub GetDocumentPermissions() Handles m_pEditorEvents.OnStartEditing
 
         Try
 
@@ -145,7 +145,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
 
     End Sub
 
-    Private Sub GetDocumentPermissions_old()
+    Private Sub GetDocumentPermissions_old() Handles m_pEditorEvents.OnStopEditing
 
         Try
 

@@ -137,7 +137,7 @@ ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
         End Get
     End Property
 
-    Private Sub CheckEdit_State_Started()
+    Private Sub CheckEdit_State_Started() Handles m_pEditorEvents.OnStartEditing
         ' -- Called for the OnEditorStartedEditingClass event
         Try
             ''Enable or Disable the Control according to the current Edit State
@@ -150,7 +150,7 @@ ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
         End Try
     End Sub
 
-    Private Sub CheckEdit_State_Stopped()
+    Private Sub CheckEdit_State_Stopped() Handles m_pEditorEvents.OnStopEditing
         Try
             ''Enable or Disable the Control according to the current Edit State
             m_bEnabled = GeoHelper.ETGetEditState(ResourceStrings.GetString(3078))
