@@ -33,7 +33,7 @@ Namespace GenFunRuntime
         Public Function ET_SelectAndIntersectRun(ByVal pLayer As IFeatureLayer, ByVal pCursor As IFeatureCursor, ByVal lCount As Integer, ByVal pInvalidArea As IInvalidArea, ByVal dTolerance As Double, ByVal bAddressOver As Boolean, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_SelectAndIntersectRun
             Try
                 If pCursor Is Nothing OrElse pLayer.FeatureClass.ShapeType <> esriGeometryType.esriGeometryPolyline Then Return False
-                SplitLines(FeaturesOf(pCursor), pLayer.FeatureClass, dTolerance, bAddressOver, pInvalidArea)
+                TopologySteps.SplitLines(FeaturesOf(pCursor), pLayer.FeatureClass, dTolerance, bAddressOver, pInvalidArea)
                 Return True
             Catch
                 Return False
@@ -53,7 +53,7 @@ Namespace GenFunRuntime
                 For Each pFeature In FeaturesOf(pFeatureClass.Search(FilterOf(pGeometry, pFeatureClass), False))
                     Dim pLine = TryCast(pFeature.Shape, IPolyline)
                     If pLine Is Nothing OrElse pLine.IsEmpty OrElse pLine.IsClosed OrElse pLine.Length >= dDangleTol Then Continue For
-                    If FeaturesAt(pFeatureClass, pLine.FromPoint, dTol, pFeature.OID).Count = 0 OrElse FeaturesAt(pFeatureClass, pLine.ToPoint, dTol, pFeature.OID).Count = 0 Then pDangles.Add(pFeature)
+                    If TopologySteps.FeaturesAt(pFeatureClass, pLine.FromPoint, dTol, pFeature.OID).Count = 0 OrElse TopologySteps.FeaturesAt(pFeatureClass, pLine.ToPoint, dTol, pFeature.OID).Count = 0 Then pDangles.Add(pFeature)
                 Next
                 For Each pFeature In pDangles
                     pFeature.Delete()
@@ -89,7 +89,7 @@ Namespace GenFunRuntime
                 Dim pTaken As IGeometry = Nothing
                 For Each pFeature In pFeatures
                     Dim pShape As IGeometry = pFeature.ShapeCopy
-                    If pTaken IsNot Nothing AndAlso HasArea(CType(pShape, ITopologicalOperator).Intersect(pTaken, esriGeometryDimension.esriGeometry2Dimension)) Then
+                    If pTaken IsNot Nothing AndAlso TopologySteps.HasArea(CType(pShape, ITopologicalOperator).Intersect(pTaken, esriGeometryDimension.esriGeometry2Dimension)) Then
                         pInvalidArea.Add(pFeature)
                         Dim pRest As IGeometry = CType(pShape, ITopologicalOperator).Difference(pTaken)
                         If pRest.IsEmpty Then
@@ -118,7 +118,7 @@ Namespace GenFunRuntime
         Public Function ET_TopoCleanPg(ByVal pFC As IFeatureClass, ByVal dTotalArea As Double, ByVal iMaxRef As Short, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_TopoCleanPg
             Try
                 If pFC.ShapeType <> esriGeometryType.esriGeometryPolygon Then Return False
-                Dim dTol As Double = FuzzyOf(pFC)
+                Dim dTol As Double = TopologySteps.FuzzyOf(pFC)
                 Dim pFeatures = FeaturesOf(pFC.Search(Nothing, False)).Where(Function(f) f.Shape IsNot Nothing AndAlso Not f.Shape.IsEmpty).ToList()
                 For i = 0 To pFeatures.Count - 1
                     For j = i + 1 To pFeatures.Count - 1
@@ -126,10 +126,10 @@ Namespace GenFunRuntime
                         Dim pFirst As ITopologicalOperator = pFeatures(i).Shape, pLater As IGeometry = pFeatures(j).Shape
                         If CType(pFirst, IRelationalOperator).Disjoint(pLater) Then Continue For
                         Dim pOverlap As IGeometry = pFirst.Intersect(pLater, esriGeometryDimension.esriGeometry2Dimension)
-                        If IsSliver(pFirst.SymmetricDifference(pLater), dTol) Then
+                        If TopologySteps.IsSliver(pFirst.SymmetricDifference(pLater), dTol) Then
                             pFeatures(j).Delete()
                             pFeatures(j) = Nothing
-                        ElseIf HasArea(pOverlap) AndAlso IsSliver(pOverlap, dTol) Then
+                        ElseIf TopologySteps.HasArea(pOverlap) AndAlso TopologySteps.IsSliver(pOverlap, dTol) Then
                             pFeatures(j).Shape = CType(pLater, ITopologicalOperator).Difference(pFirst)
                             pFeatures(j).Store()
                         End If
@@ -151,31 +151,16 @@ Namespace GenFunRuntime
         Public Function ET_TopoCleanPl(ByVal pFC As IFeatureClass, ByVal dTotalArea As Double, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_TopoCleanPl
             Try
                 If pFC.ShapeType <> esriGeometryType.esriGeometryPolyline Then Return False
-                Dim dTol As Double = FuzzyOf(pFC)
-                DeleteNearDuplicateLines(pFC, dTol)
-                SplitLines(FeaturesOf(pFC.Search(Nothing, False)), pFC, dTol, True, Nothing)
-                DeleteNearDuplicateLines(pFC, dTol)
+                Dim dTol As Double = TopologySteps.FuzzyOf(pFC)
+                TopologySteps.DeleteNearDuplicateLines(pFC, dTol)
+                TopologySteps.SplitLines(FeaturesOf(pFC.Search(Nothing, False)), pFC, dTol, True, Nothing)
+                TopologySteps.DeleteNearDuplicateLines(pFC, dTol)
                 CType(MapOf(pApp), IActiveView).Refresh()
                 Return True
             Catch
                 Return False
             End Try
         End Function
-
-        ''' <summary>Deletes each line of the class no longer than dTol, or lying within dTol of a
-        ''' line stored before it while that lies within dTol of it.</summary>
-        Private Shared Sub DeleteNearDuplicateLines(ByVal pFC As IFeatureClass, ByVal dTol As Double)
-            Dim pKept As New List(Of IGeometry)
-            For Each pFeature In FeaturesOf(pFC.Search(Nothing, False))
-                Dim pLine As IPolyline = pFeature.Shape
-                Dim pNear As IRelationalOperator = CType(pLine, ITopologicalOperator).Buffer(dTol)
-                If pLine.Length <= dTol OrElse pKept.Any(Function(k) pNear.Contains(k) AndAlso CType(CType(k, ITopologicalOperator).Buffer(dTol), IRelationalOperator).Contains(pLine)) Then
-                    pFeature.Delete()
-                Else
-                    pKept.Add(pLine)
-                End If
-            Next
-        End Sub
 
         ''' <summary>
         ''' Removes the pseudo nodes inside pEnv of the cursor's lines: where the ends of exactly
@@ -195,19 +180,19 @@ Namespace GenFunRuntime
                     bJoined = False
                     For Each oid In oids.ToList()
                         Dim pFeature As IFeature = pFC.GetFeature(oid)
-                        If Not IsOpenLine(pFeature.Shape) Then Continue For
+                        If Not TopologySteps.IsOpenLine(pFeature.Shape) Then Continue For
                         Dim pLine As IPolyline = pFeature.Shape
                         For Each pNode In {pLine.FromPoint, pLine.ToPoint}
                             If pEnv IsNot Nothing AndAlso Not CType(pEnv, IRelationalOperator).Contains(pNode) Then Continue For
-                            Dim pOthers = FeaturesAt(pFC, pNode, dTol, oid)
-                            If pOthers.Count <> 1 OrElse Not IsOpenLine(pOthers(0).Shape) Then Continue For
+                            Dim pOthers = TopologySteps.FeaturesAt(pFC, pNode, dTol, oid)
+                            If pOthers.Count <> 1 OrElse Not TopologySteps.IsOpenLine(pOthers(0).Shape) Then Continue For
                             Dim pOther As IFeature = pOthers(0)
                             Dim pOtherLine As IPolyline = pOther.ShapeCopy
-                            Dim bOtherStarts As Boolean = Near(pOtherLine.FromPoint, pNode, dTol)
-                            If bOtherStarts = Near(pOtherLine.ToPoint, pNode, dTol) Then Continue For
+                            Dim bOtherStarts As Boolean = TopologySteps.Near(pOtherLine.FromPoint, pNode, dTol)
+                            If bOtherStarts = TopologySteps.Near(pOtherLine.ToPoint, pNode, dTol) Then Continue For
                             If lFieldIndex >= 0 AndAlso Not Object.Equals(pFeature.Value(lFieldIndex), pOther.Value(lFieldIndex)) Then Continue For
                             Dim pFirst As IPolyline = pFeature.ShapeCopy
-                            If Near(pFirst.FromPoint, pNode, dTol) Then pFirst.ReverseOrientation()
+                            If TopologySteps.Near(pFirst.FromPoint, pNode, dTol) Then pFirst.ReverseOrientation()
                             If Not bOtherStarts Then pOtherLine.ReverseOrientation()
                             Dim pJoined As IPointCollection = pFirst
                             Dim pRest As IPointCollection = pOtherLine
@@ -249,13 +234,13 @@ Namespace GenFunRuntime
                     If TypeOf pFeature.Shape Is IPolygon Then pLines.Add(CType(pFeature.Shape, ITopologicalOperator).Boundary)
                     If TypeOf pFeature.Shape Is IPolyline Then pLines.Add(pFeature.Shape)
                 Next
-                For Each pLoop In ClosedLoopsOf(pLines)
-                    If IsSliver(pLoop, dValue) Then Continue For
+                For Each pLoop In TopologySteps.ClosedLoopsOf(pLines)
+                    If TopologySteps.IsSliver(pLoop, dValue) Then Continue For
                     Dim pExisting = FeaturesOf(pTarget.Search(FilterOf(pLoop, pTarget), False))
                     If pExisting.Any(Function(f) CType(f.Shape, IRelationalOperator).Equals(pLoop)) Then Continue For
                     Dim pShape As IGeometry = pLoop
                     For Each pFeature In pExisting
-                        If Not HasArea(CType(pFeature.Shape, ITopologicalOperator).Intersect(pShape, esriGeometryDimension.esriGeometry2Dimension)) Then Continue For
+                        If Not TopologySteps.HasArea(CType(pFeature.Shape, ITopologicalOperator).Intersect(pShape, esriGeometryDimension.esriGeometry2Dimension)) Then Continue For
                         If iPriority < 0 Then
                             pShape = CType(pShape, ITopologicalOperator).Difference(pFeature.Shape)
                         Else
@@ -294,7 +279,7 @@ Namespace GenFunRuntime
                 For Each pFeature In FeaturesOf(pCursor)
                     If pFC.ShapeType = esriGeometryType.esriGeometryPoint Then
                         Dim pPoint As IPoint = pFeature.Shape
-                        If pKept.Any(Function(k) Near(k, pPoint, dFuzzy)) Then
+                        If pKept.Any(Function(k) TopologySteps.Near(k, pPoint, dFuzzy)) Then
                             pInvalidArea.Add(pFeature)
                             pFeature.Delete()
                         Else
@@ -316,7 +301,7 @@ Namespace GenFunRuntime
                         Dim iLeast As Integer = If(TypeOf pPart Is IRing, 4, If(TypeOf pPart Is IPath, 2, 1))
                         Dim i As Integer = 1
                         While i < pPart.PointCount
-                            If pPart.PointCount > iLeast AndAlso Near(pPart.Point(i - 1), pPart.Point(i), dFuzzy) Then
+                            If pPart.PointCount > iLeast AndAlso TopologySteps.Near(pPart.Point(i - 1), pPart.Point(i), dFuzzy) Then
                                 pPart.RemovePoints(i, 1)
                                 bChanged = True
                             Else
@@ -388,40 +373,6 @@ Namespace GenFunRuntime
             Return pFilter
         End Function
 
-        ''' <summary>The features of the class, other than the one with object id iSkipOid, lying
-        ''' within dTol of the point.</summary>
-        Private Shared Function FeaturesAt(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint, ByVal dTol As Double, ByVal iSkipOid As Integer) As List(Of IFeature)
-            Dim pEnv As IEnvelope = pPoint.Envelope
-            pEnv.Expand(dTol, dTol, False)
-            Return FeaturesOf(pFC.Search(FilterOf(pEnv, pFC), False)).Where(Function(f) f.OID <> iSkipOid AndAlso CType(f.Shape, IProximityOperator).ReturnDistance(pPoint) <= dTol).ToList()
-        End Function
-
-        Private Shared Function Near(ByVal pA As IPoint, ByVal pB As IPoint, ByVal dTol As Double) As Boolean
-            Return CType(pA, IProximityOperator).ReturnDistance(pB) <= dTol
-        End Function
-
-        ''' <summary>A line of one part whose ends differ.</summary>
-        Private Shared Function IsOpenLine(ByVal pShape As IGeometry) As Boolean
-            Return TypeOf pShape Is IPolyline AndAlso Not pShape.IsEmpty AndAlso CType(pShape, IGeometryCollection).GeometryCount = 1 AndAlso Not CType(pShape, ICurve).IsClosed
-        End Function
-
-        ''' <summary>The Fuzzy setting, or the class's XY tolerance when the setting is 0 or less.</summary>
-        Private Shared Function FuzzyOf(ByVal pFC As IFeatureClass) As Double
-            If SettingsAccessor.Settings.Fuzzy > 0 Then Return SettingsAccessor.Settings.Fuzzy
-            Return MapHelpers.GetXYTolerance(pFC)
-        End Function
-
-        ''' <summary>True for an area no wider on average than dTol (twice its area over its
-        ''' perimeter), and for no area at all.</summary>
-        Private Shared Function IsSliver(ByVal pArea As IGeometry, ByVal dTol As Double) As Boolean
-            If Not HasArea(pArea) Then Return True
-            Return 2 * CType(pArea, IArea).Area / CType(pArea, ICurve).Length <= dTol
-        End Function
-
-        Private Shared Function HasArea(ByVal pArea As IGeometry) As Boolean
-            Return pArea IsNot Nothing AndAlso Not pArea.IsEmpty AndAlso CType(pArea, IArea).Area > 0
-        End Function
-
         ''' <summary>Copies the editable attribute values of one feature to another.</summary>
         Friend Shared Sub CopyAttributes(ByVal pFrom As IFeature, ByVal pTo As IFeature)
             For i = 0 To pFrom.Fields.FieldCount - 1
@@ -430,117 +381,171 @@ Namespace GenFunRuntime
             Next
         End Sub
 
-        ''' <summary>
-        ''' Cuts each line where the others of the list cross or touch it. A line keeps its feature
-        ''' for its first piece; each other piece becomes a new feature of the class, with the
-        ''' line's attributes when bCopyAttributes is set. Cuts closer than dTol to an end of the
-        ''' line or to the cut before are left out.
-        ''' </summary>
-        Private Shared Sub SplitLines(ByVal pFeatures As List(Of IFeature), ByVal pFC As IFeatureClass, ByVal dTol As Double, ByVal bCopyAttributes As Boolean, ByVal pInvalidArea As IInvalidArea)
-            Dim cuts = pFeatures.Select(Function(f) New List(Of Double)).ToList()
-            For i = 0 To pFeatures.Count - 1
-                For j = i + 1 To pFeatures.Count - 1
-                    Dim pA As ITopologicalOperator = pFeatures(i).Shape, pB As IGeometry = pFeatures(j).Shape
-                    If CType(pA, IRelationalOperator).Disjoint(pB) Then Continue For
-                    Dim pMeet As IPointCollection = pA.Intersect(pB, esriGeometryDimension.esriGeometry0Dimension)
-                    For k = 0 To pMeet.PointCount - 1
-                        cuts(i).Add(DistanceAlong(pA, pMeet.Point(k)))
-                        cuts(j).Add(DistanceAlong(pB, pMeet.Point(k)))
+        ''' <summary>The steps the cleaning functions share.</summary>
+        Private NotInheritable Class TopologySteps
+
+            ''' <summary>Deletes each line of the class no longer than dTol, or lying within dTol of a
+            ''' line stored before it while that lies within dTol of it.</summary>
+            Friend Shared Sub DeleteNearDuplicateLines(ByVal pFC As IFeatureClass, ByVal dTol As Double)
+                Dim pKept As New List(Of IGeometry)
+                For Each pFeature In FeaturesOf(pFC.Search(Nothing, False))
+                    Dim pLine As IPolyline = pFeature.Shape
+                    Dim pNear As IRelationalOperator = CType(pLine, ITopologicalOperator).Buffer(dTol)
+                    If pLine.Length <= dTol OrElse pKept.Any(Function(k) pNear.Contains(k) AndAlso CType(CType(k, ITopologicalOperator).Buffer(dTol), IRelationalOperator).Contains(pLine)) Then
+                        pFeature.Delete()
+                    Else
+                        pKept.Add(pLine)
+                    End If
+                Next
+            End Sub
+
+            ''' <summary>The features of the class, other than the one with object id iSkipOid, lying
+            ''' within dTol of the point.</summary>
+            Friend Shared Function FeaturesAt(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint, ByVal dTol As Double, ByVal iSkipOid As Integer) As List(Of IFeature)
+                Dim pEnv As IEnvelope = pPoint.Envelope
+                pEnv.Expand(dTol, dTol, False)
+                Return FeaturesOf(pFC.Search(FilterOf(pEnv, pFC), False)).Where(Function(f) f.OID <> iSkipOid AndAlso CType(f.Shape, IProximityOperator).ReturnDistance(pPoint) <= dTol).ToList()
+            End Function
+
+            Friend Shared Function Near(ByVal pA As IPoint, ByVal pB As IPoint, ByVal dTol As Double) As Boolean
+                Return CType(pA, IProximityOperator).ReturnDistance(pB) <= dTol
+            End Function
+
+            ''' <summary>A line of one part whose ends differ.</summary>
+            Friend Shared Function IsOpenLine(ByVal pShape As IGeometry) As Boolean
+                Return TypeOf pShape Is IPolyline AndAlso Not pShape.IsEmpty AndAlso CType(pShape, IGeometryCollection).GeometryCount = 1 AndAlso Not CType(pShape, ICurve).IsClosed
+            End Function
+
+            ''' <summary>The Fuzzy setting, or the class's XY tolerance when the setting is 0 or less.</summary>
+            Friend Shared Function FuzzyOf(ByVal pFC As IFeatureClass) As Double
+                If SettingsAccessor.Settings.Fuzzy > 0 Then Return SettingsAccessor.Settings.Fuzzy
+                Return MapHelpers.GetXYTolerance(pFC)
+            End Function
+
+            ''' <summary>True for an area no wider on average than dTol (twice its area over its
+            ''' perimeter), and for no area at all.</summary>
+            Friend Shared Function IsSliver(ByVal pArea As IGeometry, ByVal dTol As Double) As Boolean
+                If Not HasArea(pArea) Then Return True
+                Return 2 * CType(pArea, IArea).Area / CType(pArea, ICurve).Length <= dTol
+            End Function
+
+            Friend Shared Function HasArea(ByVal pArea As IGeometry) As Boolean
+                Return pArea IsNot Nothing AndAlso Not pArea.IsEmpty AndAlso CType(pArea, IArea).Area > 0
+            End Function
+
+            ''' <summary>
+            ''' Cuts each line where the others of the list cross or touch it. A line keeps its feature
+            ''' for its first piece; each other piece becomes a new feature of the class, with the
+            ''' line's attributes when bCopyAttributes is set. Cuts closer than dTol to an end of the
+            ''' line or to the cut before are left out.
+            ''' </summary>
+            Friend Shared Sub SplitLines(ByVal pFeatures As List(Of IFeature), ByVal pFC As IFeatureClass, ByVal dTol As Double, ByVal bCopyAttributes As Boolean, ByVal pInvalidArea As IInvalidArea)
+                Dim cuts = pFeatures.Select(Function(f) New List(Of Double)).ToList()
+                For i = 0 To pFeatures.Count - 1
+                    For j = i + 1 To pFeatures.Count - 1
+                        Dim pA As ITopologicalOperator = pFeatures(i).Shape, pB As IGeometry = pFeatures(j).Shape
+                        If CType(pA, IRelationalOperator).Disjoint(pB) Then Continue For
+                        Dim pMeet As IPointCollection = pA.Intersect(pB, esriGeometryDimension.esriGeometry0Dimension)
+                        For k = 0 To pMeet.PointCount - 1
+                            cuts(i).Add(DistanceAlong(pA, pMeet.Point(k)))
+                            cuts(j).Add(DistanceAlong(pB, pMeet.Point(k)))
+                        Next
                     Next
                 Next
-            Next
-            For i = 0 To pFeatures.Count - 1
-                Dim pCurve As ICurve = pFeatures(i).ShapeCopy
-                Dim stops As New List(Of Double) From {0}
-                For Each d In cuts(i).OrderBy(Function(x) x)
-                    If d - stops(stops.Count - 1) > dTol AndAlso pCurve.Length - d > dTol Then stops.Add(d)
-                Next
-                If stops.Count = 1 Then Continue For
-                stops.Add(pCurve.Length)
-                For k = 0 To stops.Count - 2
-                    Dim pPiece As ICurve = Nothing
-                    pCurve.GetSubcurve(stops(k), stops(k + 1), False, pPiece)
-                    Dim pTarget As IFeature = If(k = 0, pFeatures(i), pFC.CreateFeature())
-                    If k > 0 AndAlso bCopyAttributes Then CopyAttributes(pFeatures(i), pTarget)
-                    pTarget.Shape = pPiece
-                    pTarget.Store()
-                    If pInvalidArea IsNot Nothing Then pInvalidArea.Add(pTarget)
-                Next
-            Next
-        End Sub
-
-        Private Shared Function DistanceAlong(ByVal pCurve As ICurve, ByVal pPoint As IPoint) As Double
-            Dim dAlong As Double, dFrom As Double, bRight As Boolean
-            pCurve.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, New ESRI.ArcGIS.Geometry.Point, dAlong, dFrom, bRight)
-            Return dAlong
-        End Function
-
-        ''' <summary>
-        ''' The areas the lines close: the lines are joined into one (which cuts them where they
-        ''' meet) and the faces of that network are traced, turning at each node onto the next line
-        ''' clockwise, which walks a closed face anticlockwise. A face holding other faces gets
-        ''' them cut out as holes.
-        ''' </summary>
-        Private Shared Function ClosedLoopsOf(ByVal pLines As List(Of IGeometry)) As List(Of IGeometry)
-            Dim pLoops As New List(Of IGeometry)
-            If pLines.Count = 0 Then Return pLoops
-            Dim pNetwork As IGeometry = pLines(0)
-            For Each pLine In pLines
-                pNetwork = CType(pNetwork, ITopologicalOperator).Union(pLine)
-            Next
-            ' Each line of the network twice, once each way (a run and its reverse sit side by side).
-            Dim runs As New List(Of IPoint())
-            Dim leaving As New Dictionary(Of String, List(Of Integer))
-            For k = 0 To CType(pNetwork, IGeometryCollection).GeometryCount - 1
-                Dim pPart As IPointCollection = CType(pNetwork, IGeometryCollection).Geometry(k)
-                Dim pts = Enumerable.Range(0, pPart.PointCount).Select(Function(i) pPart.Point(i)).ToArray()
-                If pts.Length < 2 Then Continue For
-                For Each pRun In {pts, Enumerable.Reverse(pts).ToArray()}
-                    If Not leaving.ContainsKey(NodeKey(pRun(0))) Then leaving(NodeKey(pRun(0))) = New List(Of Integer)
-                    leaving(NodeKey(pRun(0))).Add(runs.Count)
-                    runs.Add(pRun)
-                Next
-            Next
-            For Each pList In leaving.Values
-                pList.Sort(Function(a, b) Heading(runs(a)).CompareTo(Heading(runs(b))))
-            Next
-            Dim walked(runs.Count - 1) As Boolean
-            For iStart = 0 To runs.Count - 1
-                If walked(iStart) Then Continue For
-                Dim pRing As IPointCollection = New Polygon
-                Dim dTwiceArea As Double = 0
-                Dim iRun = iStart
-                Do
-                    walked(iRun) = True
-                    Dim pRun = runs(iRun)
-                    For i = 0 To pRun.Length - 2
-                        pRing.AddPoint(pRun(i))
-                        dTwiceArea += pRun(i).X * pRun(i + 1).Y - pRun(i + 1).X * pRun(i).Y
+                For i = 0 To pFeatures.Count - 1
+                    Dim pCurve As ICurve = pFeatures(i).ShapeCopy
+                    Dim stops As New List(Of Double) From {0}
+                    For Each d In cuts(i).OrderBy(Function(x) x)
+                        If d - stops(stops.Count - 1) > dTol AndAlso pCurve.Length - d > dTol Then stops.Add(d)
                     Next
-                    Dim pAround = leaving(NodeKey(pRun(pRun.Length - 1)))
-                    iRun = pAround((pAround.IndexOf(iRun Xor 1) + pAround.Count - 1) Mod pAround.Count)
-                Loop Until walked(iRun)
-                If dTwiceArea <= 0 Then Continue For
-                CType(pRing, IGeometry).SpatialReference = pNetwork.SpatialReference
-                CType(pRing, ITopologicalOperator).Simplify()
-                pLoops.Add(pRing)
-            Next
-            For i = 0 To pLoops.Count - 1
-                For j = 0 To pLoops.Count - 1
-                    If j <> i AndAlso CType(pLoops(j), IRelationalOperator).Within(pLoops(i)) Then pLoops(i) = CType(pLoops(i), ITopologicalOperator).Difference(pLoops(j))
+                    If stops.Count = 1 Then Continue For
+                    stops.Add(pCurve.Length)
+                    For k = 0 To stops.Count - 2
+                        Dim pPiece As ICurve = Nothing
+                        pCurve.GetSubcurve(stops(k), stops(k + 1), False, pPiece)
+                        Dim pTarget As IFeature = If(k = 0, pFeatures(i), pFC.CreateFeature())
+                        If k > 0 AndAlso bCopyAttributes Then CopyAttributes(pFeatures(i), pTarget)
+                        pTarget.Shape = pPiece
+                        pTarget.Store()
+                        If pInvalidArea IsNot Nothing Then pInvalidArea.Add(pTarget)
+                    Next
                 Next
-            Next
-            Return pLoops
-        End Function
+            End Sub
 
-        Private Shared Function NodeKey(ByVal pPoint As IPoint) As String
-            Return pPoint.X.ToString("R") & " " & pPoint.Y.ToString("R")
-        End Function
+            Friend Shared Function DistanceAlong(ByVal pCurve As ICurve, ByVal pPoint As IPoint) As Double
+                Dim dAlong As Double, dFrom As Double, bRight As Boolean
+                pCurve.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, New ESRI.ArcGIS.Geometry.Point, dAlong, dFrom, bRight)
+                Return dAlong
+            End Function
 
-        ''' <summary>The direction a run of points leaves its first point in.</summary>
-        Private Shared Function Heading(ByVal pRun As IPoint()) As Double
-            Return Math.Atan2(pRun(1).Y - pRun(0).Y, pRun(1).X - pRun(0).X)
-        End Function
+            ''' <summary>
+            ''' The areas the lines close: the lines are joined into one (which cuts them where they
+            ''' meet) and the faces of that network are traced, turning at each node onto the next line
+            ''' clockwise, which walks a closed face anticlockwise. A face holding other faces gets
+            ''' them cut out as holes.
+            ''' </summary>
+            Friend Shared Function ClosedLoopsOf(ByVal pLines As List(Of IGeometry)) As List(Of IGeometry)
+                Dim pLoops As New List(Of IGeometry)
+                If pLines.Count = 0 Then Return pLoops
+                Dim pNetwork As IGeometry = pLines(0)
+                For Each pLine In pLines
+                    pNetwork = CType(pNetwork, ITopologicalOperator).Union(pLine)
+                Next
+                ' Each line of the network twice, once each way (a run and its reverse sit side by side).
+                Dim runs As New List(Of IPoint())
+                Dim leaving As New Dictionary(Of String, List(Of Integer))
+                For k = 0 To CType(pNetwork, IGeometryCollection).GeometryCount - 1
+                    Dim pPart As IPointCollection = CType(pNetwork, IGeometryCollection).Geometry(k)
+                    Dim pts = Enumerable.Range(0, pPart.PointCount).Select(Function(i) pPart.Point(i)).ToArray()
+                    If pts.Length < 2 Then Continue For
+                    For Each pRun In {pts, Enumerable.Reverse(pts).ToArray()}
+                        If Not leaving.ContainsKey(NodeKey(pRun(0))) Then leaving(NodeKey(pRun(0))) = New List(Of Integer)
+                        leaving(NodeKey(pRun(0))).Add(runs.Count)
+                        runs.Add(pRun)
+                    Next
+                Next
+                For Each pList In leaving.Values
+                    pList.Sort(Function(a, b) Heading(runs(a)).CompareTo(Heading(runs(b))))
+                Next
+                Dim walked(runs.Count - 1) As Boolean
+                For iStart = 0 To runs.Count - 1
+                    If walked(iStart) Then Continue For
+                    Dim pRing As IPointCollection = New Polygon
+                    Dim dTwiceArea As Double = 0
+                    Dim iRun = iStart
+                    Do
+                        walked(iRun) = True
+                        Dim pRun = runs(iRun)
+                        For i = 0 To pRun.Length - 2
+                            pRing.AddPoint(pRun(i))
+                            dTwiceArea += pRun(i).X * pRun(i + 1).Y - pRun(i + 1).X * pRun(i).Y
+                        Next
+                        Dim pAround = leaving(NodeKey(pRun(pRun.Length - 1)))
+                        iRun = pAround((pAround.IndexOf(iRun Xor 1) + pAround.Count - 1) Mod pAround.Count)
+                    Loop Until walked(iRun)
+                    If dTwiceArea <= 0 Then Continue For
+                    CType(pRing, IGeometry).SpatialReference = pNetwork.SpatialReference
+                    CType(pRing, ITopologicalOperator).Simplify()
+                    pLoops.Add(pRing)
+                Next
+                For i = 0 To pLoops.Count - 1
+                    For j = 0 To pLoops.Count - 1
+                        If j <> i AndAlso CType(pLoops(j), IRelationalOperator).Within(pLoops(i)) Then pLoops(i) = CType(pLoops(i), ITopologicalOperator).Difference(pLoops(j))
+                    Next
+                Next
+                Return pLoops
+            End Function
+
+            Friend Shared Function NodeKey(ByVal pPoint As IPoint) As String
+                Return pPoint.X.ToString("R") & " " & pPoint.Y.ToString("R")
+            End Function
+
+            ''' <summary>The direction a run of points leaves its first point in.</summary>
+            Friend Shared Function Heading(ByVal pRun As IPoint()) As Double
+                Return Math.Atan2(pRun(1).Y - pRun(0).Y, pRun(1).X - pRun(0).X)
+            End Function
+
+        End Class
 
     End Class
 
