@@ -148,7 +148,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     Private Sub initStius() Handles m_pEditorEvents.OnStartEditing
         Try
-            m_bEnabled = GeoHelper.CheckLicense(TXT_REMOVE_DUP_POLYLINE_MSG)
+            m_bEnabled = GeoHelper.ET_EdittingIsAllowed(TXT_REMOVE_DUP_POLYLINE_MSG)
 
         Catch d As Exception
             ' If the check fails, the tool is disabled. initStius1 keeps the previous value
@@ -161,7 +161,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     Private Sub initStius1() Handles m_pEditorEvents.OnStopEditing
         Try
-            m_bEnabled = GeoHelper.CheckLicense(TXT_REMOVE_DUP_POLYLINE_MSG)
+            m_bEnabled = GeoHelper.ET_EdittingIsAllowed(TXT_REMOVE_DUP_POLYLINE_MSG)
 
         Catch d As Exception
             MsgBox(AN_ERRER & Err.Number & vbCrLf & AN_DES & Err.Description & vbCrLf & AN_IN & Err.Source & TXT_remove_dup_polylies_init & vbCrLf & CONTACT, MsgBoxStyle.OkOnly)

@@ -296,6 +296,10 @@ Friend Module GeoHelper
     ''' Whether the current layer can be edited: an edit session runs and the editor has a current
     ''' layer it can edit.
     ''' </summary>
+    Public Function ET_EdittingIsAllowed(ByVal sMessage As String) As Boolean
+        Return CheckCurrentLayer(sMessage)
+    End Function
+
     Public Function CheckCurrentLayer(ByVal sKey As String) As Boolean
         Dim pEditor As IEditor = EditorAccess.GetEditor()
         If pEditor Is Nothing OrElse pEditor.EditState <> esriEditState.esriStateEditing Then Return False

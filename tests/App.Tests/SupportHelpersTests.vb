@@ -104,6 +104,22 @@ Public Class SupportHelpersTests
         Assert.Equal("a", after(3).Value(after(3).Fields.FindField("NAME")))
     End Sub
 
+    <Fact>
+    Public Sub EditChecksThatAreNoLicenceFollowTheEditSession()
+        Dim layer As FeatureLayer = Nothing
+        Dim s = NewSession(layer)
+        Dim deleteVertices = s.CreateCommand(Of EvdaTo.ETDeleteVerices)()
+        Dim removeDuplicates = s.CreateCommand(Of EvdaTo.ETRemoveDupPolylines)()
+        s.StartEditing(layer)
+        Assert.True(deleteVertices.Enabled)
+        Assert.True(removeDuplicates.Enabled)
+        s.StopEditing(False)
+        Assert.False(removeDuplicates.Enabled)
+
+        MapSession.Session.cmbSearchLayer.Text = "Parcels"
+        Assert.True(s.CreateCommand(Of EvdaTo.ETBoundingCircleGraphics)().Enabled)
+    End Sub
+
     Private Shared Function Bounds(ByVal f As IFeature) As Double()
         Dim e = GeometryBase.NtsOf(f.Shape).EnvelopeInternal
         Return {e.MinX, e.MinY, e.MaxX, e.MaxY}
