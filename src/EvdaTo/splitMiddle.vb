@@ -130,8 +130,8 @@ Namespace EvdaTo
         ' this line throws and the Catch shows the message.
         pSplitSubbarIndex = pSplitSubbarLayer.Index
         ' The item goes in at the stack's index, just before the stack.
-        pNORTENIXToolsBar.Add(pNORTENIXToolMenuGUID, pSplitSubbarIndex)
-        pCommandItem = pNORTENIXToolsBar.Find(pNORTENIXToolMenuGUID, False)
+        pNORTENIXToolsBar.Add(pNORTENIXToolMiddleSplitterGUID, pSplitSubbarIndex)
+        pCommandItem = pNORTENIXToolsBar.Find(pNORTENIXToolMiddleSplitterGUID, False)
         If pCommandItem Is Nothing Then
           Exit Sub
         End If

@@ -137,8 +137,8 @@ Namespace EvdaTo
         pSplitSubbarIndex = pSplitSubbarLayer.Index
         lCurrentLine = 32
         ' Adding at the stack's index puts the new item just before the stack.
-        pSplitSubbarLayer = pNORTENIXToolsBar.Add(pNORTENIXToolMiddleSplitterGUID, pSplitSubbarIndex)
-        pCommandItem = pNORTENIXToolsBar.Find(pNORTENIXToolMiddleSplitterGUID, False)
+        pSplitSubbarLayer = pNORTENIXToolsBar.Add(pNORTENIXToolVertexSplitterGUID, pSplitSubbarIndex)
+        pCommandItem = pNORTENIXToolsBar.Find(pNORTENIXToolVertexSplitterGUID, False)
         lCurrentLine = 33
         If pCommandItem Is Nothing Then
           Exit Sub
