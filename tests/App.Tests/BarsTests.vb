@@ -140,14 +140,15 @@ Public Class BarsTests
         ' Mono's RegistrationServices registers nothing, so this runs what RegisterAssembly and
         ' UnregisterAssembly run for each class of the assembly: its (un)registration function.
         Dim asm = GetType(EvdaTo.Installer1).Assembly
+        Dim functions = Function(attribute As Type, t As Type) t.GetMethods(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly).Where(Function(x) x.IsDefined(attribute, False))
         Dim run = Sub(attribute As Type, t As Type)
-                      For Each m In t.GetMethods(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly).Where(Function(x) x.IsDefined(attribute, False))
+                      For Each m In functions(attribute, t)
                           m.Invoke(Nothing, {t})
                       Next
                   End Sub
         Dim bars = asm.GetTypes().Where(Function(t) GetType(ESRI.ArcGIS.ADF.BaseClasses.BaseToolbar).IsAssignableFrom(t) OrElse GetType(ESRI.ArcGIS.ADF.BaseClasses.BaseMenu).IsAssignableFrom(t)).ToList()
         Dim commands = asm.GetTypes().Where(Function(t) GetType(ESRI.ArcGIS.ADF.BaseClasses.BaseCommand).IsAssignableFrom(t)).ToList()
-        For Each t In bars.Concat(commands)
+        For Each t In bars.Concat(commands).Where(Function(x) functions(GetType(ComRegisterFunctionAttribute), x).Any())
             MxCommands.Registered.Clear()
             MxCommandBars.Registered.Clear()
             run(GetType(ComRegisterFunctionAttribute), t)
