@@ -139,7 +139,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
                     ' m_bEnabled.
                     Exit Property
                 Else
-                    m_bEnabled = GeoHelper.CheckLicense(ETGeneral_ETSelectedFeatures, pFLayer)
+                    m_bEnabled = GeoHelper.ET_IsFeatureWithShapeLyr(ETGeneral_ETSelectedFeatures, pFLayer)
                 End If
             Else
                 m_bEnabled = False
@@ -151,7 +151,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
     End Property
 
     Private Sub m_FrameWork_OnDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, _
-                                ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+                                ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             If Me.strCmdStatus = ETGeneral_Fixed_bbox_btn_Clicked Then

@@ -799,6 +799,14 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
+        ''' <summary>An outer ring runs clockwise, a hole counter-clockwise.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Dim c = Closed()
+                Return c.Length >= 4 AndAlso Not NetTopologySuite.Algorithm.Orientation.IsCCW(c)
+            End Get
+        End Property
+
         ''' <summary>The vertices with the ring closed.</summary>
         Friend Function Closed() As NG.Coordinate()
             Dim list As New List(Of NG.Coordinate)(Coords)
@@ -825,13 +833,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
             Get
                 Return DirectCast(FromNts(ToNts().Centroid, esriGeometryType.esriGeometryPoint, SpatialReference), IPoint)
-            End Get
-        End Property
-
-        ''' <summary>Exterior rings run clockwise, holes counter-clockwise.</summary>
-        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
-            Get
-                Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(Closed())
             End Get
         End Property
 
@@ -896,6 +897,24 @@ Namespace ESRI.ArcGIS.Geometry
                     dense.Add(part.Coords(i))
                 Next
                 part.Coords = dense
+            Next
+        End Sub
+
+        ''' <summary>The stand-in's parts hold straight segments only (arcs are densified when they are
+        ''' added), whose tangent never turns, so only the length bounds the new segments.</summary>
+        Public Sub DensifyByAngle(ByVal maxSegmentLength As Double, ByVal maxAngleDeviation As Double) Implements IPolycurve2.DensifyByAngle
+            Densify(maxSegmentLength, 0)
+        End Sub
+
+        ''' <summary>Douglas-Peucker on each part, a ring taken from its first vertex round to it
+        ''' again; a ring that would keep fewer than three vertices stays as it is.</summary>
+        Public Sub Generalize(ByVal maxAllowableOffset As Double) Implements IPolycurve.Generalize
+            For Each part In Parts
+                Dim ring = TryCast(part, Ring)
+                Dim line = If(ring Is Nothing, part.Coords.ToArray(), ring.Closed())
+                If line.Length < 3 Then Continue For
+                Dim kept = NetTopologySuite.Simplify.DouglasPeuckerLineSimplifier.Simplify(line, maxAllowableOffset)
+                If ring Is Nothing OrElse kept.Length >= 4 Then part.Coords = kept.Select(Function(c) New NG.Coordinate(c.X, c.Y)).ToList()
             Next
         End Sub
 
@@ -1157,7 +1176,7 @@ Namespace ESRI.ArcGIS.Geometry
             For i = 0 To rings.Count - 1
                 Dim container = -1
                 For j = i - 1 To 0 Step -1
-                    If NetTopologySuite.Algorithm.PointLocation.IsInRing(rings(i).Coordinates(0), rings(j).Coordinates) Then container = j : Exit For
+                    If rings(i).Coordinates.Any(Function(c) NetTopologySuite.Algorithm.PointLocation.LocateInRing(c, rings(j).Coordinates) = NG.Location.Interior) Then container = j : Exit For
                 Next
                 Dim shell = container < 0 OrElse Not isShell(container)
                 isShell.Add(shell)
