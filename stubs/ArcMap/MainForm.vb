@@ -7,6 +7,7 @@ Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.SystemUI
 Imports ArcMapHost
 
 Public Class MainForm
@@ -219,8 +220,17 @@ Public Class MainForm
         If c Is Nothing OrElse Not IsEnabled(c) Then Exit Sub
         Guarded(Sub()
                     c.OnClick()
+                    If TypeOf c Is IToolControl Then ShowToolControl(DirectCast(c, IToolControl))
                     If TypeOf c Is BaseTool Then Session.Application.CurrentTool = item
                 End Sub)
+    End Sub
+
+    ''' <summary>ArcMap embeds a tool control's window on its bar; here the panel that holds that
+    ''' window is shown beside the map.</summary>
+    Private Sub ShowToolControl(ByVal c As IToolControl)
+        Dim w = Control.FromHandle(New IntPtr(c.hWnd))
+        Dim panel = If(TypeOf w Is Form, DirectCast(w, Form), If(w Is Nothing, Nothing, w.FindForm()))
+        If panel IsNot Nothing AndAlso Not panel.IsDisposed Then panel.Show()
     End Sub
 
     Private Sub ToolChanged(ByVal item As ICommandItem)
