@@ -43,11 +43,7 @@ Namespace GenFunRuntime
                 Dim pTargetSR As ISpatialReference = CType(pTarget, IGeoDataset).SpatialReference
                 Dim pSelection As IFeatureSelection = CType(pSourceLayer, IFeatureSelection)
                 If pEnvelope IsNot Nothing Then
-                    Dim pFilter As ISpatialFilter = New SpatialFilter
-                    pFilter.Geometry = pEnvelope
-                    pFilter.GeometryField = pSource.ShapeFieldName
-                    pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-                    pSelection.SelectFeatures(pFilter, esriSelectionResultEnum.esriSelectionResultNew, False)
+                    pSelection.SelectFeatures(FilterOf(pEnvelope, pSource), esriSelectionResultEnum.esriSelectionResultNew, False)
                 End If
                 Dim pCursor As ICursor = Nothing
                 pSelection.SelectionSet.Search(Nothing, False, pCursor)

@@ -300,21 +300,14 @@ Namespace GenFunRuntime
         ''' clause: both ask for every feature in view.
         ''' </summary>
         Friend Shared Function FeaturesInView(ByVal pView As IActiveView, ByVal pFeatureClass As IFeatureClass, ByVal pLayerSR As ISpatialReference, ByVal sWhere As String) As List(Of IFeature)
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = ViewExtentIn(pView, pLayerSR)
-            pFilter.GeometryField = pFeatureClass.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
+            Dim pFilter As ISpatialFilter = FilterOf(ViewExtentIn(pView, pLayerSR), pFeatureClass)
             If sWhere <> ResourceStrings.GetString(12691) Then pFilter.WhereClause = sWhere
             Return FeaturesOf(pFeatureClass.Search(pFilter, False))
         End Function
 
         ''' <summary>The layer's polygons that meet the envelope (given in the layer's reference).</summary>
         Private Shared Function PolygonsIn(ByVal pLayer As IFeatureLayer, ByVal pEnvelope As IEnvelope) As List(Of IGeometry)
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = pEnvelope
-            pFilter.GeometryField = pLayer.FeatureClass.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-            Return FeaturesOf(pLayer.FeatureClass.Search(pFilter, False)).Select(Function(f) f.ShapeCopy).ToList()
+            Return FeaturesOf(pLayer.FeatureClass.Search(FilterOf(pEnvelope, pLayer.FeatureClass), False)).Select(Function(f) f.ShapeCopy).ToList()
         End Function
 
         Private Shared Function GapsIn(ByVal pLayer As IFeatureLayer, ByVal pEnvelope As IEnvelope) As List(Of IGeometry)

@@ -277,12 +277,8 @@ Namespace GenFunRuntime
                 pRay.FromPoint = pEndPoint
                 pRay.ToPoint = pFar
                 pRay.SpatialReference = pLine.SpatialReference
-                Dim pFilter As ISpatialFilter = New SpatialFilter
-                pFilter.Geometry = pRay
-                pFilter.GeometryField = pLayer.FeatureClass.ShapeFieldName
-                pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                 Dim pMeet As IPoint = Nothing, dBest As Double = Double.MaxValue
-                For Each pTarget As IFeature In FeaturesOf(pLayer.FeatureClass.Search(pFilter, False))
+                For Each pTarget As IFeature In FeaturesOf(pLayer.FeatureClass.Search(FilterOf(pRay, pLayer.FeatureClass), False))
                     If pTarget.OID = pFeature.OID Then Continue For
                     Dim pPoints As IPointCollection = CType(CType(pRay, ITopologicalOperator).Intersect(pTarget.Shape, esriGeometryDimension.esriGeometry0Dimension), IPointCollection)
                     For k As Integer = 0 To pPoints.PointCount - 1
@@ -429,11 +425,7 @@ Namespace GenFunRuntime
         End Function
 
         Private Shared Function PolygonUnder(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = pPoint
-            pFilter.GeometryField = pFC.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-            Return pFC.Search(pFilter, False).NextFeature()
+            Return pFC.Search(FilterOf(pPoint, pFC), False).NextFeature()
         End Function
 
         ''' <summary>

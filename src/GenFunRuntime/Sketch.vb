@@ -162,12 +162,8 @@ Namespace GenFunRuntime
         Public Function ET_SplitPolygonRun(ByVal pLayer As IFeatureLayer, ByVal pLine As IPolyline, ByVal pInvalidArea As IInvalidArea, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_SplitPolygonRun
             Try
                 Dim pFeatureClass As IFeatureClass = pLayer.FeatureClass
-                Dim pFilter As ISpatialFilter = New SpatialFilter
-                pFilter.Geometry = pLine
-                pFilter.GeometryField = pFeatureClass.ShapeFieldName
-                pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                 Dim bSplit As Boolean = False
-                For Each pFeature As IFeature In FeaturesOf(pFeatureClass.Search(pFilter, False))
+                For Each pFeature As IFeature In FeaturesOf(pFeatureClass.Search(FilterOf(pLine, pFeatureClass), False))
                     Dim pLeft As IGeometry = Nothing, pRight As IGeometry = Nothing
                     Try
                         CType(pFeature.ShapeCopy, ITopologicalOperator).Cut(pLine, pLeft, pRight)
@@ -310,11 +306,7 @@ Namespace GenFunRuntime
         ''' </summary>
         Public Function ET_ReshapePolygon(ByVal pLayer As IFeatureLayer, ByVal pSketch As IPolygon, ByVal iPriority As Short, ByVal pInvalidArea As IInvalidArea, ByVal pStartPoint As IPoint, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_ReshapePolygon
             Try
-                Dim pFilter As ISpatialFilter = New SpatialFilter
-                pFilter.Geometry = pStartPoint
-                pFilter.GeometryField = pLayer.FeatureClass.ShapeFieldName
-                pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-                Dim pFeature As IFeature = pLayer.FeatureClass.Search(pFilter, False).NextFeature
+                Dim pFeature As IFeature = pLayer.FeatureClass.Search(FilterOf(pStartPoint, pLayer.FeatureClass), False).NextFeature
                 If pFeature Is Nothing Then Return False
                 Dim pSketchPoints As IPointCollection = CType(CType(pSketch, IGeometryCollection).Geometry(0), IPointCollection)
                 Dim pPath As IPointCollection = New Path

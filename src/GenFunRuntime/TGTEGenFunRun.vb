@@ -42,6 +42,15 @@ Namespace GenFunRuntime
             End While
             Return list
         End Function
+
+        ''' <summary>The features of a class that a geometry (in the class's reference) meets.</summary>
+        Friend Shared Function FilterOf(ByVal pGeometry As IGeometry, ByVal pFC As IFeatureClass) As ISpatialFilter
+            Dim pFilter As ISpatialFilter = New SpatialFilter
+            pFilter.Geometry = pGeometry
+            pFilter.GeometryField = pFC.ShapeFieldName
+            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
+            Return pFilter
+        End Function
     End Class
 
     Public Class TGTEGenFunRunClass

@@ -364,15 +364,6 @@ Namespace GenFunRuntime
             End Try
         End Function
 
-        ''' <summary>The features of a class that a geometry (in the class's reference) meets.</summary>
-        Friend Shared Function FilterOf(ByVal pGeometry As IGeometry, ByVal pFC As IFeatureClass) As ISpatialFilter
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = pGeometry
-            pFilter.GeometryField = pFC.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-            Return pFilter
-        End Function
-
         ''' <summary>The steps the cleaning functions share.</summary>
         Private NotInheritable Class TopologySteps
 
