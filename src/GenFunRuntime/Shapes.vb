@@ -424,10 +424,6 @@ Namespace GenFunRuntime
             End Try
         End Function
 
-        Private Shared Function PolygonUnder(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
-            Return pFC.Search(FilterOf(pPoint, pFC), False).NextFeature()
-        End Function
-
         ''' <summary>
         ''' Moves the shared node to pNewPoint in each line of oFeatureList: the list's keys are object
         ''' ids, each with the tag of the end that met the node (resources 44438 the first, 44441 the

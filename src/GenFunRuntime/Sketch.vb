@@ -306,7 +306,7 @@ Namespace GenFunRuntime
         ''' </summary>
         Public Function ET_ReshapePolygon(ByVal pLayer As IFeatureLayer, ByVal pSketch As IPolygon, ByVal iPriority As Short, ByVal pInvalidArea As IInvalidArea, ByVal pStartPoint As IPoint, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_ReshapePolygon
             Try
-                Dim pFeature As IFeature = pLayer.FeatureClass.Search(FilterOf(pStartPoint, pLayer.FeatureClass), False).NextFeature
+                Dim pFeature As IFeature = PolygonUnder(pLayer.FeatureClass, pStartPoint)
                 If pFeature Is Nothing Then Return False
                 Dim pSketchPoints As IPointCollection = CType(CType(pSketch, IGeometryCollection).Geometry(0), IPointCollection)
                 Dim pPath As IPointCollection = New Path

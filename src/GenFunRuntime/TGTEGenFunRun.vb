@@ -51,6 +51,11 @@ Namespace GenFunRuntime
             pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
             Return pFilter
         End Function
+
+        ''' <summary>The first feature of the class under the point (Nothing for none).</summary>
+        Friend Shared Function PolygonUnder(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
+            Return pFC.Search(FilterOf(pPoint, pFC), False).NextFeature()
+        End Function
     End Class
 
     Public Class TGTEGenFunRunClass
