@@ -105,11 +105,6 @@ Namespace GenFunRuntime
             End Try
         End Function
 
-        ''' <summary>A field that holds an attribute value (not the object id or the shape).</summary>
-        Friend Shared Function IsValueField(ByVal pField As IField) As Boolean
-            Return pField.Type <> esriFieldType.esriFieldTypeOID AndAlso pField.Type <> esriFieldType.esriFieldTypeGeometry
-        End Function
-
         ''' <summary>
         ''' A copy of a shape as a class of the given kind takes it, in that class's reference: lines
         ''' buffered into polygons (by a positive distance), polygons as their boundary lines, others

@@ -4,6 +4,8 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.esriSystem
+Imports Support
 
 Namespace GenFunRuntime
 
@@ -55,6 +57,54 @@ Namespace GenFunRuntime
         ''' <summary>The first feature of the class under the point (Nothing for none).</summary>
         Friend Shared Function PolygonUnder(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
             Return pFC.Search(FilterOf(pPoint, pFC), False).NextFeature()
+        End Function
+
+        ''' <summary>
+        ''' Stores a copy of the shape as a new feature of the class, with the attributes of pSource
+        ''' or else those of vAttributes, and adds it to the invalid area. A shape of another kind
+        ''' than the class holds is refused with an error.
+        ''' </summary>
+        Friend Shared Function StoreNewFeature(ByVal pFeatureClass As IFeatureClass, ByVal pShape As IGeometry, ByVal pInvalidArea As IInvalidArea, Optional ByVal pSource As IFeature = Nothing, Optional ByVal vAttributes As Object = Nothing) As IFeature
+            If pShape.GeometryType <> pFeatureClass.ShapeType Then Throw New ArgumentException("The shape is not of the layer's kind")
+            Dim pFeature As IFeature = pFeatureClass.CreateFeature()
+            pFeature.Shape = CType(CType(pShape, IClone).Clone(), IGeometry)
+            If pSource IsNot Nothing Then CopyAttributes(pSource, pFeature) Else SetAttributes(pFeature, vAttributes)
+            pFeature.Store()
+            pInvalidArea.Add(pFeature)
+            Return pFeature
+        End Function
+
+        ''' <summary>
+        ''' Copies every field but the object id and the shape.
+        ''' </summary>
+        Friend Shared Sub CopyAttributes(ByVal pFrom As IFeature, ByVal pTo As IFeature)
+            For i As Integer = 0 To pFrom.Fields.FieldCount - 1
+                If IsValueField(pFrom.Fields.Field(i)) Then pTo.Value(i) = pFrom.Value(i)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Sets fields from the A tools' attribute collection: field name to text, as their grid
+        ''' fills it, read as a dictionary. Names the class lacks, the object id and the shape are
+        ''' left out, and so is text the field cannot take; the grid's text for a null value
+        ''' (resource 487) stores a null. Without a collection nothing is set.
+        ''' </summary>
+        Friend Shared Sub SetAttributes(ByVal pFeature As IFeature, ByVal vAttributes As Object)
+            Dim pAttributes As IDictionary = TryCast(vAttributes, IDictionary)
+            If pAttributes Is Nothing Then Exit Sub
+            For Each pEntry As DictionaryEntry In pAttributes
+                Dim lIndex As Integer = pFeature.Fields.FindField(CStr(pEntry.Key))
+                If lIndex < 0 OrElse Not IsValueField(pFeature.Fields.Field(lIndex)) Then Continue For
+                Try
+                    pFeature.Value(lIndex) = If(CStr(pEntry.Value) = ResourceStrings.GetString(487), DBNull.Value, pEntry.Value)
+                Catch
+                End Try
+            Next
+        End Sub
+
+        ''' <summary>A field that holds an attribute value (not the object id or the shape).</summary>
+        Friend Shared Function IsValueField(ByVal pField As IField) As Boolean
+            Return pField.Type <> esriFieldType.esriFieldTypeOID AndAlso pField.Type <> esriFieldType.esriFieldTypeGeometry
         End Function
     End Class
 
