@@ -77,27 +77,12 @@ Namespace GenFunRuntime
                         Dim pOffset As IConstructCurve = New Polyline
                         pOffset.ConstructOffset(pLine, dSide * k * dOffset, CInt(iJoin))
                         If CType(pOffset, IGeometry).IsEmpty Then Continue For
-                        pInvalidArea.Add(NewFeatureLike(pFC, pFeature, CType(pOffset, IGeometry)))
+                        StoreNewFeature(pFC, CType(pOffset, IGeometry), pInvalidArea, pFeature)
                         bDone = True
                     Next
                 Next
             Next
             Return bDone
-        End Function
-
-        ''' <summary>A new feature of the class with pSource's attributes and the given shape, stored.</summary>
-        Friend Shared Function NewFeatureLike(ByVal pFC As IFeatureClass, ByVal pSource As IFeature, ByVal pShape As IGeometry) As IFeature
-            Dim pNew As IFeature = pFC.CreateFeature()
-            For i As Integer = 0 To pSource.Fields.FieldCount - 1
-                Select Case pSource.Fields.Field(i).Type
-                    Case esriFieldType.esriFieldTypeOID, esriFieldType.esriFieldTypeGeometry
-                    Case Else
-                        pNew.Value(i) = pSource.Value(i)
-                End Select
-            Next
-            pNew.Shape = pShape
-            pNew.Store()
-            Return pNew
         End Function
 
         ''' <summary>The corner of pFeature nearest pPoint chamfered by dDistance, or rounded by an arc
