@@ -119,10 +119,7 @@ Namespace GenFunRuntime
                     Catch
                         Continue For
                     End Try
-                    pFeature.Shape = pLeft
-                    pFeature.Store()
-                    pInvalidArea.Add(pFeature)
-                    StoreNewFeature(pFeatureClass, pRight, pInvalidArea, pFeature)
+                    StorePieces(pLayer, pFeature, New List(Of IGeometry) From {pLeft, pRight}, pInvalidArea)
                     bSplit = True
                 Next
                 Return bSplit

@@ -222,26 +222,6 @@ Namespace GenFunRuntime
             Return pParts
         End Function
 
-        ''' <summary>
-        ''' The feature takes the first piece; each other piece becomes a new feature of the layer
-        ''' with the feature's attributes. All go to the invalid area.
-        ''' </summary>
-        Friend Shared Sub StorePieces(ByVal pLayer As IFeatureLayer, ByVal pFeature As IFeature, ByVal pPieces As List(Of IGeometry), ByVal pInvalidArea As IInvalidArea)
-            pFeature.Shape = pPieces(0)
-            pFeature.Store()
-            pInvalidArea.Add(pFeature)
-            For i = 1 To pPieces.Count - 1
-                Dim pNew As IFeature = pLayer.FeatureClass.CreateFeature()
-                For k = 0 To pFeature.Fields.FieldCount - 1
-                    Dim eType As esriFieldType = pFeature.Fields.Field(k).Type
-                    If eType <> esriFieldType.esriFieldTypeOID AndAlso eType <> esriFieldType.esriFieldTypeGeometry Then pNew.Value(k) = pFeature.Value(k)
-                Next
-                pNew.Shape = pPieces(i)
-                pNew.Store()
-                pInvalidArea.Add(pNew)
-            Next
-        End Sub
-
     End Class
 
 End Namespace

@@ -75,6 +75,19 @@ Namespace GenFunRuntime
         End Function
 
         ''' <summary>
+        ''' The feature takes the first piece; each other piece becomes a new feature of the layer
+        ''' with the feature's attributes. All go to the invalid area.
+        ''' </summary>
+        Friend Shared Sub StorePieces(ByVal pLayer As IFeatureLayer, ByVal pFeature As IFeature, ByVal pPieces As List(Of IGeometry), ByVal pInvalidArea As IInvalidArea)
+            pFeature.Shape = pPieces(0)
+            pFeature.Store()
+            pInvalidArea.Add(pFeature)
+            For i = 1 To pPieces.Count - 1
+                StoreNewFeature(pLayer.FeatureClass, pPieces(i), pInvalidArea, pFeature)
+            Next
+        End Sub
+
+        ''' <summary>
         ''' Copies every field but the object id and the shape.
         ''' </summary>
         Friend Shared Sub CopyAttributes(ByVal pFrom As IFeature, ByVal pTo As IFeature)
