@@ -134,10 +134,7 @@ Namespace GenFunRuntime
                 Dim pGaps As List(Of IGeometry) = GapsIn(pLayer, pEnvelope)
                 If Not bCreate Then Return DrawOnScreen(pGaps, pFillSymbol, pApp)
                 For Each pGap In pGaps
-                    Dim pFeature As IFeature = pLayer.FeatureClass.CreateFeature()
-                    pFeature.Shape = pGap
-                    pFeature.Store()
-                    pInvalidArea.Add(pFeature)
+                    StoreNewFeature(pLayer.FeatureClass, pGap, pInvalidArea)
                 Next
                 Return True
             Catch

@@ -255,10 +255,7 @@ Namespace GenFunRuntime
                         End If
                     Next
                     If pShape.IsEmpty Then Continue For
-                    Dim pNew As IFeature = pTarget.CreateFeature()
-                    pNew.Shape = pShape
-                    pNew.Store()
-                    pInvalidArea.Add(pNew)
+                    StoreNewFeature(pTarget, pShape, pInvalidArea)
                 Next
                 Return True
             Catch
