@@ -80,9 +80,7 @@ Namespace GenFunRuntime
                 Case ResourceStrings.GetString(55558)
                     places.Add(pLine.Length / 2)
                 Case ResourceStrings.GetString(9170)
-                    Dim dDistance As Double, dFrom As Double, bRight As Boolean
-                    pLine.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, New ESRI.ArcGIS.Geometry.Point, dDistance, dFrom, bRight)
-                    places.Add(dDistance)
+                    places.Add(DistanceAlong(pLine, pPoint))
                 Case clsStringsR.ET_SplitDistance_Title
                     places.Add(dValue)
             End Select

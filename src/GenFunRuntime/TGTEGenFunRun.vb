@@ -59,6 +59,13 @@ Namespace GenFunRuntime
             Return pFC.Search(FilterOf(pPoint, pFC), False).NextFeature()
         End Function
 
+        ''' <summary>How far along the curve the point nearest pPoint lies.</summary>
+        Friend Shared Function DistanceAlong(ByVal pCurve As ICurve, ByVal pPoint As IPoint) As Double
+            Dim dAlong As Double, dFrom As Double, bRight As Boolean
+            pCurve.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, New ESRI.ArcGIS.Geometry.Point, dAlong, dFrom, bRight)
+            Return dAlong
+        End Function
+
         ''' <summary>
         ''' Stores a copy of the shape as a new feature of the class, with the attributes of pSource
         ''' or else those of vAttributes, and adds it to the invalid area. A shape of another kind

@@ -452,12 +452,6 @@ Namespace GenFunRuntime
                 Next
             End Sub
 
-            Friend Shared Function DistanceAlong(ByVal pCurve As ICurve, ByVal pPoint As IPoint) As Double
-                Dim dAlong As Double, dFrom As Double, bRight As Boolean
-                pCurve.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, New ESRI.ArcGIS.Geometry.Point, dAlong, dFrom, bRight)
-                Return dAlong
-            End Function
-
             ''' <summary>
             ''' The areas the lines close: the lines are joined into one (which cuts them where they
             ''' meet) and the faces of that network are traced, turning at each node onto the next line
