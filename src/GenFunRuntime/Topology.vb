@@ -90,14 +90,7 @@ Namespace GenFunRuntime
                 For Each pFeature In pFeatures
                     Dim pShape As IGeometry = pFeature.ShapeCopy
                     If pTaken IsNot Nothing AndAlso TopologySteps.HasArea(CType(pShape, ITopologicalOperator).Intersect(pTaken, esriGeometryDimension.esriGeometry2Dimension)) Then
-                        pInvalidArea.Add(pFeature)
-                        Dim pRest As IGeometry = CType(pShape, ITopologicalOperator).Difference(pTaken)
-                        If pRest.IsEmpty Then
-                            pFeature.Delete()
-                        Else
-                            pFeature.Shape = pRest
-                            pFeature.Store()
-                        End If
+                        TopologySteps.GiveUpArea(pFeature, pTaken, pInvalidArea)
                     End If
                     pTaken = If(pTaken Is Nothing, pShape, CType(pTaken, ITopologicalOperator).Union(pShape))
                 Next
@@ -244,14 +237,7 @@ Namespace GenFunRuntime
                         If iPriority < 0 Then
                             pShape = CType(pShape, ITopologicalOperator).Difference(pFeature.Shape)
                         Else
-                            pInvalidArea.Add(pFeature)
-                            Dim pRest As IGeometry = CType(pFeature.Shape, ITopologicalOperator).Difference(pShape)
-                            If pRest.IsEmpty Then
-                                pFeature.Delete()
-                            Else
-                                pFeature.Shape = pRest
-                                pFeature.Store()
-                            End If
+                            TopologySteps.GiveUpArea(pFeature, pShape, pInvalidArea)
                         End If
                     Next
                     If pShape.IsEmpty Then Continue For
@@ -412,6 +398,19 @@ Namespace GenFunRuntime
             Friend Shared Function HasArea(ByVal pArea As IGeometry) As Boolean
                 Return pArea IsNot Nothing AndAlso Not pArea.IsEmpty AndAlso CType(pArea, IArea).Area > 0
             End Function
+
+            ''' <summary>The polygon gives up what it shares with pArea: it keeps the rest, or is deleted
+            ''' when nothing is left. It goes to the invalid area first.</summary>
+            Friend Shared Sub GiveUpArea(ByVal pFeature As IFeature, ByVal pArea As IGeometry, ByVal pInvalidArea As IInvalidArea)
+                pInvalidArea.Add(pFeature)
+                Dim pRest As IGeometry = CType(pFeature.Shape, ITopologicalOperator).Difference(pArea)
+                If pRest.IsEmpty Then
+                    pFeature.Delete()
+                Else
+                    pFeature.Shape = pRest
+                    pFeature.Store()
+                End If
+            End Sub
 
             ''' <summary>
             ''' Cuts each line where the others of the list cross or touch it. A line keeps its feature
