@@ -298,10 +298,7 @@ Namespace GenFunRuntime
                     Next
                 Next
             ElseIf TypeOf pShape Is IPointCollection Then
-                Dim pPoints As IPointCollection = CType(pShape, IPointCollection)
-                For k As Integer = 0 To pPoints.PointCount - 1
-                    list.Add(pPoints.Point(k))
-                Next
+                list.AddRange(PointsOf(CType(pShape, IPointCollection)))
             End If
             For Each pPoint In list
                 pPoint.SpatialReference = pShape.SpatialReference

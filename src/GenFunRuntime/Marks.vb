@@ -352,14 +352,6 @@ Namespace GenFunRuntime
             Return True
         End Function
 
-        Private Shared Function PointsOf(ByVal pPoints As IPointCollection) As List(Of IPoint)
-            Dim list As New List(Of IPoint)
-            For i = 0 To pPoints.PointCount - 1
-                list.Add(pPoints.Point(i))
-            Next
-            Return list
-        End Function
-
         Private Shared Function SamePlace(ByVal a As IPoint, ByVal b As IPoint, ByVal dTolerance As Double) As Boolean
             Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2) <= dTolerance
         End Function

@@ -45,6 +45,15 @@ Namespace GenFunRuntime
             Return list
         End Function
 
+        ''' <summary>The points of a collection, in its order.</summary>
+        Friend Shared Function PointsOf(ByVal pPoints As IPointCollection) As List(Of IPoint)
+            Dim list As New List(Of IPoint)
+            For i = 0 To pPoints.PointCount - 1
+                list.Add(pPoints.Point(i))
+            Next
+            Return list
+        End Function
+
         ''' <summary>The features of a class that a geometry (in the class's reference) meets.</summary>
         Friend Shared Function FilterOf(ByVal pGeometry As IGeometry, ByVal pFC As IFeatureClass) As ISpatialFilter
             Dim pFilter As ISpatialFilter = New SpatialFilter

@@ -469,7 +469,7 @@ Namespace GenFunRuntime
                 Dim leaving As New Dictionary(Of String, List(Of Integer))
                 For k = 0 To CType(pNetwork, IGeometryCollection).GeometryCount - 1
                     Dim pPart As IPointCollection = CType(pNetwork, IGeometryCollection).Geometry(k)
-                    Dim pts = Enumerable.Range(0, pPart.PointCount).Select(Function(i) pPart.Point(i)).ToArray()
+                    Dim pts = PointsOf(pPart).ToArray()
                     If pts.Length < 2 Then Continue For
                     For Each pRun In {pts, Enumerable.Reverse(pts).ToArray()}
                         If Not leaving.ContainsKey(NodeKey(pRun(0))) Then leaving(NodeKey(pRun(0))) = New List(Of Integer)
