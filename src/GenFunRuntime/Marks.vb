@@ -353,7 +353,7 @@ Namespace GenFunRuntime
         End Function
 
         Private Shared Function SamePlace(ByVal a As IPoint, ByVal b As IPoint, ByVal dTolerance As Double) As Boolean
-            Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2) <= dTolerance
+            Return DistanceXY(a, b) <= dTolerance
         End Function
 
         ''' <summary>The points grouped by place: each group the points within dTolerance of its first.</summary>

@@ -229,10 +229,6 @@ Namespace GenFunRuntime
             Return Math.Atan2(ax * by - ay * bx, ax * bx + ay * by)
         End Function
 
-        Private Shared Function DistanceXY(ByVal a As IPoint, ByVal b As IPoint) As Double
-            Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2)
-        End Function
-
         Private Shared Function SameXY(ByVal a As IPoint, ByVal b As IPoint) As Boolean
             Return a.X = b.X AndAlso a.Y = b.Y
         End Function

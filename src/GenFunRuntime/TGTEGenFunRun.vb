@@ -68,6 +68,11 @@ Namespace GenFunRuntime
             Return pFC.Search(FilterOf(pPoint, pFC), False).NextFeature()
         End Function
 
+        ''' <summary>The distance between two points in the plane.</summary>
+        Friend Shared Function DistanceXY(ByVal a As IPoint, ByVal b As IPoint) As Double
+            Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2)
+        End Function
+
         ''' <summary>How far along the curve the point nearest pPoint lies.</summary>
         Friend Shared Function DistanceAlong(ByVal pCurve As ICurve, ByVal pPoint As IPoint) As Double
             Dim dAlong As Double, dFrom As Double, bRight As Boolean
