@@ -120,11 +120,7 @@ Namespace GenFunRuntime
             Dim turn As New List(Of Double())
             For i As Integer = 0 To pParts.GeometryCount - 1
                 Dim pc As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
-                Dim l As New List(Of IPoint)
-                For k As Integer = 0 To pc.PointCount - 1
-                    If l.Count = 0 OrElse Not SameXY(l(l.Count - 1), pc.Point(k)) Then l.Add(pc.Point(k))
-                Next
-                If bRing AndAlso l.Count > 1 AndAlso SameXY(l(0), l(l.Count - 1)) Then l.RemoveAt(l.Count - 1)
+                Dim l As List(Of IPoint) = PartVertices(pc, bRing)
                 Dim t(l.Count - 1) As Double
                 For k As Integer = 0 To l.Count - 1
                     If bRing OrElse (k > 0 And k < l.Count - 1) Then t(k) = TurnAngle(l((k - 1 + l.Count) Mod l.Count), l(k), l((k + 1) Mod l.Count))
@@ -233,6 +229,17 @@ Namespace GenFunRuntime
             Return a.X = b.X AndAlso a.Y = b.Y
         End Function
 
+        ''' <summary>The vertices of a part with each run of repeated ones taken once, and a ring's
+        ''' (bRing) closing vertex left out.</summary>
+        Private Shared Function PartVertices(ByVal pc As IPointCollection, ByVal bRing As Boolean) As List(Of IPoint)
+            Dim l As New List(Of IPoint)
+            For k As Integer = 0 To pc.PointCount - 1
+                If l.Count = 0 OrElse Not SameXY(l(l.Count - 1), pc.Point(k)) Then l.Add(pc.Point(k))
+            Next
+            If bRing AndAlso l.Count > 1 AndAlso SameXY(l(0), l(l.Count - 1)) Then l.RemoveAt(l.Count - 1)
+            Return l
+        End Function
+
         ''' <summary>
         ''' The line of the cursor extended along its end segment, from the end nearer pEnd (the drag
         ''' goes from the line toward its target), to the nearest point where it meets another feature
@@ -316,11 +323,7 @@ Namespace GenFunRuntime
                 Dim bDone As Boolean = False
                 For i As Integer = 0 To pRings.GeometryCount - 1
                     Dim pc As IPointCollection = CType(pRings.Geometry(i), IPointCollection)
-                    Dim q As New List(Of IPoint)
-                    For k As Integer = 0 To pc.PointCount - 1
-                        If q.Count = 0 OrElse Not SameXY(q(q.Count - 1), pc.Point(k)) Then q.Add(pc.Point(k))
-                    Next
-                    If q.Count > 1 AndAlso SameXY(q(0), q(q.Count - 1)) Then q.RemoveAt(q.Count - 1)
+                    Dim q As List(Of IPoint) = PartVertices(pc, True)
                     Dim n As Integer = q.Count
                     ' Side k runs from vertex k to vertex k+1; a corner k is between sides k-1 and k.
                     Dim nearRight(n - 1) As Boolean, dirs(n - 1) As Double, lens(n - 1) As Double
