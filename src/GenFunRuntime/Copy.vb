@@ -43,11 +43,7 @@ Namespace GenFunRuntime
                 Dim pTargetSR As ISpatialReference = CType(pTarget, IGeoDataset).SpatialReference
                 Dim pSelection As IFeatureSelection = CType(pSourceLayer, IFeatureSelection)
                 If pEnvelope IsNot Nothing Then
-                    Dim pFilter As ISpatialFilter = New SpatialFilter
-                    pFilter.Geometry = pEnvelope
-                    pFilter.GeometryField = pSource.ShapeFieldName
-                    pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-                    pSelection.SelectFeatures(pFilter, esriSelectionResultEnum.esriSelectionResultNew, False)
+                    pSelection.SelectFeatures(FilterOf(pEnvelope, pSource), esriSelectionResultEnum.esriSelectionResultNew, False)
                 End If
                 Dim pCursor As ICursor = Nothing
                 pSelection.SelectionSet.Search(Nothing, False, pCursor)
@@ -107,11 +103,6 @@ Namespace GenFunRuntime
             Catch
                 Return False
             End Try
-        End Function
-
-        ''' <summary>A field that holds an attribute value (not the object id or the shape).</summary>
-        Friend Shared Function IsValueField(ByVal pField As IField) As Boolean
-            Return pField.Type <> esriFieldType.esriFieldTypeOID AndAlso pField.Type <> esriFieldType.esriFieldTypeGeometry
         End Function
 
         ''' <summary>

@@ -134,10 +134,7 @@ Namespace GenFunRuntime
                 Dim pGaps As List(Of IGeometry) = GapsIn(pLayer, pEnvelope)
                 If Not bCreate Then Return DrawOnScreen(pGaps, pFillSymbol, pApp)
                 For Each pGap In pGaps
-                    Dim pFeature As IFeature = pLayer.FeatureClass.CreateFeature()
-                    pFeature.Shape = pGap
-                    pFeature.Store()
-                    pInvalidArea.Add(pFeature)
+                    StoreNewFeature(pLayer.FeatureClass, pGap, pInvalidArea)
                 Next
                 Return True
             Catch
@@ -300,21 +297,14 @@ Namespace GenFunRuntime
         ''' clause: both ask for every feature in view.
         ''' </summary>
         Friend Shared Function FeaturesInView(ByVal pView As IActiveView, ByVal pFeatureClass As IFeatureClass, ByVal pLayerSR As ISpatialReference, ByVal sWhere As String) As List(Of IFeature)
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = ViewExtentIn(pView, pLayerSR)
-            pFilter.GeometryField = pFeatureClass.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
+            Dim pFilter As ISpatialFilter = FilterOf(ViewExtentIn(pView, pLayerSR), pFeatureClass)
             If sWhere <> ResourceStrings.GetString(12691) Then pFilter.WhereClause = sWhere
             Return FeaturesOf(pFeatureClass.Search(pFilter, False))
         End Function
 
         ''' <summary>The layer's polygons that meet the envelope (given in the layer's reference).</summary>
         Private Shared Function PolygonsIn(ByVal pLayer As IFeatureLayer, ByVal pEnvelope As IEnvelope) As List(Of IGeometry)
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = pEnvelope
-            pFilter.GeometryField = pLayer.FeatureClass.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-            Return FeaturesOf(pLayer.FeatureClass.Search(pFilter, False)).Select(Function(f) f.ShapeCopy).ToList()
+            Return FeaturesOf(pLayer.FeatureClass.Search(FilterOf(pEnvelope, pLayer.FeatureClass), False)).Select(Function(f) f.ShapeCopy).ToList()
         End Function
 
         Private Shared Function GapsIn(ByVal pLayer As IFeatureLayer, ByVal pEnvelope As IEnvelope) As List(Of IGeometry)
@@ -362,16 +352,8 @@ Namespace GenFunRuntime
             Return True
         End Function
 
-        Private Shared Function PointsOf(ByVal pPoints As IPointCollection) As List(Of IPoint)
-            Dim list As New List(Of IPoint)
-            For i = 0 To pPoints.PointCount - 1
-                list.Add(pPoints.Point(i))
-            Next
-            Return list
-        End Function
-
         Private Shared Function SamePlace(ByVal a As IPoint, ByVal b As IPoint, ByVal dTolerance As Double) As Boolean
-            Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2) <= dTolerance
+            Return DistanceXY(a, b) <= dTolerance
         End Function
 
         ''' <summary>The points grouped by place: each group the points within dTolerance of its first.</summary>

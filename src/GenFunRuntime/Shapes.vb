@@ -77,27 +77,12 @@ Namespace GenFunRuntime
                         Dim pOffset As IConstructCurve = New Polyline
                         pOffset.ConstructOffset(pLine, dSide * k * dOffset, CInt(iJoin))
                         If CType(pOffset, IGeometry).IsEmpty Then Continue For
-                        pInvalidArea.Add(NewFeatureLike(pFC, pFeature, CType(pOffset, IGeometry)))
+                        StoreNewFeature(pFC, CType(pOffset, IGeometry), pInvalidArea, pFeature)
                         bDone = True
                     Next
                 Next
             Next
             Return bDone
-        End Function
-
-        ''' <summary>A new feature of the class with pSource's attributes and the given shape, stored.</summary>
-        Friend Shared Function NewFeatureLike(ByVal pFC As IFeatureClass, ByVal pSource As IFeature, ByVal pShape As IGeometry) As IFeature
-            Dim pNew As IFeature = pFC.CreateFeature()
-            For i As Integer = 0 To pSource.Fields.FieldCount - 1
-                Select Case pSource.Fields.Field(i).Type
-                    Case esriFieldType.esriFieldTypeOID, esriFieldType.esriFieldTypeGeometry
-                    Case Else
-                        pNew.Value(i) = pSource.Value(i)
-                End Select
-            Next
-            pNew.Shape = pShape
-            pNew.Store()
-            Return pNew
         End Function
 
         ''' <summary>The corner of pFeature nearest pPoint chamfered by dDistance, or rounded by an arc
@@ -135,11 +120,7 @@ Namespace GenFunRuntime
             Dim turn As New List(Of Double())
             For i As Integer = 0 To pParts.GeometryCount - 1
                 Dim pc As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
-                Dim l As New List(Of IPoint)
-                For k As Integer = 0 To pc.PointCount - 1
-                    If l.Count = 0 OrElse Not SameXY(l(l.Count - 1), pc.Point(k)) Then l.Add(pc.Point(k))
-                Next
-                If bRing AndAlso l.Count > 1 AndAlso SameXY(l(0), l(l.Count - 1)) Then l.RemoveAt(l.Count - 1)
+                Dim l As List(Of IPoint) = PartVertices(pc, bRing)
                 Dim t(l.Count - 1) As Double
                 For k As Integer = 0 To l.Count - 1
                     If bRing OrElse (k > 0 And k < l.Count - 1) Then t(k) = TurnAngle(l((k - 1 + l.Count) Mod l.Count), l(k), l((k + 1) Mod l.Count))
@@ -244,12 +225,19 @@ Namespace GenFunRuntime
             Return Math.Atan2(ax * by - ay * bx, ax * bx + ay * by)
         End Function
 
-        Private Shared Function DistanceXY(ByVal a As IPoint, ByVal b As IPoint) As Double
-            Return Math.Sqrt((a.X - b.X) ^ 2 + (a.Y - b.Y) ^ 2)
-        End Function
-
         Private Shared Function SameXY(ByVal a As IPoint, ByVal b As IPoint) As Boolean
             Return a.X = b.X AndAlso a.Y = b.Y
+        End Function
+
+        ''' <summary>The vertices of a part with each run of repeated ones taken once, and a ring's
+        ''' (bRing) closing vertex left out.</summary>
+        Private Shared Function PartVertices(ByVal pc As IPointCollection, ByVal bRing As Boolean) As List(Of IPoint)
+            Dim l As New List(Of IPoint)
+            For k As Integer = 0 To pc.PointCount - 1
+                If l.Count = 0 OrElse Not SameXY(l(l.Count - 1), pc.Point(k)) Then l.Add(pc.Point(k))
+            Next
+            If bRing AndAlso l.Count > 1 AndAlso SameXY(l(0), l(l.Count - 1)) Then l.RemoveAt(l.Count - 1)
+            Return l
         End Function
 
         ''' <summary>
@@ -277,12 +265,8 @@ Namespace GenFunRuntime
                 pRay.FromPoint = pEndPoint
                 pRay.ToPoint = pFar
                 pRay.SpatialReference = pLine.SpatialReference
-                Dim pFilter As ISpatialFilter = New SpatialFilter
-                pFilter.Geometry = pRay
-                pFilter.GeometryField = pLayer.FeatureClass.ShapeFieldName
-                pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                 Dim pMeet As IPoint = Nothing, dBest As Double = Double.MaxValue
-                For Each pTarget As IFeature In FeaturesOf(pLayer.FeatureClass.Search(pFilter, False))
+                For Each pTarget As IFeature In FeaturesOf(pLayer.FeatureClass.Search(FilterOf(pRay, pLayer.FeatureClass), False))
                     If pTarget.OID = pFeature.OID Then Continue For
                     Dim pPoints As IPointCollection = CType(CType(pRay, ITopologicalOperator).Intersect(pTarget.Shape, esriGeometryDimension.esriGeometry0Dimension), IPointCollection)
                     For k As Integer = 0 To pPoints.PointCount - 1
@@ -339,11 +323,7 @@ Namespace GenFunRuntime
                 Dim bDone As Boolean = False
                 For i As Integer = 0 To pRings.GeometryCount - 1
                     Dim pc As IPointCollection = CType(pRings.Geometry(i), IPointCollection)
-                    Dim q As New List(Of IPoint)
-                    For k As Integer = 0 To pc.PointCount - 1
-                        If q.Count = 0 OrElse Not SameXY(q(q.Count - 1), pc.Point(k)) Then q.Add(pc.Point(k))
-                    Next
-                    If q.Count > 1 AndAlso SameXY(q(0), q(q.Count - 1)) Then q.RemoveAt(q.Count - 1)
+                    Dim q As List(Of IPoint) = PartVertices(pc, True)
                     Dim n As Integer = q.Count
                     ' Side k runs from vertex k to vertex k+1; a corner k is between sides k-1 and k.
                     Dim nearRight(n - 1) As Boolean, dirs(n - 1) As Double, lens(n - 1) As Double
@@ -426,14 +406,6 @@ Namespace GenFunRuntime
             Catch
                 Return False
             End Try
-        End Function
-
-        Private Shared Function PolygonUnder(ByVal pFC As IFeatureClass, ByVal pPoint As IPoint) As IFeature
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = pPoint
-            pFilter.GeometryField = pFC.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-            Return pFC.Search(pFilter, False).NextFeature()
         End Function
 
         ''' <summary>

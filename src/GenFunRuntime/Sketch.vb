@@ -30,57 +30,6 @@ Namespace GenFunRuntime
     Partial Public Class TGTEGenFunRun
 
         ''' <summary>
-        ''' Stores a copy of the shape as a new feature of the class, with the attributes of pSource
-        ''' or else those of vAttributes, and adds it to the invalid area. A shape of another kind
-        ''' than the class holds is refused with an error.
-        ''' </summary>
-        Friend Shared Function StoreNewFeature(ByVal pFeatureClass As IFeatureClass, ByVal pShape As IGeometry, ByVal pInvalidArea As IInvalidArea, Optional ByVal pSource As IFeature = Nothing, Optional ByVal vAttributes As Object = Nothing) As IFeature
-            If pShape.GeometryType <> pFeatureClass.ShapeType Then Throw New ArgumentException("The shape is not of the layer's kind")
-            Dim pFeature As IFeature = pFeatureClass.CreateFeature()
-            pFeature.Shape = CType(CType(pShape, IClone).Clone(), IGeometry)
-            If pSource IsNot Nothing Then CopyAttributes(pSource, pFeature) Else SetAttributes(pFeature, vAttributes)
-            pFeature.Store()
-            pInvalidArea.Add(pFeature)
-            Return pFeature
-        End Function
-
-        ''' <summary>
-        ''' Copies every field but the object id and the shape.
-        ''' </summary>
-        Friend Shared Sub CopyAttributes(ByVal pFrom As IFeature, ByVal pTo As IFeature)
-            For i As Integer = 0 To pFrom.Fields.FieldCount - 1
-                Select Case pFrom.Fields.Field(i).Type
-                    Case esriFieldType.esriFieldTypeOID, esriFieldType.esriFieldTypeGeometry
-                    Case Else
-                        pTo.Value(i) = pFrom.Value(i)
-                End Select
-            Next
-        End Sub
-
-        ''' <summary>
-        ''' Sets fields from the A tools' attribute collection: field name to text, as their grid
-        ''' fills it, read as a dictionary. Names the class lacks, the object id and the shape are
-        ''' left out, and so is text the field cannot take; the grid's text for a null value
-        ''' (resource 487) stores a null. Without a collection nothing is set.
-        ''' </summary>
-        Friend Shared Sub SetAttributes(ByVal pFeature As IFeature, ByVal vAttributes As Object)
-            Dim pAttributes As IDictionary = TryCast(vAttributes, IDictionary)
-            If pAttributes Is Nothing Then Exit Sub
-            For Each pEntry As DictionaryEntry In pAttributes
-                Dim lIndex As Integer = pFeature.Fields.FindField(CStr(pEntry.Key))
-                If lIndex < 0 Then Continue For
-                Select Case pFeature.Fields.Field(lIndex).Type
-                    Case esriFieldType.esriFieldTypeOID, esriFieldType.esriFieldTypeGeometry
-                        Continue For
-                End Select
-                Try
-                    pFeature.Value(lIndex) = If(CStr(pEntry.Value) = ResourceStrings.GetString(487), DBNull.Value, pEntry.Value)
-                Catch
-                End Try
-            Next
-        End Sub
-
-        ''' <summary>
         ''' The polygon simplified (a copy) and stored as a new feature.
         ''' </summary>
         Private Shared Function AddPolygon(ByVal pLayer As IFeatureLayer, ByVal pPolygon As IPolygon, ByVal pInvalidArea As IInvalidArea, ByVal vAttributes As Object) As Boolean
@@ -162,22 +111,15 @@ Namespace GenFunRuntime
         Public Function ET_SplitPolygonRun(ByVal pLayer As IFeatureLayer, ByVal pLine As IPolyline, ByVal pInvalidArea As IInvalidArea, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_SplitPolygonRun
             Try
                 Dim pFeatureClass As IFeatureClass = pLayer.FeatureClass
-                Dim pFilter As ISpatialFilter = New SpatialFilter
-                pFilter.Geometry = pLine
-                pFilter.GeometryField = pFeatureClass.ShapeFieldName
-                pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                 Dim bSplit As Boolean = False
-                For Each pFeature As IFeature In FeaturesOf(pFeatureClass.Search(pFilter, False))
+                For Each pFeature As IFeature In FeaturesOf(pFeatureClass.Search(FilterOf(pLine, pFeatureClass), False))
                     Dim pLeft As IGeometry = Nothing, pRight As IGeometry = Nothing
                     Try
                         CType(pFeature.ShapeCopy, ITopologicalOperator).Cut(pLine, pLeft, pRight)
                     Catch
                         Continue For
                     End Try
-                    pFeature.Shape = pLeft
-                    pFeature.Store()
-                    pInvalidArea.Add(pFeature)
-                    StoreNewFeature(pFeatureClass, pRight, pInvalidArea, pFeature)
+                    StorePieces(pLayer, pFeature, New List(Of IGeometry) From {pLeft, pRight}, pInvalidArea)
                     bSplit = True
                 Next
                 Return bSplit
@@ -310,11 +252,7 @@ Namespace GenFunRuntime
         ''' </summary>
         Public Function ET_ReshapePolygon(ByVal pLayer As IFeatureLayer, ByVal pSketch As IPolygon, ByVal iPriority As Short, ByVal pInvalidArea As IInvalidArea, ByVal pStartPoint As IPoint, ByVal pApp As Object) As Boolean Implements _TGTEGenFunRun.ET_ReshapePolygon
             Try
-                Dim pFilter As ISpatialFilter = New SpatialFilter
-                pFilter.Geometry = pStartPoint
-                pFilter.GeometryField = pLayer.FeatureClass.ShapeFieldName
-                pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-                Dim pFeature As IFeature = pLayer.FeatureClass.Search(pFilter, False).NextFeature
+                Dim pFeature As IFeature = PolygonUnder(pLayer.FeatureClass, pStartPoint)
                 If pFeature Is Nothing Then Return False
                 Dim pSketchPoints As IPointCollection = CType(CType(pSketch, IGeometryCollection).Geometry(0), IPointCollection)
                 Dim pPath As IPointCollection = New Path

@@ -90,14 +90,7 @@ Namespace GenFunRuntime
                 For Each pFeature In pFeatures
                     Dim pShape As IGeometry = pFeature.ShapeCopy
                     If pTaken IsNot Nothing AndAlso TopologySteps.HasArea(CType(pShape, ITopologicalOperator).Intersect(pTaken, esriGeometryDimension.esriGeometry2Dimension)) Then
-                        pInvalidArea.Add(pFeature)
-                        Dim pRest As IGeometry = CType(pShape, ITopologicalOperator).Difference(pTaken)
-                        If pRest.IsEmpty Then
-                            pFeature.Delete()
-                        Else
-                            pFeature.Shape = pRest
-                            pFeature.Store()
-                        End If
+                        TopologySteps.GiveUpArea(pFeature, pTaken, pInvalidArea)
                     End If
                     pTaken = If(pTaken Is Nothing, pShape, CType(pTaken, ITopologicalOperator).Union(pShape))
                 Next
@@ -244,21 +237,11 @@ Namespace GenFunRuntime
                         If iPriority < 0 Then
                             pShape = CType(pShape, ITopologicalOperator).Difference(pFeature.Shape)
                         Else
-                            pInvalidArea.Add(pFeature)
-                            Dim pRest As IGeometry = CType(pFeature.Shape, ITopologicalOperator).Difference(pShape)
-                            If pRest.IsEmpty Then
-                                pFeature.Delete()
-                            Else
-                                pFeature.Shape = pRest
-                                pFeature.Store()
-                            End If
+                            TopologySteps.GiveUpArea(pFeature, pShape, pInvalidArea)
                         End If
                     Next
                     If pShape.IsEmpty Then Continue For
-                    Dim pNew As IFeature = pTarget.CreateFeature()
-                    pNew.Shape = pShape
-                    pNew.Store()
-                    pInvalidArea.Add(pNew)
+                    StoreNewFeature(pTarget, pShape, pInvalidArea)
                 Next
                 Return True
             Catch
@@ -364,15 +347,6 @@ Namespace GenFunRuntime
             End Try
         End Function
 
-        ''' <summary>The features of a class that a geometry (in the class's reference) meets.</summary>
-        Friend Shared Function FilterOf(ByVal pGeometry As IGeometry, ByVal pFC As IFeatureClass) As ISpatialFilter
-            Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = pGeometry
-            pFilter.GeometryField = pFC.ShapeFieldName
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
-            Return pFilter
-        End Function
-
         ''' <summary>The steps the cleaning functions share.</summary>
         Private NotInheritable Class TopologySteps
 
@@ -425,6 +399,19 @@ Namespace GenFunRuntime
                 Return pArea IsNot Nothing AndAlso Not pArea.IsEmpty AndAlso CType(pArea, IArea).Area > 0
             End Function
 
+            ''' <summary>The polygon gives up what it shares with pArea: it keeps the rest, or is deleted
+            ''' when nothing is left. It goes to the invalid area first.</summary>
+            Friend Shared Sub GiveUpArea(ByVal pFeature As IFeature, ByVal pArea As IGeometry, ByVal pInvalidArea As IInvalidArea)
+                pInvalidArea.Add(pFeature)
+                Dim pRest As IGeometry = CType(pFeature.Shape, ITopologicalOperator).Difference(pArea)
+                If pRest.IsEmpty Then
+                    pFeature.Delete()
+                Else
+                    pFeature.Shape = pRest
+                    pFeature.Store()
+                End If
+            End Sub
+
             ''' <summary>
             ''' Cuts each line where the others of the list cross or touch it. A line keeps its feature
             ''' for its first piece; each other piece becomes a new feature of the class, with the
@@ -464,12 +451,6 @@ Namespace GenFunRuntime
                 Next
             End Sub
 
-            Friend Shared Function DistanceAlong(ByVal pCurve As ICurve, ByVal pPoint As IPoint) As Double
-                Dim dAlong As Double, dFrom As Double, bRight As Boolean
-                pCurve.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, New ESRI.ArcGIS.Geometry.Point, dAlong, dFrom, bRight)
-                Return dAlong
-            End Function
-
             ''' <summary>
             ''' The areas the lines close: the lines are joined into one (which cuts them where they
             ''' meet) and the faces of that network are traced, turning at each node onto the next line
@@ -488,7 +469,7 @@ Namespace GenFunRuntime
                 Dim leaving As New Dictionary(Of String, List(Of Integer))
                 For k = 0 To CType(pNetwork, IGeometryCollection).GeometryCount - 1
                     Dim pPart As IPointCollection = CType(pNetwork, IGeometryCollection).Geometry(k)
-                    Dim pts = Enumerable.Range(0, pPart.PointCount).Select(Function(i) pPart.Point(i)).ToArray()
+                    Dim pts = PointsOf(pPart).ToArray()
                     If pts.Length < 2 Then Continue For
                     For Each pRun In {pts, Enumerable.Reverse(pts).ToArray()}
                         If Not leaving.ContainsKey(NodeKey(pRun(0))) Then leaving(NodeKey(pRun(0))) = New List(Of Integer)
