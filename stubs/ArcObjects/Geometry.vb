@@ -167,7 +167,6 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property GeometryCount As Integer
         ReadOnly Property Geometry(ByVal index As Integer) As IGeometry
         Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
-        Sub RemoveGeometries(ByVal index As Integer, ByVal count As Integer)
     End Interface
 
     Public Interface ITopologicalOperator
@@ -192,8 +191,6 @@ Namespace ESRI.ArcGIS.Geometry
         Function Contains(ByVal other As IGeometry) As Boolean
         Function Within(ByVal other As IGeometry) As Boolean
         Function Disjoint(ByVal other As IGeometry) As Boolean
-        Function Touches(ByVal other As IGeometry) As Boolean
-        Function Crosses(ByVal other As IGeometry) As Boolean
         Function Overlaps(ByVal other As IGeometry) As Boolean
         Function Equals(ByVal other As IGeometry) As Boolean
     End Interface
@@ -205,7 +202,6 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IProximityOperator
         Function ReturnDistance(ByVal other As IGeometry) As Double
         Function ReturnNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension) As IPoint
-        Sub QueryNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension, ByVal nearest As IPoint)
     End Interface
 
     Public Interface ISpatialReference

@@ -85,28 +85,14 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
 
         Public Function ReturnNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension) As IPoint Implements IProximityOperator.ReturnNearestPoint
-            Dim nearest As New Point()
-            QueryNearestPoint(p, extension, nearest)
-            Return nearest
+            Return Point.At(NetTopologySuite.Operation.Distance.DistanceOp.NearestPoints(ToNts(), NtsOf(p))(0), m_sr)
         End Function
-
-        Public Sub QueryNearestPoint(ByVal p As IPoint, ByVal extension As esriSegmentExtension, ByVal nearest As IPoint) Implements IProximityOperator.QueryNearestPoint
-            Dim c = NetTopologySuite.Operation.Distance.DistanceOp.NearestPoints(ToNts(), NtsOf(p))(0)
-            nearest.PutCoords(c.X, c.Y)
-            nearest.SpatialReference = m_sr
-        End Sub
 
         Public Function Within(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Within
             Return Not IsEmpty AndAlso NtsOf(other).Covers(ToNts())
         End Function
         Public Function Disjoint(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Disjoint
             Return IsEmpty OrElse other.IsEmpty OrElse ToNts().Disjoint(NtsOf(other))
-        End Function
-        Public Function Touches(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Touches
-            Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Touches(NtsOf(other))
-        End Function
-        Public Function Crosses(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Crosses
-            Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Crosses(NtsOf(other))
         End Function
         Public Function Overlaps(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Overlaps
             Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Overlaps(NtsOf(other))
@@ -1043,10 +1029,6 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public Sub RemoveGeometries(ByVal index As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
-            Parts.RemoveRange(index, count)
-        End Sub
-
         Public Overrides Sub ReverseOrientation()
             For Each part In Parts
                 part.Coords.Reverse()
@@ -1429,10 +1411,6 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IGeometryCollection.AddGeometry
             m_items.Insert(Multipoint.InsertIndex(m_items.Count, before, after), inGeometry)
-        End Sub
-
-        Public Sub RemoveGeometries(ByVal index As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
-            m_items.RemoveRange(index, count)
         End Sub
     End Class
 
