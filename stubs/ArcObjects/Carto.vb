@@ -7,7 +7,6 @@ Imports ESRI.ArcGIS.Display
 Namespace ESRI.ArcGIS.Carto
 
     Public Enum esriViewDrawPhase
-        esriViewNone = 0
         esriViewBackground = 1
         esriViewGeography = 2
         esriViewGeoSelection = 4

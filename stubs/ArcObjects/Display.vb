@@ -14,15 +14,12 @@ Namespace ESRI.ArcGIS.Display
 
     Public Enum esriSimpleLineStyle
         esriSLSSolid = 0
-        esriSLSDash = 1
-        esriSLSDot = 2
     End Enum
 
     Public Enum esriSimpleMarkerStyle
         esriSMSCircle = 0
         esriSMSSquare = 1
         esriSMSCross = 2
-        esriSMSX = 3
         esriSMSDiamond = 4
     End Enum
 

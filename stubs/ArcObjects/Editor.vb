@@ -11,7 +11,6 @@ Namespace ESRI.ArcGIS.Editor
     Public Enum esriEditState
         esriStateNotEditing = 0
         esriStateEditing = 1
-        esriStateEditingUnfocused = 2
     End Enum
 
     Public Interface IEditor

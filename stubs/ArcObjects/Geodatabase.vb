@@ -16,7 +16,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Enum esriSpatialRelEnum
-        esriSpatialRelUndefined = 0
         esriSpatialRelIntersects = 1
         esriSpatialRelEnvelopeIntersects = 2
         esriSpatialRelIndexIntersects = 3
@@ -103,8 +102,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriWorkspaceType
         esriFileSystemWorkspace = 0
-        esriLocalDatabaseWorkspace = 1
-        esriRemoteDatabaseWorkspace = 2
     End Enum
 
     Public Interface IWorkspace

@@ -2,7 +2,6 @@
 Namespace ESRI.ArcGIS.Geometry
 
     Public Enum esriGeometryType
-        esriGeometryNull = 0
         esriGeometryPoint = 1
         esriGeometryMultipoint = 2
         esriGeometryPolyline = 3
@@ -15,7 +14,6 @@ Namespace ESRI.ArcGIS.Geometry
     End Enum
 
     Public Enum esriGeometryDimension
-        esriGeometryNoDimension = 0
         esriGeometry0Dimension = 1
         esriGeometry1Dimension = 2
         esriGeometry2Dimension = 4
@@ -24,12 +22,8 @@ Namespace ESRI.ArcGIS.Geometry
     Public Enum esriSegmentExtension
         esriNoExtension = 0
         esriExtendTangentAtFrom = 1
-        esriExtendEmbeddedAtFrom = 2
         esriExtendAtFrom = 3
         esriExtendTangentAtTo = 4
-        esriExtendTangents = 5
-        esriExtendEmbeddedAtTo = 8
-        esriExtendEmbedded = 10
         esriExtendAtTo = 12
     End Enum
 
@@ -112,8 +106,6 @@ Namespace ESRI.ArcGIS.Geometry
     End Interface
 
     Public Enum esriConstructOffsetEnum
-        esriConstructOffsetSimple = 1
-        esriConstructOffsetMitered = 2
         esriConstructOffsetBevelled = 4
         esriConstructOffsetRounded = 8
     End Enum

@@ -53,8 +53,6 @@ Namespace ESRI.ArcGIS.SystemUI
 
     Public Enum esriCmdBarType
         esriCmdBarTypeToolbar = 0
-        esriCmdBarTypeMenu = 1
-        esriCmdBarTypeShortcutMenu = 2
     End Enum
 
     Public Interface ICompletionNotify
