@@ -14,11 +14,6 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Protected m_name As String
         Protected m_toolTip As String
 
-        Public Overridable ReadOnly Property Bitmap As Bitmap
-            Get
-                Return m_bitmap
-            End Get
-        End Property
         Public Overridable ReadOnly Property Caption As String
             Get
                 Return m_caption
@@ -37,11 +32,6 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Public Overridable ReadOnly Property Enabled As Boolean
             Get
                 Return m_enabled
-            End Get
-        End Property
-        Public Overridable ReadOnly Property Message As String
-            Get
-                Return m_message
             End Get
         End Property
         Public Overridable ReadOnly Property Name As String

@@ -43,7 +43,6 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IEnumLayer
         Function [Next]() As ILayer
-        Sub Reset()
     End Interface
 
     Public Interface IMap
@@ -208,9 +207,6 @@ Namespace ESRI.ArcGIS.Carto
             m_index += 1
             Return m_layers(m_index - 1)
         End Function
-        Public Sub Reset() Implements IEnumLayer.Reset
-            m_index = 0
-        End Sub
     End Class
 
     Public MustInherit Class ElementBase

@@ -29,9 +29,7 @@ Namespace ESRI.ArcGIS.Display
 
     Public Structure tagRECT
         Public left As Integer
-        Public top As Integer
         Public right As Integer
-        Public bottom As Integer
     End Structure
 
     Public Interface ISymbol
@@ -215,7 +213,7 @@ Namespace ESRI.ArcGIS.Display
         Public ReadOnly Property DeviceFrame As tagRECT Implements IDisplayTransformation.DeviceFrame
             Get
                 Dim size = m_display.PixelSize
-                Return New tagRECT With {.left = 0, .top = 0, .right = size.Width, .bottom = size.Height}
+                Return New tagRECT With {.left = 0, .right = size.Width}
             End Get
         End Property
 
@@ -591,7 +589,6 @@ Namespace ESRI.ArcGIS.Display
     Public Class GroupFeedback
         Implements IDisplayFeedback, ISet
         Private ReadOnly m_items As New List(Of Object)
-        Private m_next As Integer
         Private m_display As IScreenDisplay
         Public Property Display As IScreenDisplay Implements IDisplayFeedback.Display
             Get
@@ -613,19 +610,6 @@ Namespace ESRI.ArcGIS.Display
         End Sub
         Public Sub Add(ByVal unk As Object) Implements ISet.Add
             m_items.Add(unk)
-        End Sub
-        Public ReadOnly Property Count As Integer Implements ISet.Count
-            Get
-                Return m_items.Count
-            End Get
-        End Property
-        Public Function [Next]() As Object Implements ISet.Next
-            If m_next >= m_items.Count Then Return Nothing
-            m_next += 1
-            Return m_items(m_next - 1)
-        End Function
-        Public Sub Reset() Implements ISet.Reset
-            m_next = 0
         End Sub
     End Class
 

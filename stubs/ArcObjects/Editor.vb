@@ -16,10 +16,7 @@ Namespace ESRI.ArcGIS.Editor
     Public Interface IEditor
         ReadOnly Property Display As IScreenDisplay
         ReadOnly Property EditState As esriEditState
-        ReadOnly Property Map As IMap
         ReadOnly Property EditWorkspace As IWorkspace
-        Sub StartEditing(ByVal workspace As IWorkspace)
-        Sub StopEditing(ByVal saveChanges As Boolean)
         Sub StartOperation()
         Sub StopOperation(ByVal menuText As String)
         Sub AbortOperation()
@@ -28,7 +25,6 @@ Namespace ESRI.ArcGIS.Editor
 
     Public Interface IEditLayers
         ReadOnly Property CurrentLayer As IFeatureLayer
-        Sub SetCurrentLayer(ByVal layer As IFeatureLayer, ByVal subtype As Integer)
         Function IsEditable(ByVal layer As IFeatureLayer) As Boolean
     End Interface
 
@@ -113,11 +109,6 @@ Namespace ESRI.ArcGIS.Editor
             End Get
         End Property
 
-        Public ReadOnly Property Map As IMap Implements IEditor.Map
-            Get
-                Return s_state.Map
-            End Get
-        End Property
 
         Public ReadOnly Property EditState As esriEditState Implements IEditor.EditState
             Get
@@ -139,7 +130,7 @@ Namespace ESRI.ArcGIS.Editor
         End Property
 
         ''' <summary>Edits the feature layers of the map that belong to the workspace.</summary>
-        Public Sub StartEditing(ByVal workspace As IWorkspace) Implements IEditor.StartEditing
+        Public Sub StartEditing(ByVal workspace As IWorkspace)
             If s_state.Editing Then Exit Sub
             s_state.Workspace = DirectCast(workspace, Workspace)
             s_state.Workspace.StartEditing()
@@ -155,7 +146,7 @@ Namespace ESRI.ArcGIS.Editor
             If s_state.Editing Then Fire(Happening.SelectionChanged)
         End Sub
 
-        Public Sub StopEditing(ByVal saveChanges As Boolean) Implements IEditor.StopEditing
+        Public Sub StopEditing(ByVal saveChanges As Boolean)
             If Not s_state.Editing Then Exit Sub
             s_state.Workspace.StopEditing(saveChanges)
             s_state.Editing = False
@@ -199,7 +190,7 @@ Namespace ESRI.ArcGIS.Editor
             End Get
         End Property
 
-        Public Sub SetCurrentLayer(ByVal layer As IFeatureLayer, ByVal subtype As Integer) Implements IEditLayers.SetCurrentLayer
+        Public Sub SetCurrentLayer(ByVal layer As IFeatureLayer, ByVal subtype As Integer)
             s_state.CurrentLayer = layer
             Fire(Happening.CurrentLayerChanged)
         End Sub

@@ -2,10 +2,7 @@
 Namespace ESRI.ArcGIS.esriSystem
 
     Public Interface ISet
-        ReadOnly Property Count As Integer
         Sub Add(ByVal unk As Object)
-        Function [Next]() As Object
-        Sub Reset()
     End Interface
 
     Public Interface IClone
