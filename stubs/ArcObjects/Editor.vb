@@ -109,7 +109,6 @@ Namespace ESRI.ArcGIS.Editor
             End Get
         End Property
 
-
         Public ReadOnly Property EditState As esriEditState Implements IEditor.EditState
             Get
                 Return If(s_state.Editing, esriEditState.esriStateEditing, esriEditState.esriStateNotEditing)

@@ -46,9 +46,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IFeatureBuffer
-        Property Shape As IGeometry
-        Property Value(ByVal index As Integer) As Object
-        ReadOnly Property Fields As IFields
     End Interface
 
     Public Interface IFeature
@@ -66,10 +63,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IFeatureCursor
         Function NextFeature() As IFeature
-        Sub UpdateFeature(ByVal feature As IFeature)
-        Sub DeleteFeature()
-        Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object
-        Sub Flush()
     End Interface
 
     Public Interface IQueryFilter
@@ -105,7 +98,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Interface IWorkspace
-        ReadOnly Property PathName As String
         ReadOnly Property Type As esriWorkspaceType
     End Interface
 
@@ -127,9 +119,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function FeatureCount(ByVal filter As IQueryFilter) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor
         Function Update(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor
-        Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor
         Function CreateFeature() As IFeature
-        Function CreateFeatureBuffer() As IFeatureBuffer
         Function GetFeature(ByVal oid As Integer) As IFeature
     End Interface
 

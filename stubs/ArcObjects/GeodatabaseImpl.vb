@@ -93,13 +93,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property [Class] As FeatureClass
-            Get
-                Return Owner
-            End Get
-        End Property
-
-        Public Property Shape As IGeometry Implements IFeature.Shape, IFeatureBuffer.Shape
+        Public Property Shape As IGeometry Implements IFeature.Shape
             Get
                 Return DirectCast(Values(Owner.ShapeIndex), IGeometry)
             End Get
@@ -115,7 +109,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public Property Value(ByVal index As Integer) As Object Implements IFeature.Value, IFeatureBuffer.Value
+        Public Property Value(ByVal index As Integer) As Object Implements IFeature.Value
             Get
                 Return Values(index)
             End Get
@@ -128,7 +122,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
-        Public ReadOnly Property Fields As IFields Implements IFeature.Fields, IFeatureBuffer.Fields
+        Public ReadOnly Property Fields As IFields Implements IFeature.Fields
             Get
                 Return Owner.Fields
             End Get
@@ -165,24 +159,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                 If f IsNot Nothing Then Return f
             Loop
         End Function
-
-        Public Sub UpdateFeature(ByVal feature As IFeature) Implements IFeatureCursor.UpdateFeature
-            feature.Store()
-        End Sub
-
-        Public Sub DeleteFeature() Implements IFeatureCursor.DeleteFeature
-            m_class.Remove(m_oids(m_index))
-        End Sub
-
-        Public Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object Implements IFeatureCursor.InsertFeature
-            Dim source = DirectCast(buffer, Feature)
-            Dim f As New Feature(m_class, -1, m_class.CopyValues(source.Values))
-            f.Store()
-            Return f.OID
-        End Function
-
-        Public Sub Flush() Implements IFeatureCursor.Flush
-        End Sub
     End Class
 
     Public Class QueryFilter
@@ -321,17 +297,13 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return Search(filter, recycling)
         End Function
 
-        Public Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor Implements IFeatureClass.Insert
-            Return New FeatureCursor(Me, New List(Of Integer))
-        End Function
-
         Public Function CreateFeature() As IFeature Implements IFeatureClass.CreateFeature
             Dim f = DirectCast(CreateFeatureBuffer(), Feature)
             f.Store()
             Return f
         End Function
 
-        Public Function CreateFeatureBuffer() As IFeatureBuffer Implements IFeatureClass.CreateFeatureBuffer
+        Public Function CreateFeatureBuffer() As IFeatureBuffer
             Return New Feature(Me, -1, NewValues())
         End Function
 
@@ -546,20 +518,9 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Class Workspace
         Implements IWorkspace, IFeatureWorkspace, IVersionedWorkspace, IVersion
 
-        Private ReadOnly m_path As String
         Friend ReadOnly Classes As New List(Of FeatureClass)
         Private m_operation As List(Of Action)
         Private m_session As List(Of List(Of Action))
-
-        Public Sub New(ByVal path As String)
-            m_path = path
-        End Sub
-
-        Public ReadOnly Property PathName As String Implements IWorkspace.PathName
-            Get
-                Return m_path
-            End Get
-        End Property
 
         ''' <summary>A folder of shapefiles, or classes in memory of the same kind.</summary>
         Public ReadOnly Property Type As esriWorkspaceType Implements IWorkspace.Type
@@ -586,12 +547,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public Sub RefreshVersion() Implements IVersion.RefreshVersion
         End Sub
-
-        Public ReadOnly Property IsBeingEdited As Boolean
-            Get
-                Return m_session IsNot Nothing
-            End Get
-        End Property
 
         Public Sub StartEditing()
             m_session = New List(Of List(Of Action))

@@ -57,7 +57,7 @@ Namespace ArcMapHost
         Private Function WorkspaceFor(ByVal folder As String) As Workspace
             Dim ws As Workspace = Nothing
             If Not m_workspaces.TryGetValue(folder, ws) Then
-                ws = New Workspace(folder)
+                ws = New Workspace()
                 m_workspaces(folder) = ws
             End If
             Return ws
