@@ -34,11 +34,6 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
                 Return m_enabled
             End Get
         End Property
-        Public Overridable ReadOnly Property Name As String
-            Get
-                Return m_name
-            End Get
-        End Property
         Public Overridable ReadOnly Property Tooltip As String
             Get
                 Return m_toolTip

@@ -183,7 +183,6 @@ Namespace ESRI.ArcGIS.Geometry
         Function Contains(ByVal other As IGeometry) As Boolean
         Function Within(ByVal other As IGeometry) As Boolean
         Function Disjoint(ByVal other As IGeometry) As Boolean
-        Function Overlaps(ByVal other As IGeometry) As Boolean
         Function Equals(ByVal other As IGeometry) As Boolean
     End Interface
 

@@ -94,9 +94,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public Function Disjoint(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Disjoint
             Return IsEmpty OrElse other.IsEmpty OrElse ToNts().Disjoint(NtsOf(other))
         End Function
-        Public Function Overlaps(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Overlaps
-            Return Not IsEmpty AndAlso Not other.IsEmpty AndAlso ToNts().Overlaps(NtsOf(other))
-        End Function
         Public Function SameShape(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Equals
             If IsEmpty OrElse other Is Nothing OrElse other.IsEmpty Then Return IsEmpty AndAlso other IsNot Nothing AndAlso other.IsEmpty
             Return ToNts().EqualsTopologically(NtsOf(other))

@@ -108,13 +108,6 @@ Namespace ArcMapHost
             Return GeometryBase.FromNts(New NetTopologySuite.IO.WKTReader().Read(wkt), kind, sr)
         End Function
 
-        Public Function Layer(ByVal name As String) As FeatureLayer
-            For i = 0 To Map.LayerCount - 1
-                If String.Equals(Map.Layer(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return DirectCast(Map.Layer(i), FeatureLayer)
-            Next
-            Return Nothing
-        End Function
-
         Public Sub ZoomToFullExtent()
             Dim full = Map.FullExtent
             If Not full.IsEmpty Then
