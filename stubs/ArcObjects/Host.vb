@@ -57,7 +57,7 @@ Namespace ArcMapHost
         Private Function WorkspaceFor(ByVal folder As String) As Workspace
             Dim ws As Workspace = Nothing
             If Not m_workspaces.TryGetValue(folder, ws) Then
-                ws = New Workspace(folder)
+                ws = New Workspace()
                 m_workspaces(folder) = ws
             End If
             Return ws
@@ -106,13 +106,6 @@ Namespace ArcMapHost
         ''' <summary>A shape of the given kind from WKT.</summary>
         Public Shared Function Shape(ByVal wkt As String, ByVal kind As esriGeometryType, Optional ByVal sr As ISpatialReference = Nothing) As GeometryBase
             Return GeometryBase.FromNts(New NetTopologySuite.IO.WKTReader().Read(wkt), kind, sr)
-        End Function
-
-        Public Function Layer(ByVal name As String) As FeatureLayer
-            For i = 0 To Map.LayerCount - 1
-                If String.Equals(Map.Layer(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return DirectCast(Map.Layer(i), FeatureLayer)
-            Next
-            Return Nothing
         End Function
 
         Public Sub ZoomToFullExtent()

@@ -2,10 +2,7 @@
 Namespace ESRI.ArcGIS.esriSystem
 
     Public Interface ISet
-        ReadOnly Property Count As Integer
         Sub Add(ByVal unk As Object)
-        Function [Next]() As Object
-        Sub Reset()
     End Interface
 
     Public Interface IClone
@@ -53,8 +50,6 @@ Namespace ESRI.ArcGIS.SystemUI
 
     Public Enum esriCmdBarType
         esriCmdBarTypeToolbar = 0
-        esriCmdBarTypeMenu = 1
-        esriCmdBarTypeShortcutMenu = 2
     End Enum
 
     Public Interface ICompletionNotify
