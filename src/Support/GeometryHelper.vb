@@ -148,36 +148,6 @@ Namespace Support
             End Select
         End Function
 
-        ''' <summary>
-        ''' The method of a course: its second field names it, either as the traverse window names
-        ''' it or as the course input dialog lists it (both list the methods of a kind in the same
-        ''' order). Empty when the course names no method of its kind.
-        ''' </summary>
-        Public Function GetCourseMethod(ByVal sDir As String) As String
-            Dim sFields() As String = Split(sDir, ResourceStrings.GetString(20923))
-            If sFields.Length < 2 Then Return ""
-            Dim iMethods(), iNames() As Integer
-            Select Case sFields(0)
-                Case ResourceStrings.GetString(5673)
-                    iMethods = New Integer() {67068, 67082, 67096, 67107}
-                    iNames = New Integer() {66688, 68128, 68157, 68168}
-                Case ResourceStrings.GetString(21094)
-                    iMethods = New Integer() {67123, 67141, 67155, 67162, 67177, 67184}
-                    iNames = New Integer() {68175, 68198, 68217, 68242, 68261, 68282}
-                Case ResourceStrings.GetString(67198)
-                    iMethods = New Integer() {67225, 67240, 67251, 67258, 67273, 67280}
-                    iNames = New Integer() {68175, 68198, 68217, 68242, 68261, 68282}
-                Case Else
-                    Return ""
-            End Select
-            For i As Integer = 0 To iMethods.Length - 1
-                If sFields(1) = ResourceStrings.GetString(iMethods(i)) Or sFields(1) = ResourceStrings.GetString(iNames(i)) Then
-                    Return ResourceStrings.GetString(iMethods(i))
-                End If
-            Next
-            Return ""
-        End Function
-
         Private Function NewLine(ByVal dX As Double, ByVal dY As Double, ByVal dX2 As Double, ByVal dY2 As Double) As ISegment
             Dim pFrom As IPoint = New ESRI.ArcGIS.Geometry.Point
             Dim pTo As IPoint = New ESRI.ArcGIS.Geometry.Point

@@ -85,17 +85,4 @@ Public Class CogoTests
         AssertAt(-100, 110, GeometryHelper.CreateLineAngleDist(pNext, 0, 10).ToPoint)
     End Sub
 
-    <Fact>
-    Public Sub ACourseNamesItsMethodAsTheWindowOrTheInputDialogDoes()
-        Dim sSep As String = ResourceStrings.GetString(20923)
-        Dim sLine As String = ResourceStrings.GetString(5673)
-        Dim sCurve As String = ResourceStrings.GetString(21094)
-        ' The dialog's third line method is the window's delta-XY method.
-        Assert.Equal(ResourceStrings.GetString(67096), GeometryHelper.GetCourseMethod(sLine & sSep & ResourceStrings.GetString(68157) & sSep & "1" & sSep & "" & sSep & "2"))
-        Assert.Equal(ResourceStrings.GetString(67155), GeometryHelper.GetCourseMethod(sCurve & sSep & ResourceStrings.GetString(67155) & sSep & "1"))
-        ' A curve method on a line course, or no method, names nothing.
-        Assert.Equal("", GeometryHelper.GetCourseMethod(sLine & sSep & ResourceStrings.GetString(67155)))
-        Assert.Equal("", GeometryHelper.GetCourseMethod(sLine))
-    End Sub
-
 End Class
