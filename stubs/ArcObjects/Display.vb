@@ -560,9 +560,13 @@ Namespace ESRI.ArcGIS.Display
         Public Overloads Sub AddPoint(ByVal point As IPoint) Implements INewPolygonFeedback.AddPoint
             MyBase.AddPoint(point)
         End Sub
+        ''' <summary>The sketched ring, closed and as drawn; a tool that needs a simple polygon
+        ''' simplifies it itself.</summary>
         Public Function [Stop]() As IPolygon Implements INewPolygonFeedback.Stop
             Dim g = Build(Of Polygon)()
-            g.Simplify()
+            For Each part In g.Parts.OfType(Of Ring)()
+                part.Coords = part.Closed().ToList()
+            Next
             Return g
         End Function
     End Class

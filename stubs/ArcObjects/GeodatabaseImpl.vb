@@ -98,6 +98,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return DirectCast(Values(Owner.ShapeIndex), IGeometry)
             End Get
             Set(ByVal value As IGeometry)
+                If value IsNot Nothing AndAlso value.GeometryType <> Owner.ShapeType Then Throw New ArgumentException("The geometry's type is not the feature class's shape type")
                 Values(Owner.ShapeIndex) = value
             End Set
         End Property

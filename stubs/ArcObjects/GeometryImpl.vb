@@ -99,7 +99,7 @@ Namespace ESRI.ArcGIS.Geometry
             Return ToNts().EqualsTopologically(NtsOf(other))
         End Function
 
-        Public ReadOnly Property IsSimple As Boolean Implements ITopologicalOperator.IsSimple
+        Public Overridable ReadOnly Property IsSimple As Boolean Implements ITopologicalOperator.IsSimple
             Get
                 Dim g = ToNts()
                 Return If(g.Dimension = NG.Dimension.Surface, g.IsValid, g.IsSimple)
@@ -1114,7 +1114,9 @@ Namespace ESRI.ArcGIS.Geometry
             Return Factory.CreateMultiLineString(lines)
         End Function
 
-        ''' <summary>Drops repeated vertices and parts that hold no segment.</summary>
+        ''' <summary>Drops repeated vertices and parts that hold no segment; a part that runs over
+        ''' itself again becomes the lines it covers, each stretch once and without the vertices
+        ''' that no longer turn it.</summary>
         Public Overrides Sub Simplify()
             For Each part In Parts
                 Dim kept As New List(Of NG.Coordinate)
@@ -1124,8 +1126,37 @@ Namespace ESRI.ArcGIS.Geometry
                 part.Coords = kept
             Next
             Parts.RemoveAll(Function(p) p.Coords.Count < 2)
+            For i = Parts.Count - 1 To 0 Step -1
+                If Not Retraces({Parts(i).Coords}) Then Continue For
+                Dim merger As New NetTopologySuite.Operation.Linemerge.LineMerger()
+                merger.Add(Factory.CreateLineString(Parts(i).Coords.ToArray()).Union())
+                Parts.RemoveAt(i)
+                Parts.InsertRange(i, merger.GetMergedLineStrings().Select(Function(l) New Path(NetTopologySuite.Simplify.DouglasPeuckerLineSimplifier.Simplify(l.Coordinates, 0))))
+            Next
             MyBase.Simplify()
         End Sub
+
+        ''' <summary>Only a segment of no length, or two segments sharing more than a point, make a
+        ''' polyline not simple; crossing itself does not.</summary>
+        Public Overrides ReadOnly Property IsSimple As Boolean
+            Get
+                Return Not Retraces(Parts.Select(Function(p) p.Coords))
+            End Get
+        End Property
+
+        ''' <summary>Whether a segment of these vertex runs has no length or overlaps another.</summary>
+        Private Shared Function Retraces(ByVal runs As IEnumerable(Of List(Of NG.Coordinate))) As Boolean
+            Dim segments = runs.SelectMany(Function(c) c.Skip(1).Select(Function(b, i) New NG.LineSegment(c(i), b))).ToList()
+            Dim li As New NetTopologySuite.Algorithm.RobustLineIntersector()
+            For i = 0 To segments.Count - 1
+                If segments(i).Length = 0 Then Return True
+                For j = i + 1 To segments.Count - 1
+                    li.ComputeIntersection(segments(i).P0, segments(i).P1, segments(j).P0, segments(j).P1)
+                    If li.IntersectionNum = 2 Then Return True
+                Next
+            Next
+            Return False
+        End Function
 
         Public Overrides Function Copy() As GeometryBase
             Return CopyPartsTo(New Polyline())

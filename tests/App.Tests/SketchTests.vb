@@ -230,6 +230,10 @@ Public Class SketchTests
         Sketch(reshape, 20, 90, 20, 120, 60, 120, 60, 90)
         reshape.OnDblClick()
         Assert.InRange(Area(s.Features(pPolygons)(0)), 10700, 10900)
+        ' The same bump sketched counter-clockwise on the right polygon.
+        Sketch(reshape, 180, 90, 180, 120, 140, 120, 140, 90)
+        reshape.OnDblClick()
+        Assert.InRange(Area(s.Features(pPolygons)(1)), 10700, 10900)
 
         s.Editor.SetCurrentLayer(pLines, 0)
         Dim delete = s.CreateCommand(Of EvdaTo.ETDeleteVerices)()

@@ -245,4 +245,16 @@ Public Class TopologyTests
         Assert.Equal({50.0, 100}, Areas(pLayer))
     End Sub
 
+    <Fact>
+    Public Sub ValidatingDropsRetracedSegmentsAndLeavesLinesThatOnlyCrossThemselves()
+        Dim pLayer = Layer(esriGeometryType.esriGeometryPolyline, "LINESTRING(0 0, 10 0, 5 0)", "LINESTRING(0 0, 10 10, 10 0, 0 10, 0 0)")
+        s.StartEditing(pLayer)
+        s.CreateCommand(Of EvdaTo.ETValidateEdits)().OnClick()
+
+        Dim pRetraced As IPointCollection = s.Features(pLayer)(0).Shape, pEight As IPointCollection = s.Features(pLayer)(1).Shape
+        Assert.Equal({0.0, 0, 10, 0}, {pRetraced.Point(0).X, pRetraced.Point(0).Y, pRetraced.Point(1).X, pRetraced.Point(1).Y})
+        Assert.Equal(2, pRetraced.PointCount)
+        Assert.Equal(5, pEight.PointCount)
+    End Sub
+
 End Class
