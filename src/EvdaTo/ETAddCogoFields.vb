@@ -137,10 +137,10 @@ Public NotInheritable Class ETAddCogoFields
 
     End Property
 
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
     End Sub
 
-    Private Sub m_pEditorEvents_OnStopEditing()
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
     End Sub
 
     Public Overrides Sub OnClick()

@@ -98,6 +98,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
                     ' m_pEditorEvents_OnStartEditing. Without it the command would never become
                     ' enabled.
                     m_pEditorEvents = m_pEditor
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf SetButtonEnable
 
                     'Disable if it is not ArcMap
                     m_enabled = m_bEnable

@@ -88,6 +88,7 @@ Public NotInheritable Class ETDrawArrows
 
                 m_pEditor = EditorAccess.GetEditor()
                 m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
+                AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf bind
 
                 m_enabled = m_bEnabled
 

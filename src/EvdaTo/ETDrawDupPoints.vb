@@ -95,6 +95,7 @@ Public NotInheritable Class ETDrawDupPoints : Inherits BaseCommand
                     MapSession.MxApplication = hook
                     m_pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = m_pEditor
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf RefreshState
                 End If
             End If
 
@@ -160,7 +161,7 @@ Public NotInheritable Class ETDrawDupPoints : Inherits BaseCommand
         MapHelpers.ETReleaseObject(obj)
     End Sub
 
-    Private Sub UpdateEnabled()
+    Private Sub UpdateEnabled() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_enabled = GeoHelper.IsAvailable(ResourceStrings.GetString(1146))

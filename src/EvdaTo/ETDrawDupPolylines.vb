@@ -129,6 +129,8 @@ Public NotInheritable Class ETDrawDupPolylines
                     'Edit Events hooked up to this object
                     'the editor object will control when this object can be enabled.
                     m_pEditorEvents = m_pEditor
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf IDocumentEvents_NewDocument
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).OpenDocument, AddressOf IDocumentEvents_OpenDocument
                     ' The value comes from m_bEnabled, which the document event handlers set. The
                     ' Enabled property reads m_bEnabled directly.
                     m_enabled = m_bEnabled

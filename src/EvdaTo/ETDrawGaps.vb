@@ -100,6 +100,7 @@ Public NotInheritable Class ETDrawGaps
                 MapSession.MxApplication = hook
                 pEditor = EditorAccess.GetEditor()
                 m_pEditorEvents = pEditor
+                AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf Check_RenveTia10_Registered
                 MyBase.m_enabled = blnEnable
             Else
                 MyBase.m_enabled = False

@@ -86,6 +86,7 @@ Namespace EvdaTo
                     ' The editor is cast to the Editor class so the WithEvents field can receive
                     ' its events.
                     m_pEditorEvents = CType(m_pEditor, Editor)
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf UpdateAndRefresh
 
                 End If
             End If
@@ -139,7 +140,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub UpdateEnabled()
+    Private Sub UpdateEnabled() Handles m_pEditorEvents.OnStartEditing
         ' Enable...
 
         Try

@@ -112,6 +112,7 @@ Public NotInheritable Class ETDrawNodes
                     ' Assigning the editor to the WithEvents field connects this class's handlers
                     ' for editor events.
                     m_pEditorEvents = m_pEditor
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf RefreshDrawState
                     ' The Enabled property reads m_bAvailable directly rather than this field.
                     m_enabled = m_bAvailable
 
@@ -189,7 +190,7 @@ Public NotInheritable Class ETDrawNodes
         End Try
 
     End Sub
-    Private Sub CheckAvailability()
+    Private Sub CheckAvailability() Handles m_pEditorEvents.OnStartEditing
         Try
 
             ' Unlike RefreshDrawState, a failure here leaves m_bAvailable at its previous value.

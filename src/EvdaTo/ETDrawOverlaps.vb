@@ -116,6 +116,7 @@ Public NotInheritable Class ETDrawOverlaps
                 MapSession.MxApplication = CType(hook, IMxApplication)
                 g_pEditor = EditorAccess.GetEditor() '隐含的Editor位于Common中
                 m_pEditorEvents = CType(g_pEditor, Editor)
+                AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf RefreshEnabled
                 MyBase.m_enabled = m_enabled
             Else
                 MyBase.m_enabled = False
@@ -153,7 +154,7 @@ Public NotInheritable Class ETDrawOverlaps
     ''' <summary>
     ''' Unlike RefreshEnabled, a failure here keeps the previous enabled state.
     ''' </summary>
-    Private Sub RecheckEnabled()
+    Private Sub RecheckEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception

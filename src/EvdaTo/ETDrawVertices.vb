@@ -95,6 +95,7 @@ Inherits BaseCommand
                     ' Holding the editor in a WithEvents field is what lets its events reach this
                     ' class.
                     m_pEditorEvents = CType(pEditor, Editor)
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf RefreshVerticesLayer
                 End If
             End If
         Catch ex As Exception

@@ -140,7 +140,7 @@ Public NotInheritable Class ETExplodeCommand
 
     End Sub
 
-    Private Sub UpdateEnabledOnSelection()
+    Private Sub UpdateEnabledOnSelection() Handles m_pEditorEvents.OnSelectionChanged
         Try
 
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))

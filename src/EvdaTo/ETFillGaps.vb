@@ -120,6 +120,7 @@ Namespace EvdaTo
 
                     m_pEditor = EditorAccess.GetEditor()
                     Me.m_pEditorEvents = m_pEditor
+                    AddHandler CType(CType(hook, IApplication).Document, IDocumentEvents_Event).NewDocument, AddressOf OnSetupComplete
 
                     Me.m_enabled = m_IsEnabled
 

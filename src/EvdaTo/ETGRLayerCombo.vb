@@ -84,6 +84,10 @@ Partial Public NotInheritable Class ETGRLayerCombo
                     ' application reference are visible outside this class.
                     MapSession.Session.MapDocument = m_pDocument
                     GTextCommand_InitLayers()
+                    m_DocumentEvents = CType(m_pDocument, IDocumentEvents_Event)
+                    AddHandler m_DocumentEvents.NewDocument, AddressOf GTextCommand_NewDocument
+                    m_ActiveViewEvents = CType(m_map, IActiveViewEvents_Event)
+                    AddHandler m_ActiveViewEvents.ItemAdded, AddressOf GTextCommand_FullExtentUpdated
                     GTextCommand_RemplirCombo()
                     MapSession.Session.Application = CType(hook, IApplication)
                 Else

@@ -134,7 +134,7 @@ Namespace EvdaTo
 
         End Sub
 
-        Private Sub m_pEditorEvents_OnCreateFeature()
+        Private Sub m_pEditorEvents_OnCreateFeature() Handles m_pEditorEvents.OnCreateFeature
             Try
                 m_enabled = GeoHelper.IsLayerInArcMap(clsStringsR.ET_SplitDistance_Layer)
             Catch ex As System.Exception

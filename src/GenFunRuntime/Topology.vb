@@ -285,6 +285,8 @@ Namespace GenFunRuntime
                         Dim i As Integer = 1
                         While i < pPart.PointCount
                             If pPart.PointCount > iLeast AndAlso TopologySteps.Near(pPart.Point(i - 1), pPart.Point(i), dFuzzy) Then
+                                ' At a ring's closing vertex the duplicate before it goes, so the ring stays closed.
+                                If TypeOf pPart Is IRing AndAlso i = pPart.PointCount - 1 Then i -= 1
                                 pPart.RemovePoints(i, 1)
                                 bChanged = True
                             Else

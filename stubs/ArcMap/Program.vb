@@ -11,6 +11,7 @@ Module Program
         window.Session.LoadAssembly(Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App.dll")))
         window.Session.OpenBars()
         window.Build()
+        window.Session.Document.FireNewDocument()
         Application.Run(window)
     End Sub
 End Module

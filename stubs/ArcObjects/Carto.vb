@@ -62,6 +62,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface IActiveViewEvents_Event
+        Event ItemAdded(ByVal Item As Object)
     End Interface
 
     Public Interface IElement
@@ -276,7 +277,7 @@ Namespace ESRI.ArcGIS.Carto
 
     ''' <summary>The focus map: its layers, graphics and selection, drawn on the application's display.</summary>
     Public Class Map
-        Implements IMap, IActiveView, IGraphicsContainer, IGraphicsContainerSelect, IMapAdmin2, ISelectionEvents
+        Implements IMap, IActiveView, IGraphicsContainer, IGraphicsContainerSelect, IMapAdmin2, ISelectionEvents, IActiveViewEvents_Event
 
         Private ReadOnly m_layers As New List(Of ILayer)
         Private ReadOnly m_elements As New List(Of IElement)
@@ -287,6 +288,7 @@ Namespace ESRI.ArcGIS.Carto
         Public Event AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
         ''' <summary>Raised by Refresh and PartialRefresh: the host repaints its window.</summary>
         Public Event RefreshRequested()
+        Public Event ItemAdded(ByVal Item As Object) Implements IActiveViewEvents_Event.ItemAdded
 
         Public Sub New(ByVal display As ScreenDisplay)
             m_display = display
@@ -299,6 +301,7 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub AddLayer(ByVal layer As ILayer)
             m_layers.Add(layer)
             If SpatialReference Is Nothing AndAlso TypeOf layer Is IGeoDataset Then SpatialReference = DirectCast(layer, IGeoDataset).SpatialReference
+            RaiseEvent ItemAdded(layer)
         End Sub
 
         Public ReadOnly Property LayerCount As Integer Implements IMap.LayerCount

@@ -57,6 +57,7 @@ Namespace ESRI.ArcGIS.Editor
         Public Event OnCurrentTaskChanged()
         Public Event OnSetSnapping()
         Public Event OnSelectionChanged()
+        Public Event OnCreateFeature(ByVal obj As IFeature)
 
         Private Enum Happening
             StartEditing
@@ -65,6 +66,7 @@ Namespace ESRI.ArcGIS.Editor
             StopOperation
             CurrentLayerChanged
             SelectionChanged
+            CreateFeature
         End Enum
 
         Public Sub New()
@@ -79,7 +81,7 @@ Namespace ESRI.ArcGIS.Editor
             s_state = New SessionState() With {.Map = map}
         End Sub
 
-        Private Shared Sub Fire(ByVal what As Happening)
+        Private Shared Sub Fire(ByVal what As Happening, Optional ByVal obj As IFeature = Nothing)
             Dim live As New List(Of Editor)
             SyncLock s_instances
                 For Each w In s_instances
@@ -88,11 +90,11 @@ Namespace ESRI.ArcGIS.Editor
                 Next
             End SyncLock
             For Each e In live
-                e.Raise(what)
+                e.Raise(what, obj)
             Next
         End Sub
 
-        Private Sub Raise(ByVal what As Happening)
+        Private Sub Raise(ByVal what As Happening, ByVal obj As IFeature)
             Select Case what
                 Case Happening.StartEditing : RaiseEvent OnStartEditing()
                 Case Happening.StopEditing : RaiseEvent OnStopEditing()
@@ -100,6 +102,7 @@ Namespace ESRI.ArcGIS.Editor
                 Case Happening.StopOperation : RaiseEvent OnStopOperation()
                 Case Happening.CurrentLayerChanged : RaiseEvent OnCurrentLayerChanged()
                 Case Happening.SelectionChanged : RaiseEvent OnSelectionChanged()
+                Case Happening.CreateFeature : RaiseEvent OnCreateFeature(obj)
             End Select
         End Sub
 
@@ -143,6 +146,11 @@ Namespace ESRI.ArcGIS.Editor
         ''' that is the edit selection.</summary>
         Friend Shared Sub NotifySelectionChanged()
             If s_state.Editing Then Fire(Happening.SelectionChanged)
+        End Sub
+
+        ''' <summary>A new feature was stored: in the edit workspace, that is OnCreateFeature.</summary>
+        Friend Shared Sub NotifyCreated(ByVal feature As Feature)
+            If s_state.Editing AndAlso feature.Owner.Workspace Is s_state.Workspace Then Fire(Happening.CreateFeature, feature)
         End Sub
 
         Public Sub StopEditing(ByVal saveChanges As Boolean)

@@ -295,18 +295,31 @@ Namespace ESRI.ArcGIS.ArcMapUI
     End Interface
 
     Public Interface IDocumentEvents_Event
+        Event NewDocument()
+        Event OpenDocument()
     End Interface
 
     Public Class MxDocument
-        Implements ESRI.ArcGIS.Framework.IDocument, IMxDocument
+        Implements ESRI.ArcGIS.Framework.IDocument, IMxDocument, IDocumentEvents_Event
 
         Private ReadOnly m_map As Map
         Private ReadOnly m_bars As New ESRI.ArcGIS.Framework.CommandBars()
         ''' <summary>The search tolerance in pixels.</summary>
         Public Property SearchTolerancePixels As Integer = 3
 
+        Public Event NewDocument() Implements IDocumentEvents_Event.NewDocument
+        ''' <summary>Declared for the commands that listen to it; the host opens no map document,
+        ''' so nothing raises it.</summary>
+        Public Event OpenDocument() Implements IDocumentEvents_Event.OpenDocument
+
         Public Sub New(ByVal map As Map)
             m_map = map
+        End Sub
+
+        ''' <summary>The host has made this document, new, and created the commands: they hear
+        ''' NewDocument, as in ArcMap at start.</summary>
+        Public Sub FireNewDocument()
+            RaiseEvent NewDocument()
         End Sub
 
         Public ReadOnly Property CommandBars As ESRI.ArcGIS.Framework.ICommandBars Implements ESRI.ArcGIS.Framework.IDocument.CommandBars

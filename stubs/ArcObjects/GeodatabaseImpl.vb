@@ -130,8 +130,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
 
         Public Sub Store() Implements IFeature.Store
-            If m_oid < 0 Then m_oid = Owner.NewOid()
+            Dim isNew = m_oid < 0
+            If isNew Then m_oid = Owner.NewOid()
             Owner.Put(m_oid, Values)
+            If isNew Then ESRI.ArcGIS.Editor.Editor.NotifyCreated(Me)
         End Sub
 
         Public Sub Delete() Implements IFeature.Delete

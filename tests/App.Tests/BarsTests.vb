@@ -102,6 +102,9 @@ Public Class BarsTests
         Dim box = MapSession.Session.LayerCombo
         Assert.Equal(box.Handle.ToInt32(), control.hWnd)
         Assert.Equal({"Parcels", "Roads"}, box.Items.Cast(Of String)().ToArray())
+        ' A layer added later shows without making the control again.
+        s.AddLayer("Wells", esriGeometryType.esriGeometryPoint, {"POINT(5 5)"})
+        Assert.Equal({"Parcels", "Roads", "Wells"}, box.Items.Cast(Of String)().ToArray())
     End Sub
 
     <Fact>

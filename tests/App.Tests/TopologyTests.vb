@@ -206,6 +206,13 @@ Public Class TopologyTests
             DragOver(tool, -1, 19, 11, 21)
             Assert.Equal(2, CType(s.Features(pLines)(0).Shape, IPointCollection).PointCount)
             Assert.Equal(ResourceStrings.GetText(14612), s.Editor.LastOperation)
+
+            ' A duplicate just before a ring's closing vertex goes; the ring stays closed.
+            Dim pPolygons = Layer(esriGeometryType.esriGeometryPolygon, "POLYGON((20 100, 20 110, 30 110, 30 100, 20.2 100, 20 100))")
+            s.StartEditing(pPolygons)
+            DragOver(tool, 19, 99, 31, 111)
+            Dim pRing As IPointCollection = s.Features(pPolygons)(0).Shape
+            Assert.Equal({"20 100", "20 110", "30 110", "30 100", "20 100"}, Enumerable.Range(0, pRing.PointCount).Select(Function(k) pRing.Point(k).X & " " & pRing.Point(k).Y))
         Finally
             SettingsAccessor.Settings.Fuzzy = dOld
         End Try
