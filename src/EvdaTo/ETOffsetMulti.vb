@@ -414,6 +414,8 @@ Namespace EvdaTo
             ' The count is asked for only when the stored value is not positive; otherwise the
             ' saved count is used without a prompt.
             If sOffCopies <= 0 Then
+                ' The distance prompt closed (and so disposed) its form: the count gets a new one.
+                test = New NumericInputForm
                 sOffCopies = test.getModalResult(ResourceStrings.GetString(45642), CShort(sOffCopies), ResourceStrings.GetString(45671), False, pEnv1)
                 If sOffCopies <= 0 Then
                     MsgBox(ResourceStrings.GetString(45678))

@@ -38,5 +38,36 @@ Friend Class LayerSelectionForm
         CType(pMap, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphicSelection, Nothing, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' The selected graphics leave the focus map.
+    ''' </summary>
+    Private Sub CmdDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdDelete.Click
+        Dim pMap As IMap = CType(CType(MapSession.MxApplication, IApplication).Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap
+        Dim pSelect As IGraphicsContainerSelect = pMap
+        For i As Integer = pSelect.ElementSelectionCount - 1 To 0 Step -1
+            CType(pMap, IGraphicsContainer).DeleteElement(pSelect.SelectedElement(i))
+        Next
+        LabSelected.Text = MapGraphics.ET_GetSelectedElementCount().ToString
+        CType(pMap, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' The selected graphics become one group element in their place, selected.
+    ''' </summary>
+    Private Sub CmdGroupElements_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdGroupElements.Click
+        Dim pMap As IMap = CType(CType(MapSession.MxApplication, IApplication).Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap
+        Dim pSelect As IGraphicsContainerSelect = pMap
+        If pSelect.ElementSelectionCount = 0 Then Exit Sub
+        Dim pGroup As IGroupElement = New GroupElement
+        For Each pElement As IElement In Enumerable.Range(0, pSelect.ElementSelectionCount).Select(Function(i) pSelect.SelectedElement(i)).ToList()
+            pGroup.AddElement(pElement)
+            CType(pMap, IGraphicsContainer).DeleteElement(pElement)
+        Next
+        CType(pMap, IGraphicsContainer).AddElement(CType(pGroup, IElement), 0)
+        pSelect.SelectElement(CType(pGroup, IElement))
+        LabSelected.Text = MapGraphics.ET_GetSelectedElementCount().ToString
+        CType(pMap, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
+    End Sub
+
 End Class
 End Namespace

@@ -89,6 +89,7 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IEllipseElement
     End Interface
     Public Interface IGroupElement
+        Sub AddElement(ByVal element As IElement)
     End Interface
     Public Interface IInkGraphic
     End Interface
@@ -258,6 +259,25 @@ Namespace ESRI.ArcGIS.Carto
         End Property
     End Class
 
+    ''' <summary>Graphics held as one element: its geometry is their envelope, and it is drawn as
+    ''' its members.</summary>
+    Public Class GroupElement
+        Inherits ElementBase
+        Implements IGroupElement
+        Friend ReadOnly Members As New List(Of IElement)
+        Public Sub AddElement(ByVal element As IElement) Implements IGroupElement.AddElement
+            Members.Add(element)
+            Dim env = If(Geometry Is Nothing, element.Geometry.Envelope, Geometry.Envelope)
+            env.Union(element.Geometry.Envelope)
+            Geometry = env
+        End Sub
+        Friend Overrides ReadOnly Property SymbolObject As Object
+            Get
+                Return Nothing
+            End Get
+        End Property
+    End Class
+
     ''' <summary>Collects what changed; Invalidate asks the display to be redrawn.</summary>
     Public Class InvalidArea
         Implements IInvalidArea
@@ -382,7 +402,7 @@ Namespace ESRI.ArcGIS.Carto
                 Next
                 RaiseEvent AfterDraw(m_display, esriViewDrawPhase.esriViewGeoSelection)
                 If gr IsNot Nothing Then
-                    For Each e In m_elements.OfType(Of ElementBase)()
+                    For Each e In m_elements.SelectMany(Function(x) If(TypeOf x Is GroupElement, DirectCast(x, GroupElement).Members, New List(Of IElement) From {x})).OfType(Of ElementBase)()
                         If e.Geometry IsNot Nothing Then m_display.Paint(gr, ToMap(e.Geometry), e.SymbolObject)
                     Next
                 End If

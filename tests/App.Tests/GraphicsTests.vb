@@ -295,6 +295,32 @@ Public Class GraphicsTests
         Assert.Equal({pLine, pMarker}, {s.Map.SelectedElement(0), s.Map.SelectedElement(1)})
     End Sub
 
+    <Fact>
+    Public Sub SelectedGraphicsAreGroupedInTheirPlaceAndDeleted()
+        Dim pLine As New LineElement With {.Geometry = ArcMapHost.HostSession.Shape("LINESTRING(0 0, 1 1)", esriGeometryType.esriGeometryPolyline), .Name = "a"}
+        Dim pMarker As New MarkerElement With {.Geometry = ArcMapHost.HostSession.Shape("POINT(3 3)", esriGeometryType.esriGeometryPoint), .Name = "a"}
+        Dim pOther As New MarkerElement With {.Geometry = ArcMapHost.HostSession.Shape("POINT(9 9)", esriGeometryType.esriGeometryPoint), .Name = "b"}
+        For Each e As IElement In {pLine, pMarker, pOther}
+            s.Map.AddElement(e, 0)
+        Next
+        Dim sShown As New List(Of String)
+        Dim iCounts As New List(Of Integer)
+        Dialogs.Answer(Of LayerSelectionForm)(Sub(f)
+                                                  f.CmbNames.Text = "a"
+                                                  f.CmdSelect.PerformClick()
+                                                  f.CmdGroupElements.PerformClick()
+                                                  sShown.Add(f.LabSelected.Text)
+                                                  iCounts.Add(s.Graphics.Count)
+                                                  f.CmdDelete.PerformClick()
+                                                  sShown.Add(f.LabSelected.Text)
+                                                  f.CmdClose.PerformClick()
+                                              End Sub)
+        s.CreateCommand(Of EvdaTo.ETSelGraphicsCommand)().OnClick()
+        Assert.Equal({"1", "0"}, sShown)
+        Assert.Equal({2}, iCounts)
+        Assert.Equal({pOther}, s.Graphics)
+    End Sub
+
     ' Rules the graphics functions rest on.
 
     <Fact>

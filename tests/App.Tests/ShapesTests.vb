@@ -15,14 +15,15 @@ Public Class ShapesTests
         Implements IDisposable
         Private ReadOnly m_dist, m_chamfer, m_fillet, m_angle As Double
         Private ReadOnly m_copies As Short
+        Private ReadOnly m_each As Boolean
         Public Sub New()
             With SettingsAccessor.Settings
-                m_dist = .OffDist : m_copies = .OffCopies : m_chamfer = .Chamfer : m_fillet = .Fillet : m_angle = .AngleTolerance
+                m_dist = .OffDist : m_copies = .OffCopies : m_chamfer = .Chamfer : m_fillet = .Fillet : m_angle = .AngleTolerance : m_each = .OffParEach
             End With
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
             With SettingsAccessor.Settings
-                .OffDist = m_dist : .OffCopies = m_copies : .Chamfer = m_chamfer : .Fillet = m_fillet : .AngleTolerance = m_angle
+                .OffDist = m_dist : .OffCopies = m_copies : .Chamfer = m_chamfer : .Fillet = m_fillet : .AngleTolerance = m_angle : .OffParEach = m_each
             End With
         End Sub
     End Class
@@ -69,6 +70,25 @@ Public Class ShapesTests
             s.Drag(Tool(Of EvdaTo.ETOffsetDouble)(s), {{-1, -9.5}, {1, -9.2}})
             Assert.Equal({"LINESTRING (2 -10, 2 -9)", "LINESTRING (-2 -10, -2 -9)"}, Wkts(s, layer).Skip(6))
             Assert.Equal(8, s.Features(layer).Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OffsetMultiAsksForTheDistanceAndThenTheCountOnOneDrag()
+        Using New KeptSettings()
+            Dim layer As FeatureLayer = Nothing
+            Dim s = Editing(layer, esriGeometryType.esriGeometryPolyline, "LINESTRING(0 0,10 0)")
+            SettingsAccessor.Settings.OffParEach = True
+            SettingsAccessor.Settings.OffCopies = 0
+            For Each sValue In {"2", "2"}
+                Dialogs.Answer(Of NumericInputForm)(Sub(f)
+                                                        f.ValueTextBox.Text = sValue
+                                                        f.OkButton.PerformClick()
+                                                    End Sub)
+            Next
+            s.Drag(Tool(Of EvdaTo.ETOffsetMulti)(s), {{5, 1}, {5, -3}})
+            Assert.Empty(Dialogs.Messages)
+            Assert.Equal({"LINESTRING (0 -2, 10 -2)", "LINESTRING (0 -4, 10 -4)"}, Wkts(s, layer).Skip(1))
         End Using
     End Sub
 
