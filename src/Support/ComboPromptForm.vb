@@ -106,6 +106,19 @@ Friend Class ComboPromptForm
 
     End Function
 
+    ''' <summary>
+    ''' The lists offer the whole numbers from lStart to lEnd and from lStart2 to lEnd2; the text
+    ''' set from the defaults stays.
+    ''' </summary>
+    Private Sub ComboPromptForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        For l As Long = lStart To lEnd
+            Cmb1.Items.Add(l.ToString)
+        Next
+        For l As Long = lStart2 To lEnd2
+            Cmb2.Items.Add(l.ToString)
+        Next
+    End Sub
+
 
 End Class
 End Namespace

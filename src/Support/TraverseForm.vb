@@ -1030,7 +1030,16 @@ End Function
         PickMapTool(5690)
     End Sub
 
+    ''' <summary>
+    ''' A course whose direction standardizeDir cannot read is refused with a message, and no row
+    ''' is added.
+    ''' </summary>
     Private Sub CmdAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim box As TextBox = If(CmbMethod.SelectedIndex = 1, TxtC3, If(CmbMethod.SelectedIndex = 0 AndAlso CmbSMethod.Text = ResourceStrings.GetString(67068), TxtS1, Nothing))
+        If box IsNot Nothing AndAlso Not standardizeDir(box.Text, CmbDirType.Text, CmbAngType.Text, m_lAngPrec, "") Then
+            MsgBox(My.Resources.TraverseUnreadableDirection)
+            Exit Sub
+        End If
         flexiAddCourse(CourseFromInput(), DirectionUnits())
         createTraverse(True, m_bIsOpenClosed)
     End Sub

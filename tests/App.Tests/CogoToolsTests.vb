@@ -99,6 +99,25 @@ Public Class CogoToolsTests
     End Sub
 
     <Fact>
+    Public Sub AddRefusesADirectionTheWindowCannotRead()
+        Dim w = OpenWindow()
+        w.LabXStart.Text = "0"
+        w.LabYStart.Text = "0"
+        w.TabCogo.SelectedTab = w.TabPage2
+        w.CmbDirType.SelectedIndex = 3
+        w.CmbAngType.SelectedIndex = 1
+        w.CmbMethod.SelectedIndex = 0
+        w.CmbSMethod.Text = ResourceStrings.GetString(67068)
+        w.TxtS2.Text = "10"
+        For Each sDir In {"N95E", "N45E"}
+            w.TxtS1.Text = sDir
+            w.CmdAdd.PerformClick()
+        Next
+        Assert.Equal({"TraverseUnreadableDirection"}, Dialogs.Messages)
+        Assert.Equal(1, w.PFlexGrid.RowCount)
+    End Sub
+
+    <Fact>
     Public Sub TheTraverseToolLoadsAFeaturesCoursesAndAttributesAndTheWindowRebuildsItsShape()
         Dim w = OpenWindow()
         w.CmbAngType.SelectedIndex = 1

@@ -121,12 +121,15 @@ Public Class SmoothTests
     <Fact>
     Public Sub TSplineCommandAtFullTensionKeepsTheSelectedPolygonsSides()
         Dim layer = Selected(esriGeometryType.esriGeometryPolygon, Square)
+        Dim sOffered As String() = Nothing
         Dialogs.Answer(Of ComboPromptForm)(Sub(f)
+                                               sOffered = {f.Cmb1.Items(0), f.Cmb1.Items(f.Cmb1.Items.Count - 1), f.Cmb2.Items(0), f.Cmb2.Items(f.Cmb2.Items.Count - 1)}
                                                f.Cmb1.Text = "2"
                                                f.Cmb2.Text = "100"
                                                f.CmdOK.PerformClick()
                                            End Sub)
         s.CreateCommand(Of EvdaTo.ETSmoothTSplineCommand)().OnClick()
+        Assert.Equal({"2", "20", "1", "100"}, sOffered)
         Dim pts = Vertices(layer)
         Assert.Equal(9, pts.Count)
         Assert.True(Has(pts, 0, 0) AndAlso Has(pts, 0, 5) AndAlso Has(pts, 5, 10))
