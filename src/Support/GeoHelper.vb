@@ -210,13 +210,12 @@ Friend Module GeoHelper
     End Function
 
     ''' <summary>
-    ''' A cursor over the features CountFeatures counts for the same arguments, in the same order, or
-    ''' Nothing when there are none. Its callers call the cursor of tag 474 an update cursor; any other
-    ''' tag only names the cursor for its caller.
+    ''' A cursor over the features CountFeatures counts for the same arguments, in the same order;
+    ''' when there are none, as a search does, a cursor that holds none. Its callers call the cursor of
+    ''' tag 474 an update cursor; any other tag only names the cursor for its caller.
     ''' </summary>
     Public Function GetFeatureCursor(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, ByVal pSpatialReference As ISpatialReference, ByVal sMode As String, ByVal sTag As String) As IFeatureCursor
         Dim pSpatialFilter As ISpatialFilter = GetSpatialFilter(pGeometry, pFeatureClass, pSpatialReference)
-        If pFeatureClass.FeatureCount(pSpatialFilter) = 0 Then Return Nothing
         If sTag = ResourceStrings.GetString(474) Then Return pFeatureClass.Update(pSpatialFilter, False)
         Return pFeatureClass.Search(pSpatialFilter, False)
     End Function

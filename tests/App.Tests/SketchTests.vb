@@ -249,6 +249,26 @@ Public Class SketchTests
     End Sub
 
     <Fact>
+    Public Sub AClickThatMeetsNoFeatureChangesNothingAndShowsNoMessage()
+        Dim pPolygons = s.AddLayer("parcels", esriGeometryType.esriGeometryPolygon, {Square(0, 0, 10)})
+        Dim pPoints = s.AddLayer("wells", esriGeometryType.esriGeometryPoint, {"POINT(5 5)"})
+        s.StartEditing(pPolygons)
+        SettingsAccessor.Settings.Chamfer = 2
+        SettingsAccessor.Settings.Fillet = 2
+        For Each tool As BaseTool In {s.CreateCommand(Of EvdaTo.ETInsertVertex)(), s.CreateCommand(Of EvdaTo.ETChamferSingle)(), s.CreateCommand(Of EvdaTo.ETFilletSingle)()}
+            tool.OnClick()
+            s.Click(tool, 50, 50)
+        Next
+        s.Editor.SetCurrentLayer(pPoints, 0)
+        Dim pointTool = s.CreateCommand(Of EvdaTo.ETDrawPointA)()
+        pointTool.OnClick()
+        s.Click(pointTool, 50, 50, button:=2)
+        Assert.Empty(Dialogs.Messages)
+        Assert.Equal(5, CType(s.Features(pPolygons)(0).Shape, IPointCollection).PointCount)
+        Assert.Single(s.Features(pPoints))
+    End Sub
+
+    <Fact>
     Public Sub TheEngineSetsGridTextByFieldTypeAndLeavesShapesItCannotEdit()
         Dim pPoints = s.AddLayer("wells", esriGeometryType.esriGeometryPoint, {}, {"NAME"})
         CType(pPoints.FeatureClass, FeatureClass).AddField(New Field("DEPTH", esriFieldType.esriFieldTypeInteger))

@@ -51,10 +51,10 @@ Public Class SupportHelpersTests
         Assert.Equal(all.Take(2), Oids(GeoHelper.GetFeatureCursor(env, fc, sr, ResourceStrings.GetString(266), ResourceStrings.GetString(287))))
         Assert.Equal(all.Take(2), Oids(GeoHelper.GetFeatureCursor(env, fc, sr, ResourceStrings.GetString(266), ResourceStrings.GetString(474))))
 
-        ' A box that meets nothing gives 0 and no cursor, so the commands leave before StartOperation.
+        ' A box that meets nothing gives 0 and a cursor that holds nothing, as a search does.
         env = Box(s, layer, 30, 30, 40, 40)
         Assert.Equal(0, GeoHelper.CountFeatures(env, fc, sr, ResourceStrings.GetString(266)))
-        Assert.Null(GeoHelper.GetFeatureCursor(env, fc, sr, ResourceStrings.GetString(266), ResourceStrings.GetString(474)))
+        Assert.Null(GeoHelper.GetFeatureCursor(env, fc, sr, ResourceStrings.GetString(266), ResourceStrings.GetString(474)).NextFeature())
 
         ' The selection cursor hands back the count; no selection gives no cursor.
         Dim count As Integer = -1
