@@ -135,7 +135,7 @@ Public NotInheritable Class ETBuildPolygons
         Dim pInvalidArea As IInvalidArea
         Dim pMouseCursor As IMouseCursor
         Dim pGeoDataset As IGeoDataset
-        Dim bLastChecked, bPersistFields As Boolean
+        Dim bLastChecked, bPersistFields, bOperationOpen As Boolean
         Dim cNewValue As String
         Dim iPriority As Short
         Dim daCurrentData As Double
@@ -189,6 +189,11 @@ Public NotInheritable Class ETBuildPolygons
             ''Input the Target Layer Name
             pInLayerName = peForm.getModalResult(cConst.csBuildPolygs, cConst.csSelFeatureLayer, _
                                                 cNewValue, pEnvGeometry, cConst.csTarget, False, True)
+            If (pInLayerName = cConst.csCurrLayer) Then
+                MsgBox(cConst.csFailNoCurrLayerForPolys)
+                Exit Sub
+            End If
+
             ' An empty answer skips this check and falls to the lookup below, which shows a
             ' message; a non-empty unknown name exits here silently.
             If Len(pInLayerName) > 0 Then
@@ -196,11 +201,6 @@ Public NotInheritable Class ETBuildPolygons
                 If pInLayer Is Nothing Then
                     Exit Sub
                 End If
-            End If
-
-            If (cNewValue = cConst.csCurrLayer) Then
-                MsgBox(cConst.csFailNoCurrLayerForPolys)
-                Exit Sub
             End If
 
             pTargetFeatureLayer = GeoHelper.ETGetLayerByName(pInLayerName)
@@ -224,6 +224,7 @@ Public NotInheritable Class ETBuildPolygons
             ' StartOperation and StopOperation bracket the run so the whole build becomes one undo
             ' step named csBuildPolygs.
             m_editor.StartOperation()
+            bOperationOpen = True
 
             bLastChecked = MapSession.GenFunRunner.ET_BuildPolygonRun(pInOutLayerName, pTargetFeatureLayer, daCurrentData, iPriority, _
                                                                       pInvalidArea, CType(MapSession.MxApplication, AppRef))
@@ -234,10 +235,12 @@ Public NotInheritable Class ETBuildPolygons
             pInvalidArea.Invalidate(-2)
 
             m_editor.StopOperation(cConst.csBuildPolygs)
+            bOperationOpen = False
             ' Refreshes the input layer's table once the operation has been stopped.
             TableRefresher.ET_RefreshTable(pInOutLayerName)
 
         Catch ex As Exception
+            If bOperationOpen Then m_editor.AbortOperation()
             MsgBox(cConst.csErr & Err.Number & cConst.csErrDes & Err.Description & cConst.csErrSours & Err.Source & cConst.csFailBuildPolygs)
             Exit Sub
         Finally
