@@ -238,7 +238,7 @@ Public NotInheritable Class ETCentroidGraphics
             pSpacRef = pGeoDS.SpatialReference
             ' TrackNew lets the user drag the rectangle; when it returns no envelope, the tool
             ' stops without querying.
-            pEnv = rb.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pEnv = rb.TrackNew(pAV.ScreenDisplay, Nothing)
             If pEnv Is Nothing Then
                 Exit Sub
             End If
