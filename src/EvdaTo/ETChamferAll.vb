@@ -222,6 +222,7 @@ Public NotInheritable Class ETChamferAll
         Dim pFeat As IFeature
         Dim prjSR1 As ISpatialReference
         Dim pTopLeftPoint As IPoint
+        Dim bOpStarted As Boolean = False
         Try
             ' The runner is created once and then shared through MapSession by later clicks.
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRun
@@ -296,13 +297,16 @@ Public NotInheritable Class ETChamferAll
             ' the feature is undone as a single edit. The invalid area is redrawn before the
             ' operation is closed.
             axu.StartOperation()
+            bOpStarted = True
             ReturnValue = MapSession.GenFunRunner.ET_ChamferAllRun(pFeatCur, pFCb, pFeat, pInvalidArea, theCutoffPoint, False, CType(MapSession.MxApplication, AppRef))
             pInvalidArea.Invalidate(-2)
             axu.StopOperation(ResourceStrings.atr(57226))
+            bOpStarted = False
             ' The table refresh comes after StopOperation, so it sees the committed edit.
             TableRefresher.ET_RefreshTable(pEditFL)
 
         Catch ex As Exception
+            If bOpStarted Then axu.AbortOperation()
             Dim str As String() = {ResourceStrings.atr(339), Err.Number, ResourceStrings.atr(352), Err.Description, ResourceStrings.atr(357), Err.Source, ResourceStrings.atr(4765)}
             MsgBox(String.Concat(str))
         Finally
