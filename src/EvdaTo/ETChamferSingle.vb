@@ -253,6 +253,8 @@ Public NotInheritable Class ETChamferSingle
         Catch ex As Exception
             MsgBox(Err.Description & ResourceStrings.GetString(106), vbOKOnly)
 
+        Finally
+            Slqx.Dispose()
         End Try
 #End Region
 
@@ -285,6 +287,7 @@ Public NotInheritable Class ETChamferSingle
         Dim pCurrentLayer As IFeatureLayer
         Dim pFeatSpatialRef As ISpatialReference
         Dim pCursor As IMouseCursor
+        Dim bOperationOpen As Boolean = False
         Try
 
             ' A single runner is created on first use and kept in MapSession for later clicks.
@@ -379,18 +382,23 @@ Public NotInheritable Class ETChamferSingle
             ' The chamfer and the redraw sit between StartOperation and StopOperation, so they
             ' make up one undo step named by the resource string.
             m_Editor.StartOperation()
+            bOperationOpen = True
 
             m_bChamfered = MapSession.GenFunRunner.ET_ChamferSingleRun(pFeatCursor, pFeatClass, SelectFeature, pPoint, pInvalidArea, dRadius, False, m_Application)
             ' All screen caches are invalidated so that the cut shows immediately, before the
             ' operation closes.
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             m_Editor.StopOperation(ResourceStrings.GetString(57538))
+            bOperationOpen = False
 
             ' The table is refreshed after the edit is committed, so it shows the new geometry and
             ' attributes.
             TableRefresher.ET_RefreshTable(pCurrentLayer)
 
         Catch ex As Exception
+            If bOperationOpen Then
+                m_Editor.AbortOperation()
+            End If
             MsgBox(ResourceStrings.GetString(339) _
                 & Err.Number & ResourceStrings.GetString(352) & Err.Description _
                 & ResourceStrings.GetString(357) & Err.Source _
