@@ -265,7 +265,7 @@ Public NotInheritable Class ETCleanDangles
         Dim pActiveView As IActiveView, pRubberEnv As IRubberBand, pInvalidArea As IInvalidArea, pMouseCursor As IMouseCursor
         Dim pAppRef As AppRef, pGeometry As IGeometry
 
-        Dim pGeoDataset As IGeoDataset, pSpatialRef As ISpatialReference
+        Dim pGeoDataset As IGeoDataset, pSpatialRef As ISpatialReference, bOpOpen As Boolean = False
         Try
             ' The runner is created on first use and then shared through MapSession.
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRun
@@ -321,6 +321,7 @@ Public NotInheritable Class ETCleanDangles
             ' Every normal path from here calls StopOperation with the same name, so the intersect
             ' and the dangle delete form one undoable operation.
             pEditor.StartOperation()
+            bOpOpen = True
 
             Dim bAddOver As Boolean = SettingsAccessor.Settings.AddressOver
             pAppRef = MapSession.MxApplication
@@ -329,6 +330,7 @@ Public NotInheritable Class ETCleanDangles
             ' are kept and the table view stays current.
             If Not pOK Then
                 pEditor.StopOperation(ResourceStrings.GetString(33037))
+                bOpOpen = False
                 TableRefresher.ET_RefreshTable(pFeatLayer)
                 Exit Sub
             End If
@@ -341,9 +343,11 @@ Public NotInheritable Class ETCleanDangles
             ' cache.
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriNoScreenCache))
             pEditor.StopOperation(ResourceStrings.GetString(33037))
+            bOpOpen = False
             TableRefresher.ET_RefreshTable(pFeatLayer)
 
         Catch ex As Exception
+            If bOpOpen Then pEditor.AbortOperation()
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765))
         Finally
             ' A Finally block also runs on the early Exit Sub paths, so the cursor and document
