@@ -225,6 +225,7 @@ Namespace EvdaTo
             Dim pInvalidArea As IInvalidArea
             Dim pSFeatCur As IFeatureCursor = Nothing
             Dim pMouseCursor As IMouseCursor
+            Dim blnOpStarted As Boolean = False
             ' Memory is sampled before any work so that the error message can report it.
             ETMemory = GC.GetTotalMemory(False)
             Try
@@ -271,6 +272,7 @@ Namespace EvdaTo
                     ' StartOperation and StopOperation wrap the whole clean-up, so it becomes one
                     ' undo step named by the resource string.
                     pEditor.StartOperation()
+                    blnOpStarted = True
 
                     pSFeatCur = GeoHelper.GetFeatureCursor(pEnv, pFeatCls, pSPRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
                     pMouseCursor = New MouseCursor
@@ -282,6 +284,7 @@ Namespace EvdaTo
                     ' including those on cached layers.
                     pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                     pEditor.StopOperation(ResourceStrings.GetString(11475))
+                    blnOpStarted = False
                     ' Runs after the operation has closed, so an open attribute table shows the
                     ' edited features.
                     TableRefresher.ET_RefreshTable(pLayer)
@@ -289,6 +292,9 @@ Namespace EvdaTo
             Catch ex As Exception
                 Dim Reply As MsgBoxResult
                 Reply = MsgBox(ResourceStrings.GetString(339) + CStr(Err.Number) + ResourceStrings.GetString(352) + Err.Description + ResourceStrings.GetString(357) + Err.Source + ResourceStrings.GetString(33666) + CStr(ETMemory), MsgBoxStyle.OkOnly)
+                If blnOpStarted Then
+                    pEditor.AbortOperation()
+                End If
 
             Finally
                 ' The document, map and cursor are released whether the run succeeds or fails.
