@@ -133,6 +133,7 @@ Namespace EvdaTo
 
         Public Overrides Sub OnClick()
             Dim blnOK As Boolean
+            Dim blnOpOpen As Boolean = False
             Dim pEditLayers As IEditLayers = Nothing
 
             Dim pApp As IApplication
@@ -172,18 +173,21 @@ Namespace EvdaTo
 
                 ' The whole clean-up is one operation, so a single undo reverses it.
                 pEditor.StartOperation()
+                blnOpOpen = True
 
                 blnOK = MapSession.GenFunRunner.ET_IntersectSelectedPolygons(pCurrLayer, iSelCount, pInvalidArea, Nothing, MapSession.MxApplication)
 
                 ' Invalidates every screen cache so the changed polygons are redrawn.
                 pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                 pEditor.StopOperation(ResourceStrings.GetString(11475))
+                blnOpOpen = False
 
                 ' Runs after StopOperation, so an open attribute table shows the edited features.
                 TableRefresher.ET_RefreshTable(pCurrLayer)
 
             Catch ex As Exception
                 MsgBox(ResourceStrings.GetString(339) + CStr(Err.Number) + ResourceStrings.GetString(352) + Err.Description + ResourceStrings.GetString(357) + Err.Source + ResourceStrings.GetString(5339))
+                If blnOpOpen Then pEditor.AbortOperation()
 
             Finally
                 ' These references are released whether the run succeeds or fails.
