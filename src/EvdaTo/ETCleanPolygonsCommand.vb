@@ -157,6 +157,7 @@ Public NotInheritable Class ETCleanPolygonsCommand
     Dim aGeoDataset As IGeoDataset
     Dim aSpatialReference As ISpatialReference
     Dim aEnv As IEnvelope
+    Dim opStarted As Boolean = False
 
     Try
 
@@ -211,16 +212,19 @@ Public NotInheritable Class ETCleanPolygonsCommand
             ' Explode runs before the clean so the clean sees single-part shapes. Both run inside
             ' one operation, so one undo reverts both.
             BA.StartOperation()
+            opStarted = True
             Dim boPass As Boolean = MapSession.GenFunRunner.ET_Explode(eeLayer, apFCursor, IFeaturecount, eeInvalidArea, aSpatialReference, MapSession.MxApplication)
             boPass = MapSession.GenFunRunner.ET_TopoCleanPg(aFClass, TotalArea, CShort(ImaxRef), MapSession.MxApplication)
 
             BA.StopOperation((GetString(11657)))
+            opStarted = False
 
             'Upon each execute I refresh the Table
             Call ET_RefreshTable(eeLayer)
 
     Catch
       MsgBox(GetString(339) & Err.Number & GetString(352) & Err.Description & GetString(357) & Err.Source & GetString(5339))
+      If opStarted Then BA.AbortOperation()
     Finally
 
       ' The Finally runs after success or failure, so these references are released even when the
