@@ -193,8 +193,13 @@ Public NotInheritable Class ETCleanPolylinesCommand
       ' The clean runs between StartOperation and StopOperation, so one undo reverts it. The
       ' caption string labels the step.
       BA.StartOperation()
-      Dim boPass As Boolean = MapSession.GenFunRunner.ET_TopoCleanPl(aFClass, TotalArea, MapSession.MxApplication)
-      BA.StopOperation((GetString(11731)))
+      Try
+        Dim boPass As Boolean = MapSession.GenFunRunner.ET_TopoCleanPl(aFClass, TotalArea, MapSession.MxApplication)
+        BA.StopOperation((GetString(11731)))
+      Catch
+        BA.AbortOperation()
+        Throw
+      End Try
       'Upon each execute I refresh the Table
       Call ET_RefreshTable(eeLayer)
 
