@@ -236,6 +236,7 @@ Namespace EvdaTo
             Dim pEditLayers As IEditLayers
             Dim pFeatureType As IFeatureLayer
             Dim ok As Boolean
+            Dim opStarted As Boolean = False
             Dim pFeatureClass As IFeatureClass
             Dim pMouseCursor As IMouseCursor
 
@@ -262,6 +263,10 @@ Namespace EvdaTo
                 ' returns.
                 m_isTracking = True
                 ok = MapHelpers.IsEditSessionActive(pEditor)
+                If Not ok Then
+                    m_isTracking = False
+                    Return
+                End If
 
                 'Create an envelope by tracking the mouse
                 pApp = MapSession.MxApplication
@@ -328,6 +333,7 @@ Namespace EvdaTo
 
                 'remove the pseudo nodes
                 pEditor.StartOperation()
+                opStarted = True
                 ' Runs inside one edit operation so the whole removal undoes as a single step.
                 ' ET_RemovePseudo gets the cursor, the field index, the count and the projected
                 ' envelope.
@@ -336,10 +342,15 @@ Namespace EvdaTo
                 ' redrawn.
                 pSelectionFeedback.Invalidate(-2)
                 pEditor.StopOperation(ResourceStrings.GetString(34006))
+                opStarted = False
                 'Refresh the target table
                 TableRefresher.ET_RefreshTable(pFeatureType)
 
             Catch
+                If opStarted Then
+                    opStarted = False
+                    pEditor.AbortOperation()
+                End If
                 MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(1275), MsgBoxStyle.OkOnly)
             Finally
                 ' release the pointers
