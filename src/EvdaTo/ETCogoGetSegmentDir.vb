@@ -117,8 +117,9 @@ Namespace EvdaTo
 
         Public Overrides ReadOnly Property Enabled() As Boolean
             Get
-                ' Enabled reads the flag that the start and stop editing handlers keep up to date.
-                Return m_bFlg
+                ' Enabled reads the flag that the start and stop editing handlers keep up to date,
+                ' and is False outside an edit session.
+                Return m_bFlg AndAlso MapHelpers.IsEditing(m_Editor)
             End Get
         End Property
 
