@@ -268,9 +268,9 @@ Namespace EvdaTo
                 objGeoData = objLineLayer
                 objSpatialReferenceTarget = objGeoData.SpatialReference
                 Dim objPoint As IPoint
-                ' objPoint is the same object as m_currentPoint, so the Project call below also
-                ' changes the tracked point.
-                objPoint = m_currentPoint
+                ' objPoint is a copy of m_currentPoint, so the Project call below leaves the
+                ' tracked point in map coordinates.
+                objPoint = CType(CType(m_currentPoint, IClone).Clone(), IPoint)
                 ' The point came from the display transformation in map coordinates. It must carry
                 ' the map's spatial reference so that Project knows the source system.
                 objPoint.SpatialReference = objSpatialReference
