@@ -239,6 +239,7 @@ Namespace EvdaTo
             Dim iSaveAngPrec As Short
             Dim pApp As AppRef
             Dim pMouseCursor As IMouseCursor
+            Dim bOperationStarted As Boolean
 
             Try
                 ' The runner is created once and then shared through MapSession.
@@ -294,6 +295,7 @@ Namespace EvdaTo
                 ' Everything up to StopOperation becomes one undo step under the name passed
                 ' there.
                 Me.m_editor.StartOperation()
+                bOperationStarted = True
                 pApp = CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef)
 
 
@@ -302,6 +304,7 @@ Namespace EvdaTo
 
                 myInvalidArea.Invalidate(-2)
                 Me.m_editor.StopOperation(ResourceStrings.ReadString(5314))
+                bOperationStarted = False
 
                 ' The table refreshes after StopOperation, so it shows the values that were
                 ' stored.
@@ -311,13 +314,14 @@ Namespace EvdaTo
                 MsgBox(ResourceStrings.ReadString(339) & Err.Number & ResourceStrings.ReadString(352) & _
                        Err.Description & ResourceStrings.ReadString(357) & _
                        Err.Source & ResourceStrings.ReadString(5339))
+                If bOperationStarted Then Me.m_editor.AbortOperation()
 
             Finally
                 ' This runs on every path, including the early Exit Sub returns, so these COM
                 ' objects are released even when no edit happens.
                 MapHelpers.ETReleaseObject(p_Doc)
                 MapHelpers.ETReleaseObject(p_Map)
-                MapHelpers.ETReleaseObject(p_EdLayer)
+                p_EdLayer = Nothing
                 MapHelpers.ETReleaseObject(FeatureCursor)
 
                 ' These references are only cleared, not released through ETReleaseObject.
