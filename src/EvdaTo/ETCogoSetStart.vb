@@ -230,7 +230,7 @@ Public NotInheritable Class ETCogoSetStart
             Dim pPoint As IPoint
 
             ' Project the snapped point into the spatial reference of the current edit layer
-            pPoint = m_pAgentPoint
+            pPoint = CType(CType(m_pAgentPoint, IClone).Clone(), IPoint)
             ' The point is in map units from the display transformation, so the map's spatial
             ' reference is set first to give Project a known source.
             pPoint.SpatialReference = startSR
