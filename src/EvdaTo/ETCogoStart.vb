@@ -222,9 +222,9 @@ Public NotInheritable Class ETCogoStart
             Dim msg As MsgBoxResult = MsgBox(String.Concat(sRecord), MsgBoxStyle.OkOnly)
         Finally
             ' These COM references are released on every path, including after an error.
-            MapHelpers.ETReleaseObject(pMxDoc)
+            pMxDoc = Nothing
             MapHelpers.ETReleaseObject(pMap)
-            MapHelpers.ETReleaseObject(pEditLayers)
+            pEditLayers = Nothing
             MapHelpers.ETReleaseObject(pSelFeatCur)
             pCurEditLayer = Nothing
             MyInvalid = Nothing
