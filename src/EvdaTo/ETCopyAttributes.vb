@@ -200,9 +200,9 @@ Public NotInheritable Class ETCopyAttributes
 
         Catch : Finally
 
-            ' Finally runs on every path, so the document reference is released even when setup
-            ' throws.
-            MapHelpers.ETReleaseObject(pDoc)
+            ' Finally runs on every path. The document is not released, since the AdminForm
+            ' keeps using it.
+            pDoc = Nothing
 
         End Try
 
@@ -331,6 +331,7 @@ Public NotInheritable Class ETCopyAttributes
         Dim ppApp As IApplication
         Dim layeredit As Boolean
         Dim bPegado As Boolean
+        Dim bOperacionAbierta As Boolean = False
 
         Dim gswinvArea As IInvalidArea
 
@@ -419,10 +420,10 @@ Public NotInheritable Class ETCopyAttributes
 
 
                 ' A paste is undoable only when an edit session is active and the editor reports
-                ' psFeatureLayer2 as editable. The same flag is passed to ET_PasteAttributes.
+                ' psFeatureLayer1 as editable. The same flag is passed to ET_PasteAttributes.
                 If pWorkspaceEdit.EditState = esriEditState.esriStateEditing Then
                     Dim pLayer As IEditLayers = pWorkspaceEdit
-                    If pLayer.IsEditable(psFeatureLayer2) Then
+                    If pLayer.IsEditable(psFeatureLayer1) Then
                         layeredit = True
                     Else
                         layeredit = False
@@ -437,11 +438,15 @@ Public NotInheritable Class ETCopyAttributes
 
                 ' StartOperation and StopOperation are paired under the same flag, so the paste
                 ' appears as one entry in the undo list.
-                If layeredit Then pWorkspaceEdit.StartOperation()
+                If layeredit Then
+                    pWorkspaceEdit.StartOperation()
+                    bOperacionAbierta = True
+                End If
 
                 bPegado = MapSession.GenFunRunner.ET_PasteAttributes(psFeatureLayer1, pFMapas, gswinvArea, Capas_DES, layeredit, CType(MapSession.MxApplication, AppRef))
                 If layeredit Then
                     pWorkspaceEdit.StopOperation(ResourceStrings.GetString(300))
+                    bOperacionAbierta = False
                     ' The table is refreshed after StopOperation so it shows the stored values.
                     TableRefresher.ET_RefreshTable(psFeatureLayer1)
                 End If
@@ -458,6 +463,7 @@ Public NotInheritable Class ETCopyAttributes
 
 
         Catch ex As Exception
+            If bOperacionAbierta Then EditorAccess.FindExtension().AbortOperation()
             Dim strError As MsgBoxResult
             strError = MsgBox(ResourceStrings.GetString(339) & Err.Number() & ResourceStrings.GetString(352) & Err.Description() & ResourceStrings.GetString(357) & Err.Source() & ResourceStrings.GetString(368), , Nothing)
         Finally
@@ -557,6 +563,7 @@ Public NotInheritable Class ETCopyAttributes
 
             pFCables = GeoHelper.GetFeatureCursor(env, pFuente, psref, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             pFeat_Cables = pFCables.NextFeature
+            MapHelpers.ETReleaseObject(pFCables)
 
             If Not pFeat_Cables Is Nothing Then
 
