@@ -170,6 +170,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
         Dim pSpRefFrom As ISpatialReference
         Dim pSpRefTo As ISpatialReference
         Dim drValue As Double
+        Dim bOperationStarted As Boolean = False
 
         Try
 
@@ -289,6 +290,7 @@ Public NotInheritable Class ETCopyFromLayerCommand
             ' Everything the copy changes is grouped into one edit operation, so it can be undone
             ' as a single step.
             m_pEditor.StartOperation()
+            bOperationStarted = True
 
             'Read the settings for the AddressOver
             Dim bUseAddressOver As Boolean = SettingsAccessor.Settings.AddressOver
@@ -300,12 +302,17 @@ Public NotInheritable Class ETCopyFromLayerCommand
             inv.Invalidate(esriScreenCache.esriAllScreenCaches)
             ' The operation name shown in the undo list comes from the resource string.
             m_pEditor.StopOperation(ResourceStrings.GetString(12067))
+            bOperationStarted = False
 
 
             'Refresh the table if it is visible, if the window is closed, do nothing
             TableRefresher.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
+            If bOperationStarted Then
+                bOperationStarted = False
+                m_pEditor.AbortOperation()
+            End If
             Dim sExceptionMsg As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4329))
         Finally
             ' The document and map are released as COM objects. The other references are only set
