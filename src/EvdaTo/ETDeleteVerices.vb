@@ -90,12 +90,12 @@ Public NotInheritable Class ETDeleteVerices
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' Register and Unregister must build exactly the same key, or unregistering leaves the
         ' entry behind.
-        Dim regKey As String = String.Format("类:{0}", registerType.GUID)
+        Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format("类:{0}", registerType.GUID)
+        Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
 
@@ -293,6 +293,7 @@ Public NotInheritable Class ETDeleteVerices
         Dim pApplication As IApplication
         Dim pInvalidArea As IInvalidArea
         Dim pMouseCursor As IMouseCursor
+        Dim bOperStarted As Boolean = False
         Try
 
             ' The runner is created on first use and kept in MapSession for later clicks.
@@ -354,6 +355,7 @@ Public NotInheritable Class ETDeleteVerices
             ' or getting a geometry type of 0 leaves no open operation. Everything between here
             ' and StopOperation becomes a single undo step.
             pEditor.StartOperation()
+            bOperStarted = True
             '获取选中的要素
             pTilteFeatureCursor = GeoHelper.GetFeatureCursor(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"), "")
 
@@ -367,6 +369,7 @@ Public NotInheritable Class ETDeleteVerices
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
             pEditor.StopOperation("多节点删除")
+            bOperStarted = False
 
             ' The table is refreshed after StopOperation, so it shows the committed edit.
             Call TableRefresher.ET_RefreshTable(pFeatureLayer)
@@ -379,6 +382,9 @@ Public NotInheritable Class ETDeleteVerices
                                           & RenveTiaLanguage102.GetLanguageInfo("ET_ErrMessage_0003") _
                                           & Err.Source _
                                           & RenveTiaLanguage102.GetLanguageInfo("ET_TraceExtend_Message_005"))
+            If bOperStarted Then
+                pEditor.AbortOperation()
+            End If
         Finally
             ' Finally also runs on the Exit Sub paths above, so these COM references are released
             ' on every exit.
