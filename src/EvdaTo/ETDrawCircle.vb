@@ -645,6 +645,7 @@ Public NotInheritable Class ETDrawCircle
         Dim modCount As String '
 
         Dim blnAddOverSO As Boolean
+        Dim blnOpStarted As Boolean
 
         Try
 
@@ -768,6 +769,7 @@ Public NotInheritable Class ETDrawCircle
             ' StartOperation and StopOperation wrap the single add so it forms one edit operation
             ' for undo and redo.
             m_pEditor.StartOperation()
+            blnOpStarted = True
 
             blnAddOverSO = SettingsAccessor.Settings.AddressOver
 
@@ -781,6 +783,7 @@ Public NotInheritable Class ETDrawCircle
 
 
             m_pEditor.StopOperation(ResourceStrings.GetString(36458))
+            blnOpStarted = False
 
             TableRefresher.ET_RefreshTable(pFeatureLayer)
 
@@ -791,6 +794,9 @@ Public NotInheritable Class ETDrawCircle
 
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(36485) & pa)
+            If blnOpStarted = True Then
+                m_pEditor.AbortOperation()
+            End If
             CreateCircleFeature = False
             Exit Function
         Finally
