@@ -266,7 +266,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
 
         Catch
-
+            MsgBox(Err.Description, , ETModName)
         Finally
             MapHelpers.ETReleaseObject(pMxDoc)
         End Try
@@ -614,6 +614,7 @@ Public NotInheritable Class ETDrawCircleDonut
         Dim iPriority As Short
         Dim etar_count As Long
         Dim bComplete As Boolean
+        Dim bOperationOpen As Boolean
         Dim editlayers As IEditLayers
         Dim pFC As IFeatureClass
         Dim pFLay As IFeatureLayer
@@ -780,6 +781,7 @@ Public NotInheritable Class ETDrawCircleDonut
             ' The add runs inside one edit operation, so Undo removes the whole shape in a single
             ' step.
             m_Editor.StartOperation()
+            bOperationOpen = True
             Dim AddOverWrite As Boolean
 
             AddOverWrite = SettingsAccessor.Settings.AddressOver
@@ -792,6 +794,7 @@ Public NotInheritable Class ETDrawCircleDonut
             End If
 
             m_Editor.StopOperation(_resCH_StringCreatePolygon)
+            bOperationOpen = False
             TableRefresher.ET_RefreshTable(pFLay)
 
             ' Update the Invalid Areas created
@@ -805,6 +808,9 @@ Public NotInheritable Class ETDrawCircleDonut
         Catch ex As System.Exception
             MsgBox(ResourceStrings.GetString(339) & Err.Number & " - " & Err.Description & vbNewLine & _
                " - Error Source: " & Err.Source & ResourceStrings.GetString(37527) & etar_count)
+            If bOperationOpen Then
+                m_Editor.AbortOperation()
+            End If
             Return False
         Finally
 
