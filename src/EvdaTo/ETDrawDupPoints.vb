@@ -196,7 +196,8 @@ Public NotInheritable Class ETDrawDupPoints : Inherits BaseCommand
             pActiveView.Refresh()
 
         Catch ex As Exception
-
+            m_checked = Not m_checked
+            Dim z As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, ResourceStrings.GetString(71))
         Finally
             MapHelpers.ETReleaseObject(pMxDoc)
             MapHelpers.ETReleaseObject(pActiveView)
