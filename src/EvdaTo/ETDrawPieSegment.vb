@@ -309,10 +309,9 @@ Public NotInheritable Class ETDrawPieSegment
                     Exit Sub
                 End If
 
-                ' This check is looser than the one in OnMouseDown, which also rejects an angle of
-                ' 0 or above 360 and a direction above 360. Such values are saved here but stop
-                ' every later click.
-                If dblRadius <= 0 Or dblAngle < 0 Or dblDirection < 0 Then
+                ' This check matches the one in OnMouseDown: radius above 0, angle in (0, 360]
+                ' and direction in [0, 360].
+                If dblRadius <= 0 Or dblAngle <= 0 Or dblAngle > 360.0# Or dblDirection < 0 Or dblDirection > 360.0# Then
                     MsgBox(ResourceStrings.GetResourceString(38758))
                     Exit Sub
                 End If
@@ -349,6 +348,9 @@ Public NotInheritable Class ETDrawPieSegment
 
         Catch ex As Exception
             MsgBox(Err.Description & ResourceStrings.GetResourceString(106))
+        Finally
+            ap.Dispose()
+            EnvFn.Dispose()
         End Try
     End Sub
 
@@ -400,6 +402,7 @@ Public NotInheritable Class ETDrawPieSegment
             End If
 
             bEditorOk = MapHelpers.CheckEditor(m_pEditor)
+            If Not bEditorOk Then Exit Sub
             pPt = m_pPoint
             pApp = MapSession.MxApplication
             pMxDoc = pApp.Document
@@ -500,6 +503,7 @@ Public NotInheritable Class ETDrawPieSegment
         Dim pTopo As ITopologicalOperator2
         Dim sOpStr As String
         Dim pArea As IPolygon, pRunAppRef As AppRef
+        Dim bOpStarted As Boolean
         Try
 
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRun
@@ -572,6 +576,7 @@ Public NotInheritable Class ETDrawPieSegment
             ' Both run calls sit in one edit operation, so a single undo removes the whole pie
             ' segment.
             m_pEditor.StartOperation()
+            bOpStarted = True
 
             bAddressOver = SettingsAccessor.Settings.AddressOver
 
@@ -589,6 +594,7 @@ Public NotInheritable Class ETDrawPieSegment
             End If
 
             m_pEditor.StopOperation(ResourceStrings.GetResourceString(39517))
+            bOpStarted = False
 
             TableRefresher.ET_RefreshTable(pFLayer)
 
@@ -600,6 +606,7 @@ Public NotInheritable Class ETDrawPieSegment
 
             ET_DrawPieSegment = rtnValue
         Catch ex As Exception
+            If bOpStarted Then m_pEditor.AbortOperation()
             MsgBox(ResourceStrings.GetResourceString(339) & Err.Number & ResourceStrings.GetResourceString(352) & Err.Description & ResourceStrings.GetResourceString(357) & Err.Source & ResourceStrings.GetResourceString(36485) & CStr(Priority))
             ET_DrawPieSegment = False
         Finally
