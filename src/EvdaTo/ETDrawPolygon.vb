@@ -375,6 +375,7 @@ Namespace EvdaTo
             Dim pInvalidArea As IInvalidArea
             Dim pPolygon As IPolygon
             Dim sFromTo As String = ResourceStrings.GetString(571)
+            Dim bOperationOpen As Boolean = False
 
             Try
 
@@ -466,6 +467,7 @@ Namespace EvdaTo
                     ' Grouping the runner's edits between StartOperation and StopOperation makes
                     ' them one undo step in the editor.
                     pEditor.StartOperation()
+                    bOperationOpen = True
                     bAddressOVer = SettingsAccessor.Settings.AddressOver
                     If m_bIsPolygonLayer Then
                         bToolStandard = MapSession.GenFunRunner.ET_AddPolygonRun(pFeatureLayer, pPolygon, iPriorityOre, pInvalidArea, CType(MapSession.MxApplication, AppRef))
@@ -473,6 +475,7 @@ Namespace EvdaTo
                         bToolStandard = MapSession.GenFunRunner.ET_PolygonAsPolylineRun(pFeatureLayer, pPolygon, pInvalidArea, lNumOfPoint, bAddress, sFromTo, bAddressOVer, CType(MapSession.MxApplication, AppRef))
                     End If
                     pEditor.StopOperation(ResourceStrings.GetString(2183))
+                    bOperationOpen = False
 
                     TableRefresher.ET_RefreshTable(pFeatureLayer)
 
@@ -483,6 +486,9 @@ Namespace EvdaTo
                 End If
 
             Catch ex As Exception
+                If bOperationOpen Then
+                    EditorAccess.GetEditor().AbortOperation()
+                End If
                 Dim msg As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(2212))
                 Exit Sub
             Finally
