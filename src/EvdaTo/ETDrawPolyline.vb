@@ -156,6 +156,9 @@ Public NotInheritable Class ETDrawPolyline
     ''' <returns></returns>
     ''' <remarks>Allows Popup menu to show when right-clicked outside edit session</remarks>
     Public Overrides Function Deactivate() As Boolean
+        If Not m_pLineFeedback Is Nothing Then m_pLineFeedback.Stop()
+        m_pLineFeedback = Nothing
+        m_pointCount = 0
         Return True
 
     End Function
@@ -437,6 +440,7 @@ Public NotInheritable Class ETDrawPolyline
 
         Dim bRes As Boolean
         Dim bDone As Boolean
+        Dim bOpOpen As Boolean = False
 
         Try
             ' The runner is created once and shared through MapSession.
@@ -539,8 +543,10 @@ Public NotInheritable Class ETDrawPolyline
                         If targetStr = ResourceStrings.GetString(9084) Then
                             'Draw Polygon
                             pEditor.StartOperation()
+                            bOpOpen = True
                             bDone = MapSession.GenFunRunner.ET_AddPolygonRun(pFLayer, CType(pGeo1, ESRI.ArcGIS.Geometry.IPolygon), Priority, pInvalidArea, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
                             pEditor.StopOperation(ResourceStrings.GetString(3117))
+                            bOpOpen = False
                         Else
                             If MapHelpers.IsInvalidPolyline(CType(tpCurve, ESRI.ArcGIS.Geometry.IPolyline)) Then
                                 MsgBox(ResourceStrings.GetString(40262), MsgBoxStyle.OkOnly)
@@ -553,8 +559,10 @@ Public NotInheritable Class ETDrawPolyline
                             ' changes.
                             If DLNum > 0 Then
                                 pEditor.StartOperation()
+                                bOpOpen = True
                                 bDone = MapSession.GenFunRunner.ET_SplitPolygonRun(pFLayer, CType(tpCurve, ESRI.ArcGIS.Geometry.IPolyline), pInvalidArea, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
                                 pEditor.StopOperation(ResourceStrings.GetString(3117))
+                                bOpOpen = False
                             End If
                         End If
                     Else
@@ -565,8 +573,10 @@ Public NotInheritable Class ETDrawPolyline
                         ' the crossing count is passed on with it.
                         DLNum = GeoHelper.CountFeatures(tpCurve, pFC, pSpaRef, ResourceStrings.GetString(266))
                         pEditor.StartOperation()
+                        bOpOpen = True
                         bDone = MapSession.GenFunRunner.ET_AddPolyline(pFLayer, CType(tpCurve, ESRI.ArcGIS.Geometry.IPolyline), pInvalidArea, DLNum, AddressOver, maskingName, Editable, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
                         pEditor.StopOperation(ResourceStrings.GetString(3117))
+                        bOpOpen = False
                     End If
 
 
@@ -578,6 +588,7 @@ Public NotInheritable Class ETDrawPolyline
             End If
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(3148), MsgBoxStyle.OkOnly)
+            If bOpOpen Then pEditor.AbortOperation()
         Finally
             MapHelpers.ETReleaseObject(pMxDocument)
             MapHelpers.ETReleaseObject(pMap)
