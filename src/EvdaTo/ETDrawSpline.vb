@@ -304,7 +304,8 @@ Namespace EvdaTo
                 Else
                     'do nothing
                 End If
-            Catch
+            Catch pError As Exception
+                MsgBox(Err.Description, , ResourceStrings.GetString(71))
             Finally
                 obj = ArcMap
                 ' The document reference is released in every case, including after an error.
@@ -549,6 +550,7 @@ Namespace EvdaTo
             Dim ary(6) As String
             Dim obj As Object
             Dim DensifyPts As Short
+            Dim bOpStarted As Boolean = False
             Try
                 ' The runner is created once and shared through MapSession.
                 If MapSession.GenFunRunner Is Nothing Then
@@ -667,6 +669,7 @@ Namespace EvdaTo
                         ' The add runs inside one editor operation, so it appears as a single
                         ' undoable step named by resource 40602.
                         pgetEditor.StartOperation()
+                        bOpStarted = True
 
                         If blnIsPolyline = True Then
                             pPolygon = CType(pMGeometry, IPolygon)
@@ -685,6 +688,7 @@ Namespace EvdaTo
                         End If
 
                         pgetEditor.StopOperation(ResourceStrings.GetString(40602))
+                        bOpStarted = False
                         TableRefresher.ET_RefreshTable(pFLayer)
 
                         ' The area is invalidated only after the edit operation ends, so the
@@ -697,6 +701,7 @@ Namespace EvdaTo
 
 
             Catch pError As Exception
+                If bOpStarted Then pgetEditor.AbortOperation()
                 ary(0) = ResourceStrings.GetString(339)
                 ary(1) = Err.Number
                 ary(2) = ResourceStrings.GetString(352)
