@@ -402,7 +402,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
             pAV = CType(pMap, IActiveView)
 
             '
-            sLayer = MapSession.Session.axTextBoxLayer.Text
+            sLayer = Trim(MapSession.Session.axTextBoxLayer.Text)
             ' The log path is passed on as typed; it is not checked here.
             sLogFile = MapSession.Session.axTextBoxLogFile.Text
             '
