@@ -286,6 +286,7 @@ Namespace EvdaTo
         Dim lInputCount As Integer
         Dim dFSA As Double
         Dim lObjInxLayer As Integer
+        Dim blnOpOpen As Boolean
 
         ' Set to Nothing before the Try so the Finally block sees a defined value on every exit,
         ' including the early Exit Sub returns.
@@ -349,6 +350,7 @@ Namespace EvdaTo
             End If
             '
             m_pEditor.StartOperation()
+            blnOpOpen = True
             ' Runs between StartOperation and StopOperation, so all changes made by ET_Explode
             ' form one undo step.
             o = MapSession.GenFunRunner.ET_Explode(pFeatLayer, pFeatCursor, lInputCount, pInvalidArea, pSpatialReference, MapSession.MxApplication)
@@ -358,6 +360,7 @@ Namespace EvdaTo
             ' operation is named with message 40934, the same text as the tool caption, so the
             ' undo entry carries the tool's name.
             m_pEditor.StopOperation(ResourceStrings.ET_Msg102(40934))
+            blnOpOpen = False
             '
             Call TableRefresher.ET_RefreshTable(pFeatLayer)
             '
@@ -372,6 +375,8 @@ Namespace EvdaTo
             aryMsg(4) = ResourceStrings.ET_Msg102(357)
             aryMsg(5) = Err.Source
             aryMsg(6) = ResourceStrings.ET_Msg102(5339)
+
+            If blnOpOpen Then m_pEditor.AbortOperation()
 
             Select Case MsgBox(String.Concat(aryMsg))
 
