@@ -154,6 +154,7 @@ Public NotInheritable Class ETExplodeCommand
     Public Overrides Sub OnClick()
         Dim i As Integer
         Dim bSuccess As Boolean
+        Dim bOpStarted As Boolean = False
 
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = Nothing
         Dim pMap As ESRI.ArcGIS.Carto.IMap = Nothing
@@ -215,17 +216,23 @@ Public NotInheritable Class ETExplodeCommand
             ' Starting the operation before the explode and stopping it afterwards groups all
             ' created pieces into one undoable edit, named by StopOperation.
             m_pEditor.StartOperation()
+            bOpStarted = True
 
             bSuccess = CType(MapSession.GenFunRunner, GenFunRuntime._TGTEGenFunRun).ET_Explode(pFeatureLayer, pSelection, i, pInvalidArea, pSpatialRef, MapSession.MxApplication)
 
             pInvalidArea.Invalidate(-2)
 
             Call m_pEditor.StopOperation(ResourceStrings.GetString(13515))
+            bOpStarted = False
             ' The table refresh comes after the operation is closed, so it shows the committed
             ' pieces.
             Call TableRefresher.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
+            If bOpStarted Then
+                m_pEditor.AbortOperation()
+                bOpStarted = False
+            End If
             Dim lResponce As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(5339), MsgBoxStyle.OkOnly)
         Finally
             'Release MXDocument
