@@ -279,6 +279,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
         Dim pGeoDatasize As IGeoDataset
         Dim pSpatialReference As ISpatialReference
         Dim pFeatureClass As IFeatureClass
+        Dim opOpen As Boolean = False
         Try
 
             ' The runner is created once and kept on MapSession for later calls.
@@ -368,12 +369,14 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
             ' The extension runs inside one edit operation, so it can be undone as a single step
             ' under the name given to StopOperation.
             m_Editor.StartOperation()
+            opOpen = True
             pError = 7
             Dim AddressOver As Boolean = SettingsAccessor.Settings.AddressOver
             Dim SegRelation2 As Boolean
             SegRelation2 = MapSession.GenFunRunner.ET_ExtendPolyline2(pFeatureCursor, pLayer, pSpatialReference, m_pStartPoint, m_pEndPoint, pEnvelop, m_fuzzy, pInvArea, IspickupBool, AddressOver, CType(MapSession.MxApplication, AppRef))
 
             Call m_Editor.StopOperation(ResourceStrings.GetString(41433))
+            opOpen = False
             Call TableRefresher.ET_RefreshTable(pLayer)
             ' Invalidating every screen cache after the operation redraws all areas the extension
             ' added to pInvArea.
@@ -381,6 +384,10 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
             pError = 8
         Catch
             '显示错误代码
+            If opOpen Then
+                opOpen = False
+                m_Editor.AbortOperation()
+            End If
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(41468) & pError)
             Exit Sub
         Finally
