@@ -272,6 +272,7 @@ Namespace EvdaTo
         Dim strGaps_Method As String
         Dim pMouseCursor As IMouseCursor
         Dim App As IApplication
+        Dim blnOpStarted As Boolean = False
 
 
         Try
@@ -321,6 +322,7 @@ Namespace EvdaTo
 
                 ' Start modifying data
                 pEditor.StartOperation()
+                blnOpStarted = True
 
                 pFeatCur = GeoHelper.GetFeatureCursor(area, pFC, pSpatialRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
 
@@ -334,6 +336,7 @@ Namespace EvdaTo
                 pInvalidArea.Invalidate(esriScreenCache.esriNoScreenCache)
 
                 pEditor.StopOperation(ResourceStrings.GetString(41903))
+                blnOpStarted = False
 
                 ' The table is refreshed after StopOperation so that it shows the committed edits.
                 TableRefresher.ET_RefreshTable(pFeatLayer)
@@ -341,6 +344,7 @@ Namespace EvdaTo
 
 
         Catch ex As Exception
+            If blnOpStarted Then pEditor.AbortOperation()
             Dim ResponseBox As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(33666) & lngErrors, , Nothing)
 
 
