@@ -237,6 +237,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
         Dim aMxApp As IApplication
         Dim pRubberBand As IRubberBand
         Dim distance As Double
+        Dim opStarted As Boolean = False
         Try
             ' One runner is created on first use and shared through MapSession by later clicks.
             If MapSession.GenFunRunner Is Nothing Then
@@ -314,17 +315,22 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
             ' Wrapping the fillet in Start/StopOperation makes all corner changes of the feature a
             ' single undo step.
             m_Editor.StartOperation()
+            opStarted = True
             chamferDone = MapSession.GenFunRunner.ET_ChamferAllRun(pFeatureCursor, pFeatureCls, pFeature, pInvArea, distance, True, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
             ' The invalid area is redrawn in every screen cache, so the altered outline shows
             ' everywhere before the operation is closed.
             pInvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
             m_Editor.StopOperation(ResourceStrings.GetString(58294))
+            opStarted = False
 
             'refresh attribute table display if it is open
             TableRefresher.ET_RefreshTable(pCurrentLayer)
 
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765))
+            If opStarted Then
+                m_Editor.AbortOperation()
+            End If
         Finally
             ' Finally also runs after the early Exit Sub paths, so the document, map and cursor
             ' COM references are released on every exit.
