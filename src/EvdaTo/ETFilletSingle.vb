@@ -208,6 +208,7 @@ Namespace EvdaTo
         Dim feature As IFeature
         Dim mapSpatialReference As ISpatialReference
         Dim clickPoint As IPoint
+        Dim operationStarted As Boolean = False
 
         Try
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRunClass
@@ -265,17 +266,20 @@ Namespace EvdaTo
                 waitCursor.SetCursor(2)
 
                 m_editor.StartOperation()
+                operationStarted = True
 
                 Dim res As Boolean = MapSession.GenFunRunner.ET_ChamferSingleRun(featureCursor, featureClass, feature, clickPoint, areaToInvalidate, radius, True, CType(MapSession.MxApplication, AppRef))
 
                 areaToInvalidate.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
                 m_editor.StopOperation(ResourceStrings.GetString(58590))
+                operationStarted = False
 
                 TableRefresher.ET_RefreshTable(featureLayer)
 
             End If
         Catch ex As Exception
+            If operationStarted Then m_editor.AbortOperation()
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765), , Nothing)
         Finally
             MapHelpers.ETReleaseObject(mxDocument)
