@@ -214,6 +214,7 @@ Public NotInheritable Class ETFlip
         Dim pArea As ESRI.ArcGIS.Geometry.IArea
 
         Dim CheckMisure As Integer
+        Dim opAperta As Boolean = False
 
         Try
             ' The runner is created once and shared through MapSession, so the tool and the
@@ -266,6 +267,7 @@ Public NotInheritable Class ETFlip
             ' Everything ET_Flip changes between here and StopOperation becomes a single undo step
             ' named by resource string 42481.
             pEditor.StartOperation()
+            opAperta = True
 
             pFeatCursor = Support.GeoHelper.GetFeatureCursor(pEnv, pFC, pSpatialReference, Support.ResourceStrings.GetString(266), Support.ResourceStrings.GetString(474))
 
@@ -279,6 +281,7 @@ Public NotInheritable Class ETFlip
             pInvalidArea.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
 
             pEditor.StopOperation(Support.ResourceStrings.GetString(42481))
+            opAperta = False
 
             ' The table is refreshed after StopOperation so open attribute windows show the
             ' committed values.
@@ -288,6 +291,7 @@ Public NotInheritable Class ETFlip
             Dim answer As MsgBoxResult = MsgBox(Support.ResourceStrings.GetString(339) & _
             Err.Number & Support.ResourceStrings.GetString(352) & Err.Description & _
             Support.ResourceStrings.GetString(357) & Err.Source & Support.ResourceStrings.GetString(1275))
+            If opAperta Then pEditor.AbortOperation()
 
         Finally
             ' This runs on every path, including the early Exit Sub lines, so the COM references
