@@ -147,6 +147,7 @@ Public NotInheritable Class ETFlipCommand
 
     Public Overrides Sub OnClick()
         Dim bSuccessfullyFlipped As Boolean
+        Dim bOperationStarted As Boolean
         Dim CheckMisure As Integer
         Dim pEditLayers As ESRI.ArcGIS.Editor.IEditLayers = Nothing
         Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope = Nothing
@@ -196,6 +197,7 @@ Public NotInheritable Class ETFlipCommand
             pMouseCursor.SetCursor(2)
 
             m_editor.StartOperation()
+            bOperationStarted = True
 
             bSuccessfullyFlipped = Support.MapSession.GenFunRunner.ET_Flip(pFeatCursor, CheckMisure, pInvalidArea, CType(Support.MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
 
@@ -206,10 +208,12 @@ Public NotInheritable Class ETFlipCommand
 
             ' Closes the single undo step, named by resource string 13766.
             m_editor.StopOperation(Support.ResourceStrings.GetString(13766))
+            bOperationStarted = False
 
             Support.TableRefresher.ET_RefreshTable(pFeatLayer)
 
         Catch ex As System.Exception
+            If bOperationStarted Then m_editor.AbortOperation()
             Dim answer As MsgBoxResult = MsgBox(Support.ResourceStrings.GetString(339) & _
              Err.Number & Support.ResourceStrings.GetString(352) & Err.Description & _
              Support.ResourceStrings.GetString(357) & Err.Source & Support.ResourceStrings.GetString(13799))
