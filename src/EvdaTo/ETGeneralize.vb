@@ -266,6 +266,8 @@ Public NotInheritable Class ETGeneralize
 
         Dim pMouseCursor As IMouseCursor
 
+        Dim opStarted As Boolean = False
+
 
         Try
             ' The runner is created on first use and then shared through MapSession by later runs.
@@ -361,6 +363,7 @@ Public NotInheritable Class ETGeneralize
             ' Everything ET_Generalize changes between here and StopOperation becomes one undo
             ' step, named by resource 14093.
             m_pEditor.StartOperation()
+            opStarted = True
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
 
@@ -370,9 +373,11 @@ Public NotInheritable Class ETGeneralize
             invalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
             m_pEditor.StopOperation(Support.ResourceStrings.GetString(14093))
+            opStarted = False
             ' The table is refreshed after StopOperation, so it shows the committed edit.
             Support.TableRefresher.ET_RefreshTable(inputFeatLyr)
         Catch
+            If opStarted Then m_pEditor.AbortOperation()
             Dim Message1 As String = Support.ResourceStrings.GetString(339) & Err.Number & Support.ResourceStrings.GetString(352) & Err.Description & Support.ResourceStrings.GetString(357) & Err.Source & Support.ResourceStrings.GetString(1275)
             Dim msg As MsgBoxResult = MsgBox(Message1)
         Finally
