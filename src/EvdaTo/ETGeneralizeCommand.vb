@@ -163,6 +163,7 @@ Public NotInheritable Class ETGeneralizeCommand
         Dim app As IApplication
         Dim pFullEnvelope As IEnvelope
         Dim editCursor As IMouseCursor
+        Dim blOpStarted As Boolean = False
 
         Try
             ' The runner is created on first use and kept in MapSession, so both tools share one
@@ -221,6 +222,7 @@ Public NotInheritable Class ETGeneralizeCommand
             ' Every change made between StartOperation and StopOperation forms one undo entry,
             ' labelled with resource string 14093.
             m_Editor.StartOperation()
+            blOpStarted = True
 
             blEnd = Support.MapSession.GenFunRunner.ET_Generalize(pCursor, dOffDist, pCurSR, pMapSR, HasCurve, pInvalidArea, CType(Support.MapSession.MxApplication, AppRef))
 
@@ -232,12 +234,14 @@ Public NotInheritable Class ETGeneralizeCommand
             '==================================================================================
 
             m_Editor.StopOperation(Support.ResourceStrings.GetString(14093))
+            blOpStarted = False
             ' Runs after StopOperation so open attribute tables show the committed edits.
             Support.TableRefresher.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
             Dim strError As String
             strError = Support.ResourceStrings.GetString(339) + CStr(Err.Number) + Support.ResourceStrings.GetString(352) + Err.Description + Support.ResourceStrings.GetString(357) + Err.Source + Support.ResourceStrings.GetString(4329)
+            If blOpStarted Then m_Editor.AbortOperation()
             MsgBox(strError)
         Finally
             ' Finally also runs on the Exit Sub paths above, so COM references are released
