@@ -256,6 +256,7 @@ Public NotInheritable Class ETGraphicsToShapes
             m_pGeoDataset = Nothing
             m_pSpatialReference = Nothing
             m_pExtent = Nothing
+            pTitle.Dispose()
         End Try
     End Sub
 
