@@ -91,8 +91,8 @@ Public NotInheritable Class ETInsertVertex
     End Sub
 
     ''' <summary>
-    ''' The tool is enabled only when the hook is the map application, an edit session is already
-    ''' running at creation, and the integrity check passes. A non-map hook disables it.
+    ''' The tool is enabled only when the hook is the map application, an edit session is
+    ''' running, and the integrity check passes. A non-map hook disables it.
     ''' </summary>
     Public Overloads Overrides Sub OnCreate(ByVal hook As Object)
         Try
@@ -115,8 +115,8 @@ Public NotInheritable Class ETInsertVertex
     End Sub
 
     ''' <summary>
-    ''' This returns the cached state, which is set by OnCreate, RefreshEnabled and CheckEnabled
-    ''' rather than recomputed on each query.
+    ''' This returns the cached state, which is set by OnCreate, RefreshEnabled, CheckEnabled and
+    ''' the edit session handlers rather than recomputed on each query.
     ''' </summary>
     Public Overloads Overrides ReadOnly Property Enabled() As Boolean
         Get
@@ -139,6 +139,9 @@ Public NotInheritable Class ETInsertVertex
             Dim m As MsgBoxResult
             m = MsgBox((ResourceStrings.LoadResString(339) & Err.Number & ResourceStrings.LoadResString(352) & Err.Description & ResourceStrings.LoadResString(357) & Err.Source & ResourceStrings.LoadResString(4629)), MsgBoxStyle.OkOnly)
         End Try
+    End Sub
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
+        m_enabled = False
     End Sub
     Private Sub ET_OnDrawPhase(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal Phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
@@ -236,6 +239,7 @@ Public NotInheritable Class ETInsertVertex
         Dim pProximityOperator As IProximityOperator
         Dim pTopoOperator As ITopologicalOperator2
         Dim pAppRef As AppRef
+        Dim mOpStarted As Boolean = False
         Try
             ' The runner is created once and then shared through MapSession by every click.
             If MapSession.GenFunRunner Is Nothing Then
@@ -304,12 +308,14 @@ Public NotInheritable Class ETInsertVertex
                 If mes = 1 Then
                     m_bSearch = False
                     m_pEditor.StartOperation()
+                    mOpStarted = True
                     Dim mcRun As TGTEGenFunRun = MapSession.GenFunRunner
                     pAppRef = MapSession.MxApplication
                     mRes = mcRun.ET_InsertVertexRun(pFeatureCursor, pFeatureLayer, pFeature, pMapPoint, m_dSearchTol, pInvArea, pInputPoint, m_bSearch, pAppRef)
                 ElseIf mes = 2 Then
                     m_bSearch = False
                     m_pEditor.StartOperation()
+                    mOpStarted = True
                     Dim mcRu As TGTEGenFunRun = MapSession.GenFunRunner
                     pAppRef = MapSession.MxApplication
                     mRes = mcRu.ET_InsertVertexRun(pFeatureCursor, pFeatureLayer, pFeature, pMapPoint, m_dSearchTol, pInvArea, pInputPoint, m_bSearch, pAppRef)
@@ -324,6 +330,8 @@ Public NotInheritable Class ETInsertVertex
                     pAppRef = MapSession.MxApplication
                     mRes = mcR.ET_InsertVertexRun(pFeatureCursor, pFeatureLayer, pFeature, pMapPoint, m_dSearchTol, pInvArea, pInputPoint, m_bSearch, pAppRef)
 
+                Else
+                    Exit Sub
                 End If
 
             ElseIf pFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
@@ -332,6 +340,7 @@ Public NotInheritable Class ETInsertVertex
                 If mes = 1 Then
                     m_bSearch = False
                     m_pEditor.StartOperation()
+                    mOpStarted = True
                     Dim mcRu As TGTEGenFunRun = MapSession.GenFunRunner
                     pAppRef = MapSession.MxApplication
                     mRes = mcRu.ET_InsertVertexRun(pFeatureCursor, pFeatureLayer, pFeature, pMapPoint, m_dSearchTol, pInvArea, pInputPoint, m_bSearch, pAppRef)
@@ -339,14 +348,18 @@ Public NotInheritable Class ETInsertVertex
                 Else
                     Exit Sub
                 End If
+            Else
+                Exit Sub
             End If
             ' Both inserts of a shared boundary fall between one StartOperation and this
             ' StopOperation, so a single undo reverts them together.
             pInvArea.Invalidate(-2)
             m_pEditor.StopOperation(ResourceStrings.LoadResString(43460))
+            mOpStarted = False
             TableRefresher.ET_RefreshTable(pFeatureLayer)
 
         Catch e As Exception
+            If mOpStarted Then m_pEditor.AbortOperation()
             Dim m As MsgBoxResult
             m = MsgBox(ResourceStrings.LoadResString(339) & Err.Number & ResourceStrings.LoadResString(352) & Err.Description & ResourceStrings.LoadResString(357) & Err.Source & ResourceStrings.LoadResString(4765), MsgBoxStyle.OkOnly)
         Finally
