@@ -122,6 +122,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
     Public Overrides Sub OnClick()
         Dim lSelectedSet As Integer
         Dim bSuccess As Boolean
+        Dim bOperationOpen As Boolean = False
         Dim pFeatureLayer As IFeatureLayer
         Dim pGeoDataset As IGeoDataset
         Dim pEnv As IEnvelope
@@ -170,6 +171,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
             ' Everything the runner writes between StartOperation and StopOperation becomes one
             ' undoable edit, named with the command caption.
             m_pEditor.StartOperation()
+            bOperationOpen = True
 
             bSuccess = MapSession.GenFunRunner.ET_SelectAndIntersectRun(pFeatureLayer, _
                         pFeatCursor, lSelectedSet, pInvalidArea, dBuffer, _
@@ -181,12 +183,22 @@ Public NotInheritable Class ETIntersectSelectedCommand
 
             ' Invalidates every screen cache so no cached layer still shows the old geometry.
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
-            m_pEditor.StopOperation(ResourceStrings.GetString(14239))
-            ' Refreshes an open attribute table for the layer so it shows the new rows.
-            TableRefresher.ET_RefreshTable(pFeatureLayer)
+            If bSuccess Then
+                m_pEditor.StopOperation(ResourceStrings.GetString(14239))
+                bOperationOpen = False
+                ' Refreshes an open attribute table for the layer so it shows the new rows.
+                TableRefresher.ET_RefreshTable(pFeatureLayer)
+            Else
+                bOperationOpen = False
+                m_pEditor.AbortOperation()
+            End If
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & _
                    ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(13799))
+            If bOperationOpen Then
+                bOperationOpen = False
+                m_pEditor.AbortOperation()
+            End If
         Finally
             ' Runs on success, early exit and error alike, releasing these COM references through
             ' an Object variable.
