@@ -297,6 +297,7 @@ Public NotInheritable Class ETMergePolygons
         Dim pMouseCursor As IMouseCursor
         Dim pInvalidArea As IInvalidArea = Nothing
         Dim pApp As IApplication
+        Dim bOpOpen As Boolean = False
         Try
 
             ' The runner is created on first use and kept in MapSession for later releases.
@@ -368,12 +369,18 @@ Public NotInheritable Class ETMergePolygons
             ' Start and stop wrap the merge so that it appears as one undo step, named by the
             ' resource caption.
             m_pEditor.StartOperation()
+            bOpOpen = True
 
             lret = 6
             bcheck = MapSession.GenFunRunner.ET_MergePolygons(pFLayer, m_pOrigin, m_pDestination, pInvalidArea, CType(MapSession.MxApplication, AppRef))
 
             lret = 7
-            m_pEditor.StopOperation(ResourceStrings.GetString(43912))
+            If bcheck Then
+                m_pEditor.StopOperation(ResourceStrings.GetString(43912))
+            Else
+                m_pEditor.AbortOperation()
+            End If
+            bOpOpen = False
 
             ' The table is refreshed only after the operation has closed.
             Call TableRefresher.ET_RefreshTable(pFLayer)
@@ -381,6 +388,10 @@ Public NotInheritable Class ETMergePolygons
             pInvalidArea.Invalidate(-2)
 
         Catch ex As Exception
+            If bOpOpen Then
+                bOpOpen = False
+                m_pEditor.AbortOperation()
+            End If
             Dim Msg = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & _
                              Err.Source & ResourceStrings.GetString(41468) & lret, MsgBoxStyle.OkOnly)
         Finally
