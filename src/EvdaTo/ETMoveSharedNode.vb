@@ -59,6 +59,8 @@ Public NotInheritable Class ETMoveSharedNode
     Private m_SnapEnv As ISnapEnvironment
     Private p_emoverPoint As IPoint
     Private bMouseMoved As Boolean
+    Private m_vertexCursor As System.Windows.Forms.Cursor
+    Private m_selectCursor As System.Windows.Forms.Cursor
 
     Sub New()
         MyBase.m_category = ResourceStrings.GetString(71)
@@ -263,7 +265,10 @@ Public NotInheritable Class ETMoveSharedNode
         pScreenDisplay = Nothing
         CurrentGFLFeatures = Nothing
 
-        m_editor.InvertAgent(p_emoverPoint, 0)
+        If bMouseMoved = True Then
+            m_editor.InvertAgent(p_emoverPoint, 0)
+        End If
+        bMouseMoved = False
 
         Return True
 
@@ -439,11 +444,19 @@ Public NotInheritable Class ETMoveSharedNode
 
             ' The vertex-edit cursor is shown while dragging or while hovering over the anchor.
             If m_dragging = True Or m_vertexselected = True Then
-                stm = New System.IO.MemoryStream(ImageResources.VertexEdit)
-                m_cursor = New System.Windows.Forms.Cursor(stm)
+                If m_vertexCursor Is Nothing Then
+                    stm = New System.IO.MemoryStream(ImageResources.VertexEdit)
+                    m_vertexCursor = New System.Windows.Forms.Cursor(stm)
+                    stm.Dispose()
+                End If
+                m_cursor = m_vertexCursor
             Else
-                stm1 = New System.IO.MemoryStream(ImageResources.sel_new1)
-                m_cursor = New System.Windows.Forms.Cursor(stm1)
+                If m_selectCursor Is Nothing Then
+                    stm1 = New System.IO.MemoryStream(ImageResources.sel_new1)
+                    m_selectCursor = New System.Windows.Forms.Cursor(stm1)
+                    stm1.Dispose()
+                End If
+                m_cursor = m_selectCursor
             End If
             m_x = X
             m_y = Y
@@ -525,6 +538,7 @@ Public NotInheritable Class ETMoveSharedNode
         Dim pSpatialReference As ISpatialReference
         Dim moveFCur As IFeatureCursor = Nothing
         Dim ptnew As IPoint
+        Dim opOpen As Boolean = False
 
         Try
             If MapSession.GenFunRunner Is Nothing Then
@@ -545,15 +559,16 @@ Public NotInheritable Class ETMoveSharedNode
             fc = pFeatLayer.FeatureClass
             gds = CType(fc, IGeoDataset)
             pSpatialReference = gds.SpatialReference
-            ' ptnew refers to the same point object as p_emoverPoint. Projecting it below changes
-            ' p_emoverPoint too, which then holds feature-class coordinates.
-            ptnew = p_emoverPoint
+            ' ptnew is a copy of p_emoverPoint. Projecting it below leaves p_emoverPoint in map
+            ' coordinates.
+            ptnew = CType(CType(p_emoverPoint, IClone).Clone(), IPoint)
             ptnew.SpatialReference = m_map.SpatialReference
             ptnew.Project(pSpatialReference)
             If m_dragging = True Then
                 ' All shared features are updated inside one edit operation, so a single undo
                 ' reverses the whole move.
                 m_editor.StartOperation()
+                opOpen = True
 
                 ' PolygonNode is set from the current layer's shape type by the edit-operation
                 ' handlers. A layer that is neither polyline nor polygon leaves the previous
@@ -565,6 +580,7 @@ Public NotInheritable Class ETMoveSharedNode
                 End If
 
                 m_editor.StopOperation(ResourceStrings.GetString(44294))
+                opOpen = False
 
 
                 ' The attribute table is refreshed so it shows the edited features.
@@ -587,6 +603,9 @@ Public NotInheritable Class ETMoveSharedNode
             m_document.ActiveView.Refresh()
 
         Catch b As Exception
+            If opOpen = True Then
+                m_editor.AbortOperation()
+            End If
             Dim s() As String = {ResourceStrings.GetString(339), CStr(Err.Number), ResourceStrings.GetString(352), Err.Description, ResourceStrings.GetString(357), Err.Source, ResourceStrings.GetString(44329)}
             MsgBox(String.Concat(s))
         Finally
