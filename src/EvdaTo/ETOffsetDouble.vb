@@ -233,6 +233,7 @@ Public NotInheritable Class ETOffsetDouble
         Dim bIsEsaretli As Boolean
         Dim bEditorReady As Boolean
         Dim bResult As Boolean
+        Dim bOpStarted As Boolean = False
         Dim intAlongDistinct As Short
         Dim pTransformedProjectSP As ISpatialReference
         Dim dblOffset As Double
@@ -255,6 +256,10 @@ Public NotInheritable Class ETOffsetDouble
             m_bIsSketching = True
 
             bEditorReady = MapHelpers.CheckEditor(pEditor)
+            If Not bEditorReady Then
+                m_bIsSketching = False
+                Exit Sub
+            End If
 
             Dim pApp As IApplication = MapSession.MxApplication
             pMxDoc = pApp.Document
@@ -341,6 +346,7 @@ Public NotInheritable Class ETOffsetDouble
 
             ' Everything between StartOperation and StopOperation is undone as one step.
             pEditor.StartOperation()
+            bOpStarted = True
 
             CmyMouseCursor = New MouseCursor
             CmyMouseCursor.SetCursor(2)
@@ -350,11 +356,20 @@ Public NotInheritable Class ETOffsetDouble
             ' Invalidates every screen cache over the area collected during the offset, so the new
             ' features are redrawn.
             pInvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
-            pEditor.StopOperation(ResourceStrings.GetString(44961))
+            If bResult Then
+                pEditor.StopOperation(ResourceStrings.GetString(44961))
+            Else
+                pEditor.AbortOperation()
+            End If
+            bOpStarted = False
 
             TableRefresher.ET_RefreshTable(pFeatLayer)
 
         Catch
+            If bOpStarted Then
+                bOpStarted = False
+                pEditor.AbortOperation()
+            End If
             MsgBox(ResourceStrings.GetString(339) & CStr(Err.Number) & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(1275), MsgBoxStyle.OkOnly, Nothing)
         Finally
             ' The COM objects obtained here are released explicitly. The other references are only
