@@ -466,6 +466,7 @@ Namespace EvdaTo
             ' operation has been stopped.
             pInvalidArea.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
         Catch
+            If i = 41 Then m_Editor.AbortOperation()
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(45774) & i, 0, Nothing)
         Finally
             ' Finally also runs after each Exit Sub above, so these references are released on
