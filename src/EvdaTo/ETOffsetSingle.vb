@@ -249,6 +249,7 @@ Public NotInheritable Class ETOffsetSingle
         Dim retV As Boolean
         Dim bEditorChecked As Boolean
         Dim bSuggestLarger As Boolean
+        Dim bOpStarted As Boolean = False
         Dim dbTotal As Double
         Dim lRetW As Long
         Dim m_pEditLayers As IEditLayers
@@ -378,6 +379,7 @@ Public NotInheritable Class ETOffsetSingle
                 ' StartOperation and StopOperation wrap the whole offset, so all new features form
                 ' one undoable edit.
                 m_Editor.StartOperation()
+                bOpStarted = True
 
                 iStep = 41
                 retV = MapSession.GenFunRunner.ET_OffsetPolyline(m_pFeatureClass, m_pReqFeatCursor, m_Pointend, iEndMode, dbTotal, _
@@ -385,6 +387,7 @@ Public NotInheritable Class ETOffsetSingle
 
                 iStep = 42
                 m_Editor.StopOperation(ResourceStrings.GetString(46479))
+                bOpStarted = False
 
                 TableRefresher.ET_RefreshTable(m_pFLayer)
 
@@ -396,6 +399,7 @@ Public NotInheritable Class ETOffsetSingle
             End With
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(45774) & CStr(iStep))
+            If bOpStarted Then m_Editor.AbortOperation()
         Finally
             ' Runs on success, on error and on early Return, releasing the document, map and
             ' feature cursor.
