@@ -75,12 +75,13 @@ Public NotInheritable Class ETOpenSettingsAlternative
 
     Public Overrides Sub OnClick()
         Try
-            Dim pETfrmSettings As New SettingsForm
+            Using pETfrmSettings As New SettingsForm
             ' The selected tab is restored before showing the dialog, so the dialog opens where
             ' the user left it.
             pETfrmSettings.tabCon.SelectedIndex = SettingsAccessor.Settings.CurTab
             ' The dialog is modal and blocks until closed. Its result is not used here.
             Dim settingsret As DialogResult = pETfrmSettings.ShowDialog
+            End Using
         Catch
             MsgBox(Err.Description)
         End Try
