@@ -79,6 +79,7 @@ Public NotInheritable Class ETOpenSettingsDialog
                 If TypeOf hook Is IMxApplication Then
 
                     MapSession.MxApplication = DirectCast(hook, IMxApplication)
+                    m_pMxDocument = TryCast(DirectCast(hook, IApplication).Document, IMxDocument)
                     MapSession.CommandForm.Doc = m_pMxDocument
                     MapSession.CommandForm.Application = DirectCast(hook, IApplication)
 
