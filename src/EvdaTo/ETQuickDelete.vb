@@ -233,6 +233,7 @@ Public NotInheritable Class ETQuickDelete
         Dim myRes As Boolean
         Dim obj As Object
         Dim pMouseCursor As IMouseCursor
+        Dim operationOpen As Boolean
 
         Try
 
@@ -242,6 +243,10 @@ Public NotInheritable Class ETQuickDelete
             editor1 = EditorAccess.GetEditor()
             m_isTracking = True
             displayMessage = MapHelpers.CheckEditState(editor1)
+            If Not displayMessage Then
+                m_isTracking = False
+                Exit Sub
+            End If
 
             'get the current map
             ArcApp = DirectCast(MapSession.MxApplication, IApplication)
@@ -292,6 +297,7 @@ Public NotInheritable Class ETQuickDelete
 
             'open edit
             editor1.StartOperation()
+            operationOpen = True
 
             'gettin the oid of the features in search envelope
             selGeoFeat = GeoHelper.GetFeatureCursor(searchEnvelope, sourceFC, FCSpatialReference, workingmode, ResourceStrings.GetString(474))
@@ -315,11 +321,13 @@ Public NotInheritable Class ETQuickDelete
             ' The operation is named with the tool's caption, which is the same resource as
             ' m_caption, so Undo shows the tool's name.
             editor1.StopOperation(ResourceStrings.GetString(47142))
+            operationOpen = False
 
             ' The table is refreshed after the operation is closed, so it shows the finished edit.
             TableRefresher.ET_RefreshTable(theFeatureLayer)
 
         Catch ex As Exception
+            If operationOpen Then editor1.AbortOperation()
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & _
                       ResourceStrings.GetString(1275))
         Finally
