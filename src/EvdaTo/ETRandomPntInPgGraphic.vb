@@ -310,7 +310,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
 
             ' TrackNew blocks until the drag ends. Nothing means no rectangle was made, so nothing
             ' is generated.
-            pNewEnvelope = CType(pRubberBand.TrackNew(pDoc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pNewEnvelope = CType(pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
 
             If pNewEnvelope Is Nothing Then
                 Exit Sub
