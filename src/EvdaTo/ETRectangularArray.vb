@@ -155,7 +155,7 @@ Public NotInheritable Class ETRectangularArray
         pEdit = Nothing
         pFCursor = Nothing
         Dim pIArea As IInvalidArea
-        Dim frmOffset As OffsetSettingsForm
+        Dim frmOffset As OffsetSettingsForm = Nothing
         Dim iHwnd As Integer
         Dim frmAtClick As RensaVex
         Dim pactiveViewM As IActiveView
@@ -280,6 +280,7 @@ Public NotInheritable Class ETRectangularArray
             pFClass = Nothing
             pExt = Nothing
             pEnvelopez = Nothing
+            If frmOffset IsNot Nothing Then frmOffset.Dispose()
         End Try
 
     End Sub
