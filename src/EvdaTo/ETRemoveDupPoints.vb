@@ -240,6 +240,7 @@ Public NotInheritable Class ETRemoveDupPoints
         Dim bIsWork As Boolean
         Dim pErr As String()
         Dim objRelease As Object
+        Dim bInOperation As Boolean = False
         Try
             ' The runner is created once and then shared through MapSession.
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRun
@@ -294,6 +295,7 @@ Public NotInheritable Class ETRemoveDupPoints
             pInvalidArea.Display = pEditor.Display
             ' Every edit up to StopOperation becomes one undoable operation, named by text 14612.
             pEditor.StartOperation()
+            bInOperation = True
             pFeatureCursor = GeoHelper.GetFeatureCursor(pEnv, pFeatureClass, pSpatialReference, ResourceStrings.GetText(266), ResourceStrings.GetText(474))
 
             '增加鼠标的等待状态
@@ -305,9 +307,11 @@ Public NotInheritable Class ETRemoveDupPoints
             ' -2 invalidates all screen caches, so every area recorded during the edit is redrawn.
             pInvalidArea.Invalidate(-2)
             pEditor.StopOperation(ResourceStrings.GetText(14612))
+            bInOperation = False
             TableRefresher.ET_RefreshTable(pFeatureLayer)
         Catch ex As Exception
             pErr = {ResourceStrings.GetText(339), CStr(Err.Number), ResourceStrings.GetText(352), Err.Description, ResourceStrings.GetText(357), Err.Source, ResourceStrings.GetText(1275)}
+            If bInOperation Then pEditor.AbortOperation()
             MsgBox(String.Concat(pErr))
         Finally
             ' pMxDocument, pMap and pFeatureCursor start as Nothing, so this block also runs when
