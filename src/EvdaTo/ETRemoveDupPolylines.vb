@@ -254,6 +254,7 @@ Public NotInheritable Class ETRemoveDupPolylines
         Dim pMouseCursor As IMouseCursor
         Dim pInvalidArea As IInvalidArea
         Dim is_editing As Boolean
+        Dim op_started As Boolean
 
         Try
             'need this object to run functions
@@ -312,6 +313,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' Every deletion between StartOperation and StopOperation becomes one undo step, named
             ' TXT_REMOVE_DUP_POLYLINE.
             pEditor.StartOperation()
+            op_started = True
             pCursor = GeoHelper.GetFeatureCursor(new_Env, FeatText, pSrc, GF_DB_ID, F_ID_Sort)
 
 
@@ -326,11 +328,13 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' operation is closed.
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
             pEditor.StopOperation(TXT_REMOVE_DUP_POLYLINE)
+            op_started = False
 
             ' The attribute table is refreshed only after the operation is stopped.
             TableRefresher.ET_RefreshTable(LyrFeatureLayer)
 
         Catch b As Exception
+            If op_started Then pEditor.AbortOperation()
             MsgBox(AN_ERRER & Err.Number & vbCrLf & AN_DES & Err.Description & vbCrLf & AN_IN & Err.Source & TXT_remove_dup_polylies & vbCrLf & CONTACT)
         Finally
             ' Finally also runs on the early Exit Sub paths, so the COM objects are released on
