@@ -440,6 +440,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
         Dim pDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing
         Dim pEditPolygon As IPolygon
+        Dim pOpenEditor As IEditor = Nothing
         Dim filename As String = Support.ResourceStrings.GetString(571)
 
         Try
@@ -500,10 +501,12 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
                 ' Starting an operation makes the reshape one edit operation that StopOperation
                 ' ends. StopOperation runs whatever ET_ReshapePolygon returns.
                 pEditor.StartOperation()
+                pOpenEditor = pEditor
                 pAppRef = CType(Support.MapSession.MxApplication, AppRef)
                 bReturn = Support.MapSession.GenFunRunner.ET_ReshapePolygon(pFeatureLayer, pEditPolygon, iPriority, pInvalidArea, pPoint, pAppRef)
 
                 pEditor.StopOperation(Support.ResourceStrings.GetString(49283))
+                pOpenEditor = Nothing
                 Call Support.TableRefresher.ET_RefreshTable(pFeatureLayer)
 
                 pInvalidArea.Display = pEditor.Display
@@ -512,6 +515,10 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
             Exit Try
 
         Catch
+            If Not pOpenEditor Is Nothing Then
+                pOpenEditor.AbortOperation()
+                pOpenEditor = Nothing
+            End If
             ReDim sError(6)
             sError(0) = Support.ResourceStrings.GetString(339)
             sError(1) = Err.Number
