@@ -244,6 +244,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
         Dim pApp As IApplication
         Dim pAppRef As AppRef
         Dim blnBreak As Boolean
+        Dim blnOpStarted As Boolean = False
 
         Try
 
@@ -253,6 +254,10 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
             ' Set flag to disable mouse move actions
             m_RubberLayerEnvelope = True
             blnBreak = MapHelpers.ET_SecurityCheck(pEd)
+            If Not blnBreak Then
+                m_RubberLayerEnvelope = False
+                Exit Sub
+            End If
 
             pApp = CType(MapSession.MxApplication, IApplication)
             pMxDoc = CType(pApp.Document, IMxDocument)
@@ -314,6 +319,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
 
             ' Everything up to StopOperation is recorded as one undoable edit.
             pEd.StartOperation()
+            blnOpStarted = True
 
             pFcursor = GeoHelper.GetFeatureCursor(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266), ResourceStrings.TextStr(474))
 
@@ -332,12 +338,14 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
             pEd.StopOperation(ResourceStrings.TextStr(51364))
+            blnOpStarted = False
 
             'Refresh Table
             TableRefresher.ET_RefreshTable(pFeatLayer)
 
         Catch ex As Exception
             MsgBox(ResourceStrings.TextStr(339) & Err.Number & ResourceStrings.TextStr(352) & Err.Description & ResourceStrings.TextStr(357) & Err.Source & ResourceStrings.TextStr(1275))
+            If blnOpStarted Then pEd.AbortOperation()
         Finally
             ' The COM objects are released explicitly, and the locals below are cleared, whether
             ' the edit ran or exited early.
