@@ -252,7 +252,7 @@ Public NotInheritable Class ETSelectByBox
             pRubberEnv = New RubberEnvelope
             ' TrackNew runs until the drag ends. Nothing means no box was tracked, so the
             ' selection is left unchanged.
-            pEnv = pRubberEnv.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing)
+            pEnv = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
             If pEnv Is Nothing Then Exit Sub
 
             ' Only Shift alone (value 1) adds to the selection. Shift combined with Ctrl or Alt
@@ -263,6 +263,7 @@ Public NotInheritable Class ETSelectByBox
             ' spatial reference before projecting into the layer's, so the filter compares in the
             ' feature class's own coordinates.
             pEnv.SpatialReference = pMap.SpatialReference
+            Dim pMapEnv As IEnvelope = CType(CType(pEnv, IClone).Clone(), IEnvelope)
             pEnv.Project(pSR)
 
             pSpatialFilter = New SpatialFilter
@@ -296,7 +297,7 @@ Public NotInheritable Class ETSelectByBox
             pSelEvent.SelectionChanged()
             pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGeoSelection, Nothing, Nothing)
             ' The geography redraw is limited to the tracked box.
-            pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGeography, Nothing, pEnv)
+            pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGeography, Nothing, pMapEnv)
 
         Catch ex As Exception
             MsgBox(ResourceStrings.MsgIn(339) & Err.Number & ResourceStrings.MsgIn(352) & Err.Description & ResourceStrings.MsgIn(357) & Err.Source & ResourceStrings.MsgIn(52148))
