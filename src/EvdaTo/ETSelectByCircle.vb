@@ -256,9 +256,9 @@ Public NotInheritable Class ETSelectByCircle : Inherits BaseTool
             ' Projecting it to the layer's reference lets the filter compare it with stored shapes
             ' in the same coordinates.
             pPolygon.SpatialReference = pMap.SpatialReference
+            Envelope = pPolygon.Envelope
             pPolygon.Project(pSpatialReference)
 
-            Envelope = pPolygon.Envelope
             pSpatialFilter = New SpatialFilter
             With pSpatialFilter
                 .GeometryField = pFeatureClass.ShapeFieldName
