@@ -283,9 +283,8 @@ Public NotInheritable Class ETSelectByPolygon
             ' Project convert it into the layer's coordinates, so the filter and the features it
             ' is compared against share one system.
             pPoly.SpatialReference = thisMap.SpatialReference
-            pPoly.Project(thisSpatialReference)
-
             thisExtent = pPoly.Envelope
+            pPoly.Project(thisSpatialReference)
 
             thisSpatialFilter = New SpatialFilter
             With thisSpatialFilter
