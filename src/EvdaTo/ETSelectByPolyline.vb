@@ -311,8 +311,8 @@ Public NotInheritable Class ETSelectByPolyline
             ' The tracked line is in map coordinates. It is tagged with the map's reference before
             ' projecting, so the filter geometry matches the feature class's shape field.
             pPolyline.SpatialReference = pMap.SpatialReference
-            pPolyline.Project(pSH)
             pEnvelope = pPolyline.Envelope
+            pPolyline.Project(pSH)
             pSpatialFilter = New ESRI.ArcGIS.Geodatabase.SpatialFilter
             With pSpatialFilter
                 .GeometryField = pFeatClass.ShapeFieldName
