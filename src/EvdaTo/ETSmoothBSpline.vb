@@ -282,6 +282,7 @@ Public NotInheritable Class ETSmoothBSpline
         Dim RBd As IRubberBand
         Dim Area1 As IArea
         Dim oInput As ComboPromptForm
+        Dim OpStarted As Boolean = False
 
         Try
             ' One runner is created lazily and shared through MapSession.
@@ -373,12 +374,14 @@ Public NotInheritable Class ETSmoothBSpline
 
             ' Start and StopOperation wrap all the smoothing edits in one undoable operation.
             Editor.StartOperation()
+            OpStarted = True
             MCsr = New MouseCursor
             MCsr.SetCursor(2)
             Dim EErrors As Boolean = MapSession.GenFunRunner.ET_SmoothRun(FCl, FCr, ETMsg(15071), BSmoothness, BFreedom, Spss, Area, SpR, CType(MapSession.MxApplication, AppRef))
             ' -2 is esriAllScreenCaches, so every cache in the area is redrawn.
             Area.Invalidate(-2)
             Editor.StopOperation(ETMsg(15086))
+            OpStarted = False
 
             ' The table is refreshed after the operation is closed, so it shows the committed
             ' edits.
@@ -387,6 +390,7 @@ Public NotInheritable Class ETSmoothBSpline
         Catch
             MsgBox(ETMsg(339) & Err.Number & ETMsg(352) & Err.Description & ETMsg(357) & Err.Source & _
             ETMsg(1275))
+            If OpStarted Then Editor.AbortOperation()
         Finally
             ' The COM objects, including the feature cursor, are released on every path. The other
             ' references are only cleared.
