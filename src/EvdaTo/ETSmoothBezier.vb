@@ -245,6 +245,7 @@ Public NotInheritable Class ETSmoothBezier
         Dim bIsUpdate As Boolean
         Dim bIsTableView As Boolean
         Dim bProcessed As Boolean
+        Dim bOpStarted As Boolean = False
 
         Try
 
@@ -337,6 +338,7 @@ Public NotInheritable Class ETSmoothBezier
             ' StartOperation and StopOperation make every edit from ET_SmoothRun one undoable
             ' step, named by the string passed to StopOperation.
             pEditor.StartOperation()
+            bOpStarted = True
 
             pCursor = New ESRI.ArcGIS.Framework.MouseCursor
             pCursor.SetCursor(2)
@@ -347,12 +349,16 @@ Public NotInheritable Class ETSmoothBezier
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
             pEditor.StopOperation(ResourceStrings.GetString(14868))
+            bOpStarted = False
 
             Call TableRefresher.ET_RefreshTable(pFeatureLayer)
         Catch
             s = ResourceStrings.GetString(339) & CStr(Err.Number) & _
             ResourceStrings.GetString(352) & Err.Description & vbCrLf & _
             ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(1275)
+            If bOpStarted Then
+                pEditor.AbortOperation()
+            End If
             Dim s2 As MsgBoxResult = MsgBox(s)
         Finally
             ' The Finally block also runs after the early Exit Sub paths, so the document, map and
