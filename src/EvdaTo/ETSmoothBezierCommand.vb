@@ -120,6 +120,7 @@ Public NotInheritable Class ETSmoothBezierCommand
         Dim pTopCurEDlayerGeo As ESRI.ArcGIS.Geodatabase.IGeoDataset
         Dim pInvalidArea As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pC As ESRI.ArcGIS.Framework.IMouseCursor
+        Dim bOperationOpen As Boolean = False
         Try
             ' The runner is created once and then shared through MapSession by later clicks.
             If MapSession.GenFunRunner Is Nothing Then
@@ -180,6 +181,7 @@ Public NotInheritable Class ETSmoothBezierCommand
             ' StartOperation and StopOperation wrap the smoothing and the redraw, so all changed
             ' features undo as one edit.
             mcapIEditor.StartOperation()
+            bOperationOpen = True
             plreturn = MapSession.GenFunRunner.ET_SmoothRun(theFC, lFeaCursor, ResourceStrings.GetString(14816), lAOIShapeDivide, 0, lFeaCount, pInvalidArea, pTopCurEDlayerSpatRef, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
             ' The whole layer extent is invalidated, not just the changed features, so every
             ' reshaped curve is redrawn.
@@ -187,9 +189,14 @@ Public NotInheritable Class ETSmoothBezierCommand
             ' -2 redraws all screen caches, not just the active one.
             pInvalidArea.Invalidate(-2)
             mcapIEditor.StopOperation(ResourceStrings.GetString(14868))
+            bOperationOpen = False
             TableRefresher.ET_RefreshTable(pTopCurEdLayer)
 
         Catch
+            If bOperationOpen Then
+                bOperationOpen = False
+                mcapIEditor.AbortOperation()
+            End If
             MsgBox(ResourceStrings.GetString(339) & (Err.Number) & ResourceStrings.GetString(352) & (Err.Description) & ResourceStrings.GetString(357) & (Err.Source) & ResourceStrings.GetString(4329))
         Finally
 
