@@ -125,7 +125,7 @@ Namespace EvdaTo
         ' Enable the button when the editor is started
         Public Overrides ReadOnly Property Enabled() As Boolean
             Get
-                Enabled = m_enabled
+                Enabled = m_enabled AndAlso MapHelpers.IsEditing(m_editor)
             End Get
         End Property
 
@@ -143,8 +143,8 @@ Namespace EvdaTo
 
         Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
             Try
-                ' Stopping an edit session runs the same extension check, so the enabled state
-                ' comes from the extension, not from the edit state.
+                ' Stopping an edit session runs the same extension check; Enabled stays False
+                ' until an edit session starts again.
                 Me.m_enabled = GeoHelper.ETLoadExtention(ResourceStrings.GetETString(3078))
             Catch ex As Exception
                 Dim eret As MsgBoxResult
@@ -287,6 +287,7 @@ Namespace EvdaTo
             Dim pParameterInput As ComboPromptForm
             Dim pString As String
             Dim eret As MsgBoxResult
+            Dim opStarted As Boolean = False
 
             Try
                 ' The runner is created once and then reused from MapSession by later drags.
@@ -379,6 +380,7 @@ Namespace EvdaTo
                 ' Every polygon smoothed by ET_SmoothRun falls between StartOperation and
                 ' StopOperation, so the whole batch is undone as one edit.
                 pEditor.StartOperation()
+                opStarted = True
                 pMouseCursor = New MouseCursor
                 pMouseCursor.SetCursor(2)
 
@@ -389,12 +391,14 @@ Namespace EvdaTo
                 ' operation is closed, so the changed polygons are redrawn.
                 If Not pDelAreaT Is Nothing Then pDelAreaT.Invalidate(-2)
                 pEditor.StopOperation(ResourceStrings.GetETString(15312))
+                opStarted = False
 
                 ' Tables for the layer are refreshed only after the edit operation has been
                 ' closed.
                 TableRefresher.ET_RefreshTable(pUnitCur)
 
             Catch ex As Exception
+                If opStarted Then pEditor.AbortOperation()
                 Dim es(6) As String
                 es(0) = ResourceStrings.GetETString(339) : es(1) = Err.Number : es(2) = ResourceStrings.GetETString(352) : es(3) = Err.Description
                 es(4) = ResourceStrings.GetETString(357) : es(5) = Err.Source
