@@ -201,6 +201,7 @@ Namespace EvdaTo
             Dim pMapSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
             Dim inputstring As String
             Dim sJobName As String
+            Dim bOperationStarted As Boolean
 
             pMxDocument = Nothing
             pMap = Nothing
@@ -287,6 +288,7 @@ Namespace EvdaTo
                 ' Every feature change the engine makes between StartOperation and StopOperation
                 ' becomes a single undo step, named "Tspline".
                 pETStandartEditor.StartOperation()
+                bOperationStarted = True
 
                 With MapSession.GenFunRunner
                     sJobName = "Tspline"
@@ -304,6 +306,7 @@ Namespace EvdaTo
                 ' The layer's table is refreshed after the operation closes, so it shows the
                 ' committed geometry.
                 pETStandartEditor.StopOperation("Tspline")
+                bOperationStarted = False
 
                 TableRefresher.ET_RefreshTable(pFLayer)
 
@@ -312,6 +315,7 @@ Namespace EvdaTo
                     Err.Description, My.Resources.ErrorSource, Err.Source, My.Resources.TSmoothError}
 
                 MsgBox(vHelpKeyArray(0) + vHelpKeyArray(1) + vHelpKeyArray(2) + vHelpKeyArray(3) + vHelpKeyArray(4) + vHelpKeyArray(5) + vHelpKeyArray(6))
+                If bOperationStarted Then pETStandartEditor.AbortOperation()
 
             Finally
                 ' Finally also runs on the Exit Sub paths, so the update cursor and the document
