@@ -262,7 +262,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
                 dVal = SettingsAccessor.Settings.AngleTolerance
                 dVal = ModalResult.getModalResult(ImageResources.strBoxMakeRect, CStr(dVal), ImageResources.strPolygonSquareCornerToolMessageNE, False, pEnv)
                 'Test for valid input
-                If dVal > 45 Or dVal < 0 Then dVal = 15
+                If dVal > 45 Or dVal <= 0 Then dVal = 15
                 SettingsAccessor.Settings.AngleTolerance = dVal
                 ' Saving the settings makes the tolerance apply to later clicks and later
                 ' sessions.
@@ -271,6 +271,8 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
 
         Catch ex As Exception
             Dim Msg As MsgBoxResult = MsgBox(Err.Description & ImageResources.strOnKeyUp, MsgBoxStyle.OkOnly)
+        Finally
+            ModalResult.Dispose()
         End Try
     End Sub
     Public Overrides Sub OnKeyDown(ByVal keyCode As Integer, ByVal shift As Integer)
@@ -298,6 +300,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
         Dim pInvalidArea As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pCursor As IMouseCursor
         Dim pGeoDataset As IGeoDataset
+        Dim bOperationOpen As Boolean = False
 
         Try
             ' The shared runner is created on first use and then reused by both tools.
@@ -369,6 +372,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
 
             ' Start the Current Edit Operation
             m_pEditor.StartOperation()
+            bOperationOpen = True
 
             ' Create Envelope Feature Cursor to find the clicked polygon or polyline 
             pFCursor = GeoHelper.GetFeatureCursor(pEnv, pFClass, pPolyFCSR, ImageResources.strEnforcingPolyline, "")
@@ -384,6 +388,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             m_pEditor.StopOperation(ImageResources.strCMPEditSelected)
+            bOperationOpen = False
             ' The table is refreshed after StopOperation, so it shows the completed edit.
             TableRefresher.ET_RefreshTable(pFeatLayer)
 
@@ -393,6 +398,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
                     & "Error Description: " & Err.Description & vbCr _
                     & "Error in Source: " & Err.Source & vbCr _
                      & "Event OnMouseDown", MsgBoxStyle.OkOnly)
+            If bOperationOpen Then m_pEditor.AbortOperation()
             Exit Try
         Finally
             ' The COM objects are released whether the click succeeded or failed.
