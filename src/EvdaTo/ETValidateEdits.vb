@@ -172,6 +172,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
         Dim pEditLayers As IEditLayers = Nothing
         Dim pInvalidArea As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim bOK As Boolean
+        Dim bOpStarted As Boolean = False
         Try
             ' The shared runner is created on first use and then reused.
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New TGTEGenFunRun
@@ -195,6 +196,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
 
             ' The whole validation becomes one operation, so a single undo reverses it.
             m_pEditor.StartOperation()
+            bOpStarted = True
 
             ' Only the feature class is passed, so validation is not limited to a selection or to
             ' the visible extent.
@@ -204,6 +206,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             m_pEditor.StopOperation(ImageResources.strEditValidateEdits)
+            bOpStarted = False
             ' The table is refreshed after StopOperation, so it shows the committed values.
             TableRefresher.ET_RefreshTable(pFLayer)
 
@@ -213,6 +216,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
                    & "Error Description: " & Err.Description & vbCr _
                    & "Error in Source: " & Err.Source & vbCr _
                     & "Event OnClick VALIDATE", MsgBoxStyle.OkOnly)
+            If bOpStarted Then m_pEditor.AbortOperation()
         Finally
             ' The COM objects are released whether validation succeeded or failed.
             MapHelpers.ETReleaseObject(pMxDoc)
