@@ -177,6 +177,7 @@ ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
         Dim pSpatRef As ISpatialReference
         Dim pInvalidArea As IInvalidArea = Nothing
         Dim bResult As Boolean
+        Dim bOpStarted As Boolean = False
         Try
             ' The runner is created on first use and shared through MapSession with the
             ' redundant-node tool.
@@ -219,6 +220,7 @@ ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
             ' The operation opens only after the cursor and invalid area exist. All edits made by
             ' the runner then form one undo step, closed by StopOperation below.
             pCurrentEditor.StartOperation()
+            bOpStarted = True
 
             With MapSession.GenFunRunner
                 bResult = .ET_RemoveDupPolylines(pFclass, pDirResolver, lrCount, pInvalidArea, CType(MapSession.MxApplication, AppRef))
@@ -229,11 +231,16 @@ ProgId("RenveTia10.ETRemoveSelectedDupPolylines") _
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             pCurrentEditor.StopOperation(ResourceStrings.GetString(14612))
+            bOpStarted = False
 
             'Refresh Table
             TableRefresher.ET_RefreshTable(pLayer)
 
         Catch ex As Exception
+            If bOpStarted Then
+                pCurrentEditor.AbortOperation()
+                bOpStarted = False
+            End If
             Dim er As String()
             er = New String(6) {}
             er(0) = ResourceStrings.GetString(339)
