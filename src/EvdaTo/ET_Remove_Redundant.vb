@@ -256,6 +256,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         Dim pSpatRef As ISpatialReference
         Dim bResult As Boolean
         Dim pApp As IApplication
+        Dim bOperationStarted As Boolean = False
 
         Try
             ' The runner is created on first use and kept in MapSession, so later clicks and the
@@ -315,6 +316,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
             ' have passed, so an early exit above never leaves an open operation. Every edit the
             ' runner makes falls into the single undo step closed by StopOperation below.
             pEditor.StartOperation()
+            bOperationStarted = True
             pFeatCursQ = GeoHelper.GetFeatureCursor(pExt, pFClass, pSpatRef, ResourceStrings.GetString(266), ResourceStrings.GetString(474))
             'Changing Cursor Shape on the Fly
             pMoveCursor = New MouseCursor
@@ -328,6 +330,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             pEditor.StopOperation(ResourceStrings.GetString(48382))
+            bOperationStarted = False
             ' The attribute table is refreshed after the operation is stopped, so open tables show
             ' the committed rows.
             TableRefresher.ET_RefreshTable(pFLayer)
@@ -343,6 +346,9 @@ ProgId("RenveTia10.ETRemoveRedundant") _
             er(5) = Err.Source
             er(6) = ResourceStrings.GetString(1275)
             MsgBox(String.Concat(er))
+            If bOperationStarted Then
+                pEditor.AbortOperation()
+            End If
         Finally
             ' Only the document, map and feature cursor go through ETReleaseObject. The other
             ' references are just set to Nothing.
