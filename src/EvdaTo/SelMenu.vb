@@ -26,12 +26,12 @@ Public NotInheritable Class SelMenu : Inherits BaseMenu
     End Sub
 
     Private Shared Sub Register(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         MxCommandBars.Register(sKey)
     End Sub
     Private Shared Sub Unregister(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         MxCommandBars.Unregister(sKey)
     End Sub
