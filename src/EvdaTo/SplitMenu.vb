@@ -36,13 +36,13 @@ Namespace EvdaTo
     ''' the class as a menu.
     ''' </summary>
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As System.Type)
-      Dim regKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       MxCommandBars.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As System.Type)
-      ' This yields CLSID\cfe52532-b807-45c5-b6db-93612ebbd797.
-      Dim regKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      ' This yields HKEY_CLASSES_ROOT\CLSID\{cfe52532-b807-45c5-b6db-93612ebbd797}.
+      Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       MxCommandBars.Unregister(regKey)
     End Sub
 
