@@ -257,6 +257,7 @@ Public NotInheritable Class ValsaDexByAngle
         Dim pRubberEnv As IRubberBand
         Dim lIsSub As Boolean
         Dim lCanStack As Boolean
+        Dim lOpStarted As Boolean = False
         Dim Ldgn As Boolean
         Dim dblXY As Double
         Dim dblZ As Double
@@ -370,6 +371,7 @@ Public NotInheritable Class ValsaDexByAngle
             ' StartOperation and StopOperation wrap the densify so it can be undone as one step,
             ' named by the StopOperation label.
             pCurrentEditor.StartOperation()
+            lOpStarted = True
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
@@ -381,11 +383,16 @@ Public NotInheritable Class ValsaDexByAngle
             pInvalidAreaTemp.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             pCurrentEditor.StopOperation(ResourceStrings.GetString(35364))
+            lOpStarted = False
 
             ' The attribute table is refreshed so densified features show current values.
             TableRefresher.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
+            If lOpStarted Then
+                lOpStarted = False
+                pCurrentEditor.AbortOperation()
+            End If
             Dim st As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(1275), MsgBoxStyle.OkOnly, Nothing)
         Finally
             MapHelpers.ETReleaseObject(pMxDoc)
