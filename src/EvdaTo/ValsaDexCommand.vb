@@ -157,6 +157,7 @@ Public NotInheritable Class ValsaDexCommand
         Dim pSpatRef1 As ISpatialReference
         Dim pApp As IApplication
         Dim pAppRef As AppRef
+        Dim bInOperation As Boolean
 
         Try
             ' The runner is created once and stored in MapSession, so every command that checks
@@ -236,6 +237,7 @@ Public NotInheritable Class ValsaDexCommand
             ' Everything ET_Densify changes from here on falls inside one edit operation, which
             ' StopOperation closes and names.
             m_pEditor.StartOperation()
+            bInOperation = True
 
             pAppRef = MapSession.MxApplication
 
@@ -250,9 +252,11 @@ Public NotInheritable Class ValsaDexCommand
             pInvalidArea.Add(pGeoDataset.Extent)
             pInvalidArea.Invalidate(-2)
             m_pEditor.StopOperation(ResourceStrings.GetString(12553))
+            bInOperation = False
             ' Keeps an open attribute table in step with the edited features.
             TableRefresher.ET_RefreshTable(pFeatureLayer)
         Catch ex As Exception
+            If bInOperation Then m_pEditor.AbortOperation()
             MsgBox(ResourceStrings.GetString(339) & CStr(Err.Number) & _
                            ResourceStrings.GetString(352) & Err.Description & _
                            ResourceStrings.GetString(357) & Err.Source & _
