@@ -137,6 +137,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
 
         Dim iSelCount As Integer
         Dim bRunOK As Boolean
+        Dim bOpStarted As Boolean = False
 
         ' ArcObjects
         Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = Nothing
@@ -222,6 +223,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
             ' The smoothing runs between StartOperation and StopOperation so all changed features
             ' form a single edit operation.
             pEditor.StartOperation()
+            bOpStarted = True
             bRunOK = MapSession.GenFunRunner.ET_SmoothRun(pFeatClass, pFeatCur, GC.nortenix_Es_BSmooth, Smoothness, Freedom, iSelCount, pInvalidArea, _pSpatialReference2, CType(MapSession.MxApplication, AppRef))
 
             ' The whole dataset extent is invalidated on every screen cache, not just the smoothed
@@ -229,12 +231,17 @@ Public NotInheritable Class ETSmoothBSplineCommand
             pInvalidArea.Add(pGeoDataset.Extent)
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             pEditor.StopOperation(GC.nortenix_Es_BSmooth)
+            bOpStarted = False
 
             ' The attribute table is refreshed after the operation is stopped, so it shows the
             ' smoothed features.
             TableRefresher.ET_RefreshTable(pFeatLayer)
 
         Catch ex As Exception
+            If bOpStarted Then
+                bOpStarted = False
+                pEditor.AbortOperation()
+            End If
             Dim iMsgRes As MsgBoxResult = MsgBox(nortenix_ErrorMSg & Err.Number & Err.Description & Err.Source & GC.nortenix_ErrorParameter_5n, MsgBoxStyle.OkOnly)
         Finally  '释放几何体，防止几何体占有“写锁”
             MapHelpers.ETReleaseObject(pMxDoc)
