@@ -97,6 +97,7 @@ Public NotInheritable Class densifyAngle
 
         Try
 
+            idx = 1
             pApp = MapSession.MxApplication
             pDoc = pApp.Document
             ' If the bar named by resource 15601 is missing, the command exits without any
@@ -124,6 +125,7 @@ Public NotInheritable Class densifyAngle
             Dim pUIDAddCogoFields As New UIDClass
             pUIDAddCogoFields.Value = ResourceStrings.GetString(15940)
 
+            idx = 2
             pCmdItem = pCmdBar.Find(pUIDSetFieldToFC, False)
             If Not pCmdItem Is Nothing Then
                 pCmdItem.Delete()
