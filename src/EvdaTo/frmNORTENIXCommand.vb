@@ -33,7 +33,7 @@ Public Class frmNORTENIXCommand
 
     Private Sub RunPanel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RunPanel.Click
         Try
-            Dim dlgShowTG As New SettingsForm
+            Using dlgShowTG As New SettingsForm
             ' CurTab is used directly as the list index. A value outside the list's range throws,
             ' and the Catch below reports it in a message box.
             dlgShowTG.cmbNORTENIXTable.SelectedIndex = SettingsAccessor.Settings.CurTab
@@ -48,6 +48,7 @@ Public Class frmNORTENIXCommand
             End If
 
             dlgShowTG.ShowDialog()
+            End Using
         Catch ex As Exception
             Dim tempmsg As MsgBoxResult = MsgBox(Err.Description)
         End Try
