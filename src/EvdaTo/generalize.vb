@@ -109,6 +109,7 @@ Public NotInheritable Class generalize
 
             Dim CMD_generalize_ID As New UID 'generalize duplicate lines
             CMD_generalize_ID.Value = ResourceStrings.GetString(15632)       '*** ID ***
+            If cmb.Find(CMD_generalize_ID, False) Is Nothing Then Return
             Dim toolbar_id As New UID  'toolbar with tool
             toolbar_id.Value = ResourceStrings.GetString(15673)              '*** ID ***
             Dim toolbar_group_id As New UID  'menu with toolbar
