@@ -62,10 +62,9 @@ Public NotInheritable Class offMulti
         If (Not hook Is Nothing) Then
             ' The shared session keeps this hook for OnClick. A null hook skips both the session
             ' update and the enabled flag.
-            Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-
             'Disable if it is not ArcMap
             If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
+                Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                 MyBase.m_enabled = True
             Else
                 MyBase.m_enabled = False
