@@ -46,9 +46,9 @@ ProgId("RenveTia10.selCircle") _
         MyBase.m_caption = "Select Circle"
         MyBase.m_message = "Select Extent"
         MyBase.m_toolTip = "Select Extent"
-        ' commandId5 in OnClick matches this string, so any item with this name is removed when
-        ' the button is clicked.
-        MyBase.m_name = "ObnoTix_select_box"
+        ' commandId5 in OnClick names the select box button, so that item is removed when
+        ' this button is clicked.
+        MyBase.m_name = "ObnoTix_select_circle"
         MyBase.m_checked = False
 
         MyBase.m_bitmap = ImageResources.select_by_circle
