@@ -149,7 +149,7 @@ Public NotInheritable Class selPolyline
             pUID_f_Ermitteln.Value = "EvdaTo.selPolyline"
             '
             otherEditorUID = New UID
-            otherEditorUID.Value = ""
+            otherEditorUID.Value = "EvdaTo.ETSelectByPolyline"
             '
             newEditorUID = New UID
             newEditorUID.Value = "EvdaTo.excludePolygon"
