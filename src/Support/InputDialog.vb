@@ -84,6 +84,7 @@ Partial Friend Class InputDialog
         Else
             getModalResult = ""
             Me.Close()
+            Exit Function
         End If
 
         ' Any value of bLeft other than True selects the right direction.
