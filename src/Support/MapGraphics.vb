@@ -155,7 +155,6 @@ Namespace Support
 
 
             Try
-                pEnv = pPoint.Envelope
                 pMarkerSymbol = ET_GetStyleSymbol(ResourceStrings.atr(9170))
 
                 pApp = MapSession.MxApplication
@@ -165,6 +164,7 @@ Namespace Support
 
                 pGraphicsContainer = pMxDoc.FocusMap
                 If pPoint Is Nothing = False Then
+                    pEnv = pPoint.Envelope
 
                     pMarkerElement = New MarkerElement
                     pMarkerElement.Symbol = pMarkerSymbol
@@ -213,7 +213,6 @@ Namespace Support
             Dim pScrDisp As IScreenDisplay
             Dim pFillShapeEl As IFillShapeElement
             Try
-                pEnv = pPolygon.Envelope
                 pFillSymbol = ET_GetStyleSymbol(ResourceStrings.atr(9138))
 
                 Dim pApp As IApplication = MapSession.MxApplication
@@ -223,6 +222,7 @@ Namespace Support
 
                 pGraphicsContainer = pMxDoc.FocusMap
                 If pPolygon Is Nothing = False Then
+                    pEnv = pPolygon.Envelope
                     Dim pTopo As ITopologicalOperator
                     'simmply the polygon if it is not empty
                     pTopo = pPolygon
@@ -281,7 +281,6 @@ Namespace Support
 
             Try
                 pLineSymbol = ET_GetStyleSymbol(ResourceStrings.atr(9153))
-                pEnv = pPl.Envelope
 
                 Dim pApp As IApplication = MapSession.MxApplication
                 pMxDoc = pApp.Document
@@ -290,6 +289,7 @@ Namespace Support
 
                 pGraphicsContainer = pMxDoc.FocusMap
                 If pPl Is Nothing = False Then
+                    pEnv = pPl.Envelope
 
 
                     pLineEl = New LineElement
@@ -364,6 +364,7 @@ Namespace Support
                         Else
                             pPlPercolorEnv.Union(pElement.Geometry.Envelope)
                             pGraphicsContainer.DeleteElement(pElement)
+                            pGraphicsContainer.Reset()
                         End If
                     End If
                     pElement = pGraphicsContainer.Next
@@ -539,6 +540,7 @@ Namespace Support
             Finally
                 Call ETReleaseObject(pMxDoc)
                 pMap = Nothing
+                pCallForm.Dispose()
             End Try
 
         End Sub
@@ -664,6 +666,7 @@ Namespace Support
                 End Select
 
                 With pDisplay
+                    iCache = .ActiveCache
                     .ActiveCache = esriScreenCache.esriNoScreenCache
                     .StartDrawing(0, esriScreenCache.esriNoScreenCache)
                     .SetSymbol(pSymbol)
@@ -686,8 +689,8 @@ Namespace Support
                     Next i
 
                     .FinishDrawing()
-                    ' iCache is never assigned, so it is 0 here. Cache 0 is made active again and
-                    ' is the cache invalidated below.
+                    ' The cache that was active before the flash is made active again and is the
+                    ' cache invalidated below.
                     .ActiveCache = iCache
                 End With
 
