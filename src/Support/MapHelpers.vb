@@ -120,7 +120,8 @@ Friend Module MapHelpers
             End If
 
 
-        Catch
+        Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("transfer95to100: " & ex.ToString())
         End Try
     End Sub
 
