@@ -89,10 +89,12 @@ Namespace Support
                 'Fire the event to notify the map(s) ，确保版本被改变
                 Dim pMapAdmin2 As ESRI.ArcGIS.Carto.IMapAdmin2
                 pMapAdmin2 = pMap
-                pMapAdmin2.FireChangeVersion(pWorkspace, pVersion)
+                If pLayer Is Nothing Then
+                    pMapAdmin2.FireChangeVersion(pWorkspace, pVersion)
+                End If
 
-                ' The version-change event above has already fired for the whole map, yet with a
-                ' layer given only that layer's data is swapped.
+                ' The version-change event above fires for the whole map only when no layer is
+                ' given; with a layer given only that layer's data is swapped.
                 If Not pLayer Is Nothing Then
                     ET_ChangeLayerVersion(pMap, pWorkspace, pNewWorkspace, pEnumTableVersionChanges, pLayer)
                 Else
