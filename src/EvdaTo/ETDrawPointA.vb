@@ -297,6 +297,7 @@ Public NotInheritable Class ETDrawPointA
         Dim doc As IMxDocument = Nothing
         Dim focusMap As IMap = Nothing
         Dim releaseObj As Object
+        Dim bOpStarted As Boolean = False
 
         Try
 
@@ -333,8 +334,10 @@ Public NotInheritable Class ETDrawPointA
                 ' StartOperation and StopOperation wrap the add in a single editor operation, so
                 ' it undoes as one step. Both also raise the operation events handled above.
                 pEditor.StartOperation()
+                bOpStarted = True
                 Dim added As Boolean = MapSession.GenFunRunner.ET_AddPointA(currentEditLayer, editPoint, invalidArea, attributes, True, CType(MapSession.MxApplication, AppRef))
                 pEditor.StopOperation(ResourceStrings.GetString(1248))
+                bOpStarted = False
                 TableRefresher.ET_RefreshTable(currentEditLayer)
                 ' The Display must be set before Invalidate. Invalidating all screen caches
                 ' redraws the new point's envelope in every cache layer.
@@ -352,6 +355,7 @@ Public NotInheritable Class ETDrawPointA
 
 
         Catch
+            If bOpStarted Then EditorAccess.GetEditor().AbortOperation()
             Dim msgResult As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(1275))
         Finally
             releaseObj = doc

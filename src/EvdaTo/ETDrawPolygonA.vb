@@ -409,6 +409,7 @@ Public NotInheritable Class ETDrawPolygonA
         Dim pGeoDataset As IGeoDataset
         Dim pSpatialReferece As ISpatialReference
         Dim topoOper As ITopologicalOperator2
+        Dim bOpStarted As Boolean = False
         Try
             Dim pEditor As IEditor
             Dim pApp As IApplication
@@ -470,9 +471,11 @@ Public NotInheritable Class ETDrawPolygonA
                     ' The add is wrapped in one edit operation, so it appears as a single undo
                     ' step named by the StopOperation text.
                     pEditor.StartOperation()
+                    bOpStarted = True
                     Dim bAdded As Boolean = MapSession.GenFunRunner.ET_AddPolygonA(pFeatureLayer, pPolygon, lPriority, pInvalidArea, arrInfo, True, CType(MapSession.MxApplication, AppRef))
 
                     pEditor.StopOperation(ResourceStrings.GetString(2183))
+                    bOpStarted = False
                     TableRefresher.ET_RefreshTable(pFeatureLayer)
 
                     ' Invalidate needs a display, so this must be set first.
@@ -483,6 +486,7 @@ Public NotInheritable Class ETDrawPolygonA
                 End If
             End If
         Catch ex As Exception
+            If bOpStarted Then EditorAccess.GetEditor().AbortOperation()
             Dim sMessage As String = ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(2212)
 
             '/ Display error message.

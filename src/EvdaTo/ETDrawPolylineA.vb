@@ -421,6 +421,7 @@ Public NotInheritable Class ETDrawPolylineA
         Dim fnCfgFIATT As Boolean
         Dim li_defaultvlaue As Object
         Dim fnLocalErrorMessage As MsgBoxResult
+        Dim bOpStarted As Boolean = False
 
         Try
             If MapSession.GenFunRunner Is Nothing Then
@@ -481,8 +482,10 @@ Public NotInheritable Class ETDrawPolylineA
 
                         ' Start and Stop wrap the add so it becomes one undo step in the editor.
                         pEditor.StartOperation()
+                        bOpStarted = True
                         bAddResult = MapSession.GenFunRunner.ET_AddPolylineA(m_p_FeatureLayer, CType(pPolycurve, IPolyline), pInvalidArea, nDefNumber, asMultiParts, fnAttMessage, fnCfgFIATT, li_defaultvlaue, True, CType(MapSession.MxApplication, AppRef))
                         pEditor.StopOperation(ResourceStrings.GetString(3117))
+                        bOpStarted = False
                         TableRefresher.ET_RefreshTable(m_p_FeatureLayer)
                         pInvalidArea.Display = pEditor.Display
                         ' Redraws only the area around the new line, across all screen caches, so
@@ -493,6 +496,7 @@ Public NotInheritable Class ETDrawPolylineA
                 End If
             End If
         Catch
+            If bOpStarted Then pEditor.AbortOperation()
             Dim mystr() As String = {ResourceStrings.GetString(339), CType(Err.Number, String), ResourceStrings.GetString(352), Err.Description, ResourceStrings.GetString(357), Err.Source, ResourceStrings.GetString(3148)}
             fnLocalErrorMessage = MsgBox(String.Concat(mystr), MsgBoxStyle.OkOnly, Nothing)
         Finally

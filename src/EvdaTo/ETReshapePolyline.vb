@@ -352,6 +352,7 @@ Public NotInheritable Class ETReshapePolyline
         Dim str As Boolean
         Dim pE As ESRI.ArcGIS.Framework.IApplication
         Dim pEditor As ESRI.ArcGIS.Editor.IEditor
+        Dim bOpStarted As Boolean = False
         Dim iNumToReshape As Integer
 
         Try
@@ -435,9 +436,11 @@ Public NotInheritable Class ETReshapePolyline
                 ' Start and stop bracket the reshape so the change appears as a single entry in
                 ' the editor's undo list.
                 pEditor.StartOperation()
+                bOpStarted = True
                 'next line does the reshape operation
                 bReshaped = ReshapeOperations.ET_ReshapePolyline(pFeatureClass, pFeatureCursor, pFeature, pPolycurve, pInvalidArea)
                 pEditor.StopOperation(ResourceStrings.getString(50066))
+                bOpStarted = False
                 ' The attribute table is refreshed so it shows the reshaped feature.
                 TableRefresher.ET_RefreshTable(pFeatureLayer)
                 'clean up the sketch and selection
@@ -446,6 +449,7 @@ Public NotInheritable Class ETReshapePolyline
 
 
         Catch Z As Exception
+            If bOpStarted Then pEditor.AbortOperation()
             Dim i As MsgBoxResult
 
             i = MsgBox(ResourceStrings.getString(339) & CStr(Err.Number) & ResourceStrings.getString(352) & Err.Description & ResourceStrings.getString(357) & Err.Source & ResourceStrings.getString(50105), MsgBoxStyle.OkOnly, Nothing)

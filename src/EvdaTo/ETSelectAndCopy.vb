@@ -329,6 +329,7 @@ Namespace EvdaTo
             Dim pActiveView As IActiveView
             Dim pEDIT As IEditLayers
             Dim pEditor As IEditor
+            Dim bOpStarted As Boolean = False
             Dim pEvnlope As IEnvelope
             Dim cliFeatureClass As IFeatureClass
             Dim pFCursor As IFeatureCursor = Nothing
@@ -435,6 +436,7 @@ Namespace EvdaTo
                 ' StartOperation and StopOperation enclose the copy so that it forms a single undo
                 ' step in the editor.
                 pEditor.StartOperation()
+                bOpStarted = True
                 pMouseCursor = New MouseCursor
                 pMouseCursor.SetCursor(2)
                 bSuccess = MapSession.GenFunRunner.ET_CopySelectedFromLayer(plyrToSelect, cliFeatureLayer.Name, pInvalArea, pEvnlope, linePolyStr, actionSt, polyPolyStr, PriorityStr, dblBufferDistance, CType(MapSession.MxApplication, AppRef), blnAddressOver, iFoundCount)
@@ -442,10 +444,12 @@ Namespace EvdaTo
                 ' every layer cache.
                 pInvalArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
                 pEditor.StopOperation(ResourceStrings.ReadResString(50751))
+                bOpStarted = False
                 ' The attribute table is refreshed after the operation closes, so it shows the
                 ' committed features.
                 TableRefresher.ET_RefreshTable(plyrToSelect)
             Catch ex As Exception
+                If bOpStarted Then pEditor.AbortOperation()
                 MsgBox("Error Number = " & Err.Number & ControlChars.NewLine & Err.Description & ControlChars.NewLine & Err.Source & ControlChars.NewLine & "ETSelAndCopy")
             Finally
                 MapHelpers.ETReleaseObject(pDoc)

@@ -233,6 +233,7 @@ Namespace EvdaTo
             Dim pView As IActiveView
             Dim pEditLayers As IEditLayers
             Dim pEditor As IEditor
+            Dim bOpStarted As Boolean = False
             Dim pOriEnvelope As IEnvelope
             Dim pFeatureClass As IFeatureClass
             Dim pFeatureCursor As IFeatureCursor
@@ -321,6 +322,7 @@ Namespace EvdaTo
                 ' The split and the StopOperation below form one edit operation, so a single undo
                 ' reverts the whole split.
                 m_Editor.StartOperation()
+                bOpStarted = True
 
                 REM Find feature be splitted
                 pFeatureCursor = GeoHelper.GetFeatureCursor(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266), ResourceStrings.GetLangStr(287))
@@ -338,11 +340,13 @@ Namespace EvdaTo
                 ' The invalidation above runs first, so the redraw and the closed operation both
                 ' cover the split.
                 m_Editor.StopOperation(ResourceStrings.GetLangStr(54369))
+                bOpStarted = False
                 REM Update attribute table
                 TableRefresher.ET_RefreshTable(pFeatureLayer)
 
 
             Catch ex As Exception
+                If bOpStarted Then m_Editor.AbortOperation()
                 Dim dummyRet2 As MsgBoxResult = MsgBox(ResourceStrings.GetLangStr(339) & CStr(Err.Number) & ResourceStrings.GetLangStr(352) & Err.Description & ResourceStrings.GetLangStr(357) & Err.Source & ResourceStrings.GetLangStr(4765), , Nothing)
             Finally
                 ' Finally also runs after the Exit Sub above, so the feature cursor is released on

@@ -216,6 +216,7 @@ Namespace EvdaTo
             Dim pDocument2 As IMxDocument = Nothing
             Dim pMap As IMap = Nothing
             Dim pEditor1 As IEditor
+            Dim bOpStarted As Boolean = False
             Dim pFeatureLayer As IFeatureLayer
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass = Nothing
@@ -329,6 +330,7 @@ Namespace EvdaTo
                 ' Everything between StartOperation and StopOperation becomes one undoable edit,
                 ' so the split and any related changes are undone together.
                 mEditor.StartOperation()
+                bOpStarted = True
 
                 appMouse = New MouseCursorClass
                 appMouse.SetCursor(2)
@@ -342,9 +344,11 @@ Namespace EvdaTo
                 invarea.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
 
                 mEditor.StopOperation(clsStringsR.ET_SplitDistance_Operation)
+                bOpStarted = False
                 TableRefresher.ET_RefreshTable(pFeatureLayer)
 
             Catch ex As System.Exception
+                If bOpStarted Then mEditor.AbortOperation()
                 MsgBox(clsStringsR.EE_Error_01 & Err.Number & clsStringsR.EE_Error_02 & Err.Description & clsStringsR.EE_Error_03 & Err.Source & clsStringsR.EE_Error_SplitDistance004)
             Finally
                 ' The document, map and cursor are COM objects and are released explicitly so they

@@ -211,6 +211,7 @@ Public NotInheritable Class ETSplitMiddle
 
     Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
         Dim pEditor As IEditor
+        Dim bOpStarted As Boolean = False
         Dim pMxDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing
         Dim pFeatClass As IFeatureClass = Nothing
@@ -292,6 +293,7 @@ Public NotInheritable Class ETSplitMiddle
             ' never starts one. The split and its redraw are closed below as a single undoable
             ' step by StopOperation.
             m_pEditor.StartOperation()
+            bOpStarted = True
             pFeatCur = GeoHelper.GetFeatureCursor(pEnvelop, pFeatClass, pSpRefTarget, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
             aMouseCurser = New MouseCursorClass()
@@ -315,10 +317,12 @@ Public NotInheritable Class ETSplitMiddle
             ' the operation closes.
             BackDraw.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
             m_pEditor.StopOperation(ResourceStrings.GetString(55571))
+            bOpStarted = False
             ' The table is refreshed after StopOperation so it shows the committed split.
             TableRefresher.ET_RefreshTable(pFeaLayer)
 
         Catch
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim out As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765))
         Finally
             ' COM objects are released explicitly here; the remaining variables only drop their

@@ -205,6 +205,7 @@ Public NotInheritable Class ETSplitPoint
         Dim activeView As IActiveView
         Dim editLayers As IEditLayers
         Dim pEditor As IEditor
+        Dim bOpStarted As Boolean = False
 
         Dim fuzzy As Double
 
@@ -300,6 +301,7 @@ Public NotInheritable Class ETSplitPoint
             ' The operation is opened only after the count check. Everything from here to
             ' StopOperation becomes one undoable edit under the given caption.
             m_pEditor.StartOperation()
+            bOpStarted = True
 
             feat_curs = GeoHelper.GetFeatureCursor(env, feat_class, sp, ResourceStrings.atr(266), ResourceStrings.atr(287))
             mc = New MouseCursor
@@ -314,9 +316,11 @@ Public NotInheritable Class ETSplitPoint
                    fuzzy, sp, sp_temp, Nothing, ref, addi_ou, len_rt)
             inf_area.Invalidate(-2)
             m_pEditor.StopOperation(ResourceStrings.atr(56035))
+            bOpStarted = False
             ' The table is refreshed after StopOperation, so it shows the committed split.
             TableRefresher.ET_RefreshTable(feat_lay)
         Catch
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim Result As MsgBoxResult = MsgBox(ResourceStrings.atr(339) & Err.Number & ResourceStrings.atr(352) & Err.Description & ResourceStrings.atr(357) & Err.Source & ResourceStrings.atr(4765), , Nothing)
 
         Finally

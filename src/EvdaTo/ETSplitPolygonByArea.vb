@@ -241,6 +241,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Dim pActiveView As IActiveView
         Dim pEditLayers As IEditLayers
         Dim pEditor As IEditor
+        Dim bOpStarted As Boolean = False
         Dim lSet As Integer
         Dim sLayer As IFeatureLayer
         Dim sGeoDataset As IGeoDataset
@@ -374,11 +375,13 @@ Public NotInheritable Class ETSplitPolygonByArea
                     ' The split and the redraw are wrapped in one edit operation, so a single undo
                     ' reverts the whole split.
                     m_pEditor.StartOperation()
+                    bOpStarted = True
                     ok = MapSession.GenFunRunner.ET_SplitPolygon2(sLayer, pFea.OID, pLn, pInvalidArea, CType(MapSession.MxApplication, AppRef))
                     ' The invalid area collects the regions the split changed. It is redrawn
                     ' before the operation is closed.
                     pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                     m_pEditor.StopOperation(ResourceStrings.GetString(59675))
+                    bOpStarted = False
                     ' The attribute table is refreshed only after the operation is closed, so it
                     ' shows the split result.
                     TableRefresher.ET_RefreshTable(sLayer)
@@ -398,6 +401,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             End If
 
         Catch ex As Exception
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim e As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(33666) & lResp)
         Finally
             ' The COM objects are released explicitly. The other references are only cleared.

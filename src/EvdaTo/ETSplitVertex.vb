@@ -264,6 +264,7 @@ Public NotInheritable Class ETSplitVertex
         Dim pMap As IMap = Nothing
         Dim pFeatureClass As IFeatureClass = Nothing
         Dim pEditor As IEditor
+        Dim bOpStarted As Boolean = False
         Dim pActiveView As IActiveView
         Dim pMapEnv As IEnvelope
         Dim pRubberBand As IRubberBand
@@ -342,6 +343,7 @@ Public NotInheritable Class ETSplitVertex
             bAddressOver = SettingsAccessor.Settings.AddressOver
             ' Everything up to StopOperation forms one undoable edit.
             m_editor.StartOperation()
+            bOpStarted = True
             pFeatureCursor = GeoHelper.SearchFeatures(pMapEnv, pFeatureClass, pSpatialReference, ResourceStrings.GetString(266), ResourceStrings.GetString(287))
 
             p_MouseCursor = New MouseCursor
@@ -353,6 +355,7 @@ Public NotInheritable Class ETSplitVertex
             ' cache.
             pInvalidArea.Invalidate(CInt(esriScreenCache.esriAllScreenCaches))
             m_editor.StopOperation(ResourceStrings.GetString(56528))
+            bOpStarted = False
             ' The table is refreshed only after the operation is stopped, so it shows the
             ' committed split.
             TableRefresher.ET_RefreshTable(pFeatureLayer)
@@ -360,6 +363,7 @@ Public NotInheritable Class ETSplitVertex
 
 
         Catch ex As Exception
+            If bOpStarted Then m_editor.AbortOperation()
             Dim msa As MsgBoxResult
             msa = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765), vbOKOnly, Nothing)
 

@@ -272,6 +272,7 @@ Public NotInheritable Class ValsaDex
         Dim Invalidation As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim result As Boolean
         Dim eds As IEditor
+        Dim bOpStarted As Boolean = False
         Dim pActiveView As ESRI.ArcGIS.Carto.IActiveView
         Dim editLayers As ESRI.ArcGIS.Editor.IEditLayers
         Dim rubberEn As IRubberBand
@@ -356,15 +357,18 @@ Public NotInheritable Class ValsaDex
             ' StartOperation and StopOperation wrap the densify so that all changed features form
             ' one operation on the undo stack.
             eds.StartOperation()
+            bOpStarted = True
             cp = New ESRI.ArcGIS.Framework.MouseCursor
             cp.SetCursor(2)
             result = MapSession.GenFunRunner.ET_Densify(feat_cursor, ResourceStrings.desc(12540), Tol1, Tol2, fSr, sr, n, Invalidation, MapSession.MxApplication)
             Invalidation.Invalidate(-2)
             eds.StopOperation(ResourceStrings.desc(12553))
+            bOpStarted = False
             TableRefresher.ET_RefreshTable(pFLyr)
 
             Exit Sub
         Catch ex As Exception
+            If bOpStarted Then eds.AbortOperation()
             Dim rv As MsgBoxResult = MsgBox(ResourceStrings.desc(339) & Err.Number & ResourceStrings.desc(352) & Err.Description & _
                    ResourceStrings.desc(357) & Err.Source & ResourceStrings.desc(1275), MsgBoxStyle.OkOnly)
             Exit Sub
