@@ -82,6 +82,27 @@ Public Class CogoToolsTests
     End Sub
 
     <Fact>
+    Public Sub TheXyToolGivesTheSameBoxesOnASecondClickWhenTheMapIsInAnotherSystem()
+        Dim t As New ArcMapHost.HostSession()
+        t.AddLayer("ref", esriGeometryType.esriGeometryPoint, {"POINT(15 45)"}, sr:=SpatialReferences.FromWkt(
+            "GEOGCS[""WGS 84"",DATUM[""WGS_1984"",SPHEROID[""WGS 84"",6378137,298.257223563]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]]"))
+        Dim utm = t.AddLayer("utm", esriGeometryType.esriGeometryPolyline, {"LINESTRING(500000 4983000, 505000 4990000)"}, sr:=SpatialReferences.FromWkt(
+            "PROJCS[""WGS 84 / UTM zone 33N"",GEOGCS[""WGS 84"",DATUM[""WGS_1984"",SPHEROID[""WGS 84"",6378137,298.257223563]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]]," &
+            "PROJECTION[""Transverse_Mercator""],PARAMETER[""latitude_of_origin"",0],PARAMETER[""central_meridian"",15],PARAMETER[""scale_factor"",0.9996],PARAMETER[""false_easting"",500000],PARAMETER[""false_northing"",0],UNIT[""metre"",1]]"))
+        t.StartEditing(utm)
+        t.CreateCommand(Of EvdaTo.ETCogoStart)().OnClick()
+        Dim w = MapSession.MapHandler
+        Dim tool = t.CreateCommand(Of EvdaTo.ETCogoGetXY)()
+        tool.OnClick()
+        t.MouseMove(tool, 15.03, 45.07)
+        t.Click(tool, 15.03, 45.07)
+        Dim first = {w.TxtS1.Text, w.TxtS2.Text}
+        Assert.InRange(CDbl(w.TxtS1.Text), 400000.0, 600000.0)
+        t.Click(tool, 15.03, 45.07)
+        Assert.Equal(first, {w.TxtS1.Text, w.TxtS2.Text})
+    End Sub
+
+    <Fact>
     Public Sub TheDirectionToolPutsTheClickedSegmentsDirectionInTheWindowsTypeAndUnits()
         Dim w = OpenWindow()
         w.CmbDirType.SelectedIndex = 3

@@ -153,6 +153,10 @@ Public Class GraphicsTests
             DragOver(tool)
             Assert.Equal(100, Area(Assert.Single(s.Graphics)), 6)
             Assert.Equal({s.Features(pLayer)(0).OID & ",0,0,10,10"}, IO.File.ReadAllLines(sLog))
+            ' A name typed with a trailing space finds the layer too.
+            MapSession.Session.axTextBoxLayer.Text = "pg "
+            DragOver(tool)
+            Assert.Equal(2, s.Graphics.Count)
         Finally
             IO.File.Delete(sLog)
         End Try

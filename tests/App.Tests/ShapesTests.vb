@@ -202,6 +202,14 @@ Public Class ShapesTests
             ' No corner of the triangle is near a right one: it stays.
             s.Click(Tool(Of EvdaTo.ETSquarePgCorners)(s), 25, 3)
             Assert.Equal("POLYGON ((20 0, 25 9, 30 0, 20 0))", Wkts(s, layer)(1))
+
+            ' A tolerance of 0 typed at the S key, which every click would refuse, gives way to 15.
+            Dialogs.Answer(Of NumericInputForm)(Sub(f)
+                                                    f.ValueTextBox.Text = "0"
+                                                    f.OkButton.PerformClick()
+                                                End Sub)
+            Tool(Of EvdaTo.ETSquarePgCorners)(s).OnKeyUp(Asc("S"), 0)
+            Assert.Equal(15.0, SettingsAccessor.Settings.AngleTolerance)
         End Using
     End Sub
 
@@ -210,6 +218,10 @@ Public Class ShapesTests
         Dim layer As FeatureLayer = Nothing
         Dim s = Editing(layer, esriGeometryType.esriGeometryPolygon, "POLYGON((0 0,0 10,10 10,10 0,0 0))", "POLYGON((10 0,10 10,20 10,20 0,10 0))", "POLYGON((30 0,30 10,40 10,40 0,30 0))")
         Dim keep = s.Features(layer)(0).OID
+        ' A line that starts outside every polygon merges nothing and leaves no undo step.
+        Dim sBefore = s.Editor.LastOperation
+        s.Drag(Tool(Of EvdaTo.ETMergePolygons)(s), {{-5, 5}, {15, 5}})
+        Assert.Equal(sBefore, s.Editor.LastOperation)
         s.Drag(Tool(Of EvdaTo.ETMergePolygons)(s), {{5, 5}, {15, 5}})
         Dim all = s.Features(layer)
         Assert.Equal(2, all.Count)

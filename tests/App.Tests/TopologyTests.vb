@@ -188,6 +188,14 @@ Public Class TopologyTests
                                         End Sub)
         command.OnClick()
         Assert.Equal({cConst.csFailSelTargetLayer}, Dialogs.Messages)
+
+        ' The current layer is refused with its own message.
+        Dialogs.Answer(Of PromptDialog)(Sub(f)
+                                            f.ValueCombo.Text = cConst.csCurrLayer
+                                            f.OkButton.PerformClick()
+                                        End Sub)
+        command.OnClick()
+        Assert.Equal({cConst.csFailSelTargetLayer, cConst.csFailNoCurrLayerForPolys}, Dialogs.Messages)
     End Sub
 
     <Fact>
