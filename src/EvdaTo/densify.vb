@@ -68,15 +68,14 @@ Public NotInheritable Class densify
     End Sub
 
     ''' <summary>
-    ''' When hook is Nothing, m_enabled keeps its default. Any other hook is still stored in
+    ''' When hook is Nothing, m_enabled keeps its default. Only an ArcMap hook is stored in
     ''' MapSession, which OnClick reads later.
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         If hook Is Nothing Then Return
 
-        MapSession.MxApplication = hook
-
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = hook
             m_enabled = True
         Else
             m_enabled = False
@@ -125,6 +124,7 @@ Public NotInheritable Class densify
             Dim pUIDAddCogoFields As New UIDClass
             pUIDAddCogoFields.Value = ResourceStrings.GetString(15940)
 
+            If pCmdBar.Find(pUIDSetAttValues, False) Is Nothing Then Exit Sub
             idx = 2
             ' pUIDST is deleted along with the others. The Add below then puts it back, so
             ' repeated clicks leave exactly one copy.
@@ -158,9 +158,8 @@ Public NotInheritable Class densify
             Dim pCmdBar4 As ICommandBar = TryCast(pCmdBar.Find(pUIDSetAttValues, False), ICommandBar)
             Dim pCmdItem4 As ICommandItem
             pCmdItem4 = pCmdBar.Find(pUIDSetAttValues, False)
-            ' The anchor index is read after the deletions, so it matches the shortened bar. If
-            ' the anchor item is absent, Find returns Nothing and reading Index jumps to the
-            ' Catch.
+            ' The anchor index is read after the deletions, so it matches the shortened bar. The
+            ' anchor item was confirmed present before the deletions.
             iComb = pCmdItem4.Index
 
             ' Add a new toolbar item

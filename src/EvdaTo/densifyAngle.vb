@@ -70,14 +70,14 @@ Public NotInheritable Class densifyAngle
     End Sub
 
     ''' <summary>
-    ''' When hook is Nothing, m_enabled is left at its default. Any non-null hook is still stored in
+    ''' When hook is Nothing, m_enabled is left at its default. Only an ArcMap hook is stored in
     ''' the shared MapSession.
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         If hook Is Nothing Then Return
-        MapSession.MxApplication = hook
 
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = hook
             m_enabled = True
         Else
             m_enabled = False
@@ -125,6 +125,7 @@ Public NotInheritable Class densifyAngle
             Dim pUIDAddCogoFields As New UIDClass
             pUIDAddCogoFields.Value = ResourceStrings.GetString(15940)
 
+            If pCmdBar.Find(pUIDSetAttValues, False) Is Nothing Then Exit Sub
             idx = 2
             pCmdItem = pCmdBar.Find(pUIDSetFieldToFC, False)
             If Not pCmdItem Is Nothing Then
@@ -160,8 +161,8 @@ Public NotInheritable Class densifyAngle
             Dim pCmdBar4 As ICommandBar = TryCast(pCmdBar.Find(pUIDSetAttValues, False), ICommandBar)
             Dim pCmdItem4 As ICommandItem
             pCmdItem4 = pCmdBar.Find(pUIDSetAttValues, False)
-            ' The anchor index is taken after the deletions. If the anchor is missing, reading
-            ' Index on Nothing goes to the Catch.
+            ' The anchor index is taken after the deletions. The anchor was confirmed present
+            ' before them.
             iComb = pCmdItem4.Index
 
             ' Add a new toolbar item

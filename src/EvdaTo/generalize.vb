@@ -86,10 +86,9 @@ Public NotInheritable Class generalize
 
         ' Stored in a shared slot because OnClick reads the application from there, not from the
         ' hook.
-        MapSession.MxApplication = CType(hook, IMxApplication)
-
         ' Disable if it is not ArcMap
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = CType(hook, IMxApplication)
             m_enabled = True
         Else
             m_enabled = False
@@ -99,6 +98,7 @@ Public NotInheritable Class generalize
     Public Overrides Sub OnClick()
         Dim sngTime As Long
         Try
+            sngTime = 1
             Dim app As IApplication = CType(MapSession.MxApplication, IApplication)
             Dim doc As ESRI.ArcGIS.Framework.IDocument = app.Document
 
@@ -124,6 +124,7 @@ Public NotInheritable Class generalize
             CMD_redo_uncheck.Value = ResourceStrings.GetString(15940)        '*** ID ***
 
             Dim itm_temp As ESRI.ArcGIS.Framework.ICommandItem
+            sngTime = 2
             ' Any existing copy of the tool group is deleted before it is re-added, so repeated
             ' clicks leave one copy instead of stacking duplicates.
             itm_temp = cmb.Find(toolbar_id, False)

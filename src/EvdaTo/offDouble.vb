@@ -71,10 +71,9 @@ Public NotInheritable Class offDouble
             If (Not hook Is Nothing) Then
                 ' The hook is stored in the shared session, so OnClick uses whichever application
                 ' was stored last. A null hook leaves both the session and m_enabled untouched.
-                Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-
                 'Disable if it is not ArcMap
                 If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
+                    Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                     MyBase.m_enabled = True
                 Else
                     MyBase.m_enabled = False
@@ -130,6 +129,8 @@ Public NotInheritable Class offDouble
                 pCmdUID_offset_single = New ESRI.ArcGIS.esriSystem.UID
                 pCmdUID_offset_single.Value = Support.ResourceStrings.GetString(16557)
 
+                If pCommandBar.Find(pCmdUID_dissolve_Baseline, False) Is Nothing Then Exit Sub
+
                 'Find and Remove existing items
                 pCommandItem = pCommandBar.Find(pCmdUID_offset_double, False)
                 ' All three offset items are removed before one is inserted. The bar then holds at
@@ -157,8 +158,7 @@ Public NotInheritable Class offDouble
                 pCommandItemBar = TryCast(pCommandBar.Find(pCmdUID_dissolve_Baseline, False), ESRI.ArcGIS.Framework.ICommandBar)
                 pCommandItem = pCommandBar.Find(pCmdUID_dissolve_Baseline, False)
                 ' The anchor index is read after the deletions, so it already reflects the
-                ' positions they shifted. If the anchor is absent, this line throws, nothing is
-                ' added, and the catch shows the message.
+                ' positions they shifted. The anchor was confirmed present before the deletions.
                 pCommandItemIndex = pCommandItem.Index
 
                 'Add the command item to the command bar

@@ -116,6 +116,8 @@ Public NotInheritable Class offMulti
             ' 16557.
             pCmdUID_offset_multi.Value = Support.ResourceStrings.GetString(16557)
 
+            If pCommandBar.Find(pCmdUID_dissolve_Baseline, False) Is Nothing Then Exit Sub
+
             'Find and Remove existing items
             pCommandItem = pCommandBar.Find(pCmdUID_offset_single, False)
             ' Deleting every offset item first keeps only one of them on the bar after each click.
@@ -141,7 +143,7 @@ Public NotInheritable Class offMulti
             pCommandItemBar = TryCast(pCommandBar.Find(pCmdUID_dissolve_Baseline, False), ESRI.ArcGIS.Framework.ICommandBar)
             pCommandItem = pCommandBar.Find(pCmdUID_dissolve_Baseline, False)
             ' The index is taken after the deletions because those can shift the anchor's
-            ' position. A missing anchor throws here and ends in the catch.
+            ' position. The anchor was confirmed present before the deletions.
             pCommandItemIndex = pCommandItem.Index
 
             'Add the command item to the command bar

@@ -61,10 +61,9 @@ Public NotInheritable Class offSingle
         If Not hook Is Nothing Then
             ' The hook is shared through the session and read back in OnClick. A null hook changes
             ' nothing.
-            Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-
             'Disable if it is not ArcMap
             If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
+                Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                 MyBase.m_enabled = True
             Else
                 MyBase.m_enabled = False
@@ -115,6 +114,8 @@ Public NotInheritable Class offSingle
             pCmdUID_offset_multi = New ESRI.ArcGIS.esriSystem.UID
             pCmdUID_offset_multi.Value = Support.ResourceStrings.GetString(16557)
 
+            If pCommandBar.Find(pCmdUID_dissolve_Baseline, False) Is Nothing Then Exit Sub
+
             'Find and Remove existing items
             pCommandItem = pCommandBar.Find(pCmdUID_offset_single, False)
             ' The three offset items are removed first so the bar ends with only the one added.
@@ -139,8 +140,8 @@ Public NotInheritable Class offSingle
             'Find dissolve_Baseline
             pCommandItemBar = TryCast(pCommandBar.Find(pCmdUID_dissolve_Baseline, False), ESRI.ArcGIS.Framework.ICommandBar)
             pCommandItem = pCommandBar.Find(pCmdUID_dissolve_Baseline, False)
-            ' The index is read after the deletions, so it is the anchor's current slot. If the
-            ' anchor is absent, the line throws and the catch handles it.
+            ' The index is read after the deletions, so it is the anchor's current slot. The
+            ' anchor was confirmed present before the deletions.
             pCommandItemIndex = pCommandItem.Index
 
             'Add the command item to the command bar

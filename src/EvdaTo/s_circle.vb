@@ -68,10 +68,9 @@ Public NotInheritable Class s_circle
         If (Not hook Is Nothing) Then
             ' The hook is stored in the shared session that OnClick reads. A null hook leaves the
             ' session and the enabled flag as they were.
-            Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-
             'Disable if it is not ArcMap
             If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
+                Support.MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                 MyBase.m_enabled = True
             Else
                 MyBase.m_enabled = False
@@ -96,6 +95,7 @@ Public NotInheritable Class s_circle
         Dim pApplication As ESRI.ArcGIS.Framework.IApplication
 
         Try
+            step1 = 1
             pApplication = Support.MapSession.MxApplication
             Dim pDoc As ESRI.ArcGIS.Framework.IDocument
 
@@ -137,6 +137,9 @@ Public NotInheritable Class s_circle
             ' items.
             pCmdUID_Main_Menu_Circle_tools.Value = Support.ResourceStrings.GetString(17247)
 
+            If pCommandBar.Find(pCmdUID_Main_Menu, False) Is Nothing Then Exit Sub
+
+            step1 = 2
             pCommandItem = pCommandBar.Find(pCmdUID_circle_at_point, False)
             ' Each of the six circle entries is deleted if present, so the bar never holds the
             ' inserted item twice.
@@ -177,9 +180,8 @@ Public NotInheritable Class s_circle
             'Find Main_Menu
             pCommandItemBar = TryCast(pCommandBar.Find(pCmdUID_Main_Menu, False), ESRI.ArcGIS.Framework.ICommandBar)
             pCommandItem = pCommandBar.Find(pCmdUID_Main_Menu, False)
-            ' The anchor index is read after the deletions, so it reflects their shifts. If the
-            ' anchor is absent, this line throws, no item is added, and the catch shows the
-            ' message.
+            ' The anchor index is read after the deletions, so it reflects their shifts. The
+            ' anchor was confirmed present before the deletions.
             pCommandItemIndex = pCommandItem.Index
 
 

@@ -93,7 +93,9 @@ Namespace EvdaTo
                 ' The hook goes into shared state that OnClick reads later, and each command
                 ' created overwrites it. If the hook is Nothing, neither the hook nor m_enabled
                 ' changes.
-                MapSession.MxApplication = hook
+                If TypeOf hook Is IMxApplication Then
+                    MapSession.MxApplication = hook
+                End If
 
                 ' Disable if it is not ArcMap
                 m_enabled = TypeOf hook Is IMxApplication
@@ -124,6 +126,7 @@ Namespace EvdaTo
             Dim pCommandBarUID As ICommandBar
 
             Try
+                errIndex = 1
                 mxApp = MapSession.MxApplication
                 pdoc = mxApp.Document
                 pbar = pdoc.CommandBars.Find(ResourceStrings.CommandBarName, False, False)
@@ -148,6 +151,9 @@ Namespace EvdaTo
                 PieToolUID = New UIDClass
                 PieToolUID.Value = ResourceStrings.Pie_Tool
 
+                If pbar.Find(commandbarUID, False) Is Nothing Then Exit Sub
+
+                errIndex = 2
                 ' Every drawing tool is removed, this one included, so repeated clicks never stack
                 ' duplicates. Items that are not present are skipped.
                 pCommandItemUID = pbar.Find(PolylineToolUID, False)
@@ -185,8 +191,8 @@ Namespace EvdaTo
                 CType(pbar, ICommandItem).Refresh()
                 pCommandBarUID = TryCast(pbar.Find(commandbarUID, False), ICommandBar)
                 pCommandItem = pbar.Find(commandbarUID, False)
-                ' If the anchor item is absent, reading Index raises an exception and the catch
-                ' shows the error box.
+                ' The anchor item was confirmed present before the deletions, so its index can be
+                ' read here.
                 lindex = pCommandItem.Index
                 ' Adding at the anchor's index puts the tool directly before it. With the anchor
                 ' at 3, the tool takes 3 and the anchor moves to 4.

@@ -91,7 +91,9 @@ Namespace EvdaTo
             If Not hook Is Nothing Then
                 ' The hook is stored in shared state that OnClick reads, and every command created
                 ' overwrites it. With a Nothing hook, neither it nor m_enabled changes.
-                MapSession.MxApplication = hook
+                If TypeOf hook Is IMxApplication Then
+                    MapSession.MxApplication = hook
+                End If
 
                 ' Disable if it is not ArcMap
                 m_enabled = TypeOf hook Is IMxApplication
@@ -120,6 +122,7 @@ Namespace EvdaTo
             Dim PieToolUID As UID
 
             Try
+                errIndex = 1
                 mxApp = MapSession.MxApplication
                 pdoc = mxApp.Document
                 pbar = pdoc.CommandBars.Find(ResourceStrings.CommandBarName, False, False)
@@ -146,6 +149,9 @@ Namespace EvdaTo
                 Dim pCommandItemUID As ICommandItem
                 Dim pCommandBarUID As ICommandBar
 
+                If pbar.Find(commandbarUID, False) Is Nothing Then Exit Sub
+
+                errIndex = 2
                 ' Each drawing tool is removed, the polygon tool included, so repeated clicks
                 ' never duplicate it. Absent items are skipped.
                 pCommandItemUID = pbar.Find(PolylineToolUID, False)
@@ -183,8 +189,8 @@ Namespace EvdaTo
                 CType(pbar, ICommandItem).Refresh()
                 pCommandBarUID = TryCast(pbar.Find(commandbarUID, False), ICommandBar)
                 pCommandItem = pbar.Find(commandbarUID, False)
-                ' If the anchor item is missing, reading Index raises an exception and the catch
-                ' shows the error box.
+                ' The anchor item was confirmed present before the deletions, so its index can be
+                ' read here.
                 lindex = pCommandItem.Index
                 ' Adding at the anchor's index inserts the tool right before it. With the anchor
                 ' at 2, the tool takes 2 and the anchor moves to 3.

@@ -92,7 +92,9 @@ Namespace EvdaTo
                 ' The hook is saved in shared state for OnClick, and each command created
                 ' overwrites it. If the hook is Nothing, the stored hook and m_enabled stay as
                 ' they were.
-                MapSession.MxApplication = hook
+                If TypeOf hook Is IMxApplication Then
+                    MapSession.MxApplication = hook
+                End If
 
                 ' Disable if it is not ArcMap
                 m_enabled = TypeOf hook Is IMxApplication
@@ -123,6 +125,7 @@ Namespace EvdaTo
             Dim pCommandBarUID As ICommandBar
 
             Try
+                errIndex = 1
                 mxApp = MapSession.MxApplication
                 pdoc = mxApp.Document
                 pbar = pdoc.CommandBars.Find(ResourceStrings.CommandBarName, False, False)
@@ -146,6 +149,9 @@ Namespace EvdaTo
                 PieToolUID = New UIDClass
                 PieToolUID.Value = ResourceStrings.Pie_Tool
 
+                If pbar.Find(commandbarUID, False) Is Nothing Then Exit Sub
+
+                errIndex = 2
                 ' All drawing tools are removed, the polyline tool too, so clicking again never
                 ' produces a second copy. Missing items are skipped.
                 pCommandItemUID = pbar.Find(PolylineToolUID, False)
@@ -183,8 +189,8 @@ Namespace EvdaTo
                 CType(pbar, ICommandItem).Refresh()
                 pCommandBarUID = TryCast(pbar.Find(commandbarUID, False), ICommandBar)
                 pCommandItem = pbar.Find(commandbarUID, False)
-                ' An absent anchor item makes Index raise an exception, which is reported by the
-                ' error box below.
+                ' The anchor item was confirmed present before the deletions, so its index can be
+                ' read here.
                 lindex = pCommandItem.Index
                 ' Adding at the anchor's index places the tool just ahead of it. With the anchor
                 ' at 4, the tool takes 4 and the anchor moves to 5.

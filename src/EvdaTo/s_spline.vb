@@ -28,14 +28,14 @@ ProgId("RenveTia10.s_spline") _
 
     Private Shared Sub Register(ByVal registerType As Type)
         ' Doubled braces become literal braces, so this class gives
-        ' "CLSID\{818ccd2f-7fcf-4dc7-ad3e-32101b143536}".
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        ' "HKEY_CLASSES_ROOT\CLSID\{818ccd2f-7fcf-4dc7-ad3e-32101b143536}".
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         ' Registering under the ArcMap commands category is what lists this button for
         ' customization.
         MxCommands.Register(sKey)
     End Sub
     Private Shared Sub Unregister(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sKey)
     End Sub
 #End Region
@@ -64,10 +64,9 @@ ProgId("RenveTia10.s_spline") _
         If Not (hook Is Nothing) Then
             ' OnClick reads the application from this shared field, so it depends on OnCreate
             ' having run first.
-            MapSession.MxApplication = CType(hook, IMxApplication)
-
             'Disable if it is not ArcMap
             If TypeOf hook Is IMxApplication Then
+                MapSession.MxApplication = CType(hook, IMxApplication)
                 MyBase.m_enabled = True
             Else
                 MyBase.m_enabled = False
@@ -83,6 +82,7 @@ ProgId("RenveTia10.s_spline") _
         Dim commandUID As UID = New UID
         Try
 
+            errorHandlerCode = 1
             Dim application As IApplication = CType(MapSession.MxApplication, IApplication)
             Dim m_document As IDocument = application.Document
             Dim commandBars As ICommandBars = m_document.CommandBars
@@ -114,6 +114,11 @@ ProgId("RenveTia10.s_spline") _
             commandId7.Value = "ObnoTix_edit_tools_command7"
             Dim commandItem As ICommandItem
 
+            If toolbarAsControl.Find(methodUID, False) Is Nothing Then
+                Exit Sub
+            End If
+
+            errorHandlerCode = 2
             'Get commmand items so that we can delete the items to start with
             commandItem = toolbarAsControl.Find(commandId5, False)
             If Not commandItem Is Nothing Then
@@ -150,8 +155,8 @@ ProgId("RenveTia10.s_spline") _
                 toolbarAsControl.Find(methodUID, False), ICommandBar)
             Dim newGroupBarItem As ICommandItem = toolbarAsControl.Find(methodUID, False)
             ' The methodUID anchor is never deleted. Its index is read only after the deletions,
-            ' because removing items ahead of it shifts its position. If the anchor is absent,
-            ' Index raises and control goes to the Catch.
+            ' because removing items ahead of it shifts its position. The anchor was confirmed
+            ' present before the deletions.
             Dim newGroupBarIndex As Long = newGroupBarItem.Index
 
             'create a new group/toolbar

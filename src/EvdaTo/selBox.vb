@@ -27,12 +27,12 @@ ProgId("RenveTia10.selBox") _
     End Sub
 
     Private Shared Sub Register(ByVal registerType As Type)
-        ' For this class the key is "CLSID\{09c11a94-d1cc-417c-9b5b-53e1ecef5d41}".
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        ' For this class the key is "HKEY_CLASSES_ROOT\CLSID\{09c11a94-d1cc-417c-9b5b-53e1ecef5d41}".
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sKey)
     End Sub
     Private Shared Sub Unregister(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sKey)
     End Sub
 #End Region
@@ -61,10 +61,9 @@ ProgId("RenveTia10.selBox") _
         End If
         ' OnClick takes the application from this shared field and needs OnCreate to have stored
         ' it.
-        MapSession.MxApplication = CType(hook, IMxApplication)
-
         'Disable if it is not ArcMap
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = CType(hook, IMxApplication)
             MyBase.m_enabled = True
         Else
             MyBase.m_enabled = False
@@ -109,6 +108,10 @@ ProgId("RenveTia10.selBox") _
             commandId3.Value = "ObnoTix_select_box"
             Dim commandItem As ICommandItem
 
+            If toolbarAsControl.Find(commandId1, False) Is Nothing Then
+                Exit Sub
+            End If
+
             ' Items that are not on the bar are skipped, so the removals work in any starting
             ' layout.
             commandItem = toolbarAsControl.Find(commandId2, False)
@@ -136,7 +139,7 @@ ProgId("RenveTia10.selBox") _
 
             Dim newGroupBarItem As ICommandItem = toolbarAsControl.Find(commandId1, False)
             ' EditSelMenu1 is the anchor and is not deleted. Its index is read after the deletions
-            ' because they shift positions. If it is absent, Index raises into the Catch.
+            ' because they shift positions. It was confirmed present before the deletions.
             Dim newGroupBarIndex As Long = newGroupBarItem.Index
 
             'create a new toolbar

@@ -27,12 +27,12 @@ ProgId("RenveTia10.selCircle") _
     End Sub
 
     Private Shared Sub Register(ByVal registerType As Type)
-        ' For this class the key is "CLSID\{7f15f3cd-aa85-440e-9066-1ea63012c3e9}".
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        ' For this class the key is "HKEY_CLASSES_ROOT\CLSID\{7f15f3cd-aa85-440e-9066-1ea63012c3e9}".
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sKey)
     End Sub
     Private Shared Sub Unregister(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sKey)
     End Sub
 #End Region
@@ -60,10 +60,9 @@ ProgId("RenveTia10.selCircle") _
             Exit Sub
         End If
         ' OnClick relies on this shared field, which is set only here.
-        MapSession.MxApplication = CType(hook, IMxApplication)
-
         'Disable if it is not ArcMap
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = CType(hook, IMxApplication)
             MyBase.m_enabled = True
         Else
             MyBase.m_enabled = False
@@ -111,6 +110,10 @@ ProgId("RenveTia10.selCircle") _
             commandId5.Value = "ObnoTix_select_box"
             Dim commandItem As ICommandItem
 
+            If toolbarAsControl.Find(commandId1, False) Is Nothing Then
+                Exit Sub
+            End If
+
             ' Missing items are skipped, so the removals do not fail on a partly customized bar.
             commandItem = toolbarAsControl.Find(commandId2, False)
             If Not commandItem Is Nothing Then
@@ -139,7 +142,7 @@ ProgId("RenveTia10.selCircle") _
                 toolbarAsControl.Find(commandId1, False), ICommandBar)
             Dim newGroupBarItem As ICommandItem = toolbarAsControl.Find(commandId1, False)
             ' The anchor EditSelMenu1 stays on the bar. Its index is taken after the deletions,
-            ' which move it. If it is missing, Index raises into the Catch.
+            ' which move it. It was confirmed present before the deletions.
             Dim newGroupBarIndex As Long = newGroupBarItem.Index
 
             'create a new group/toolbar

@@ -87,8 +87,8 @@ Public NotInheritable Class selPolygon
         If hook Is Nothing Then
             Exit Sub
         End If
-        MapSession.MxApplication = CType(hook, IMxApplication)
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = CType(hook, IMxApplication)
             m_enabled = True
         Else
             m_enabled = False
@@ -154,6 +154,8 @@ Public NotInheritable Class selPolygon
             newEditorUID = New UID
             newEditorUID.Value = "EvdaTo.excludePolygon"
 
+            If pGO_Bar.Find(pUID_f_All_Bar, False) Is Nothing Then Exit Sub
+
             ' *******************
             ' altes entfernen
             ' Toolbar entfernu
@@ -180,8 +182,8 @@ Public NotInheritable Class selPolygon
             pSketchBar = TryCast(pGO_Bar.Find(pUID_f_All_Bar, False), ICommandBar)
 
             pItemFinish = pGO_Bar.Find(pUID_f_All_Bar, False)
-            ' If the sketch menu is not on the bar, pItemFinish is Nothing. Reading Index then
-            ' raises an error, which the Catch below shows.
+            ' The sketch menu was confirmed present before the removals, so its index can be
+            ' read here.
             pGO_Pos = pItemFinish.Index
 
             ' Adding at the menu's index inserts in front of it. If the menu is at 3, the tool

@@ -85,10 +85,9 @@ Public NotInheritable Class selPolyline
     Public Overrides Sub OnCreate(ByVal hook As Object)
         If Not hook Is Nothing Then
 
-            MapSession.MxApplication = CType(hook, IMxApplication)
-
             ' Disable if it is not in ArcMap.
             If TypeOf hook Is IMxApplication Then
+                MapSession.MxApplication = CType(hook, IMxApplication)
                 m_enabled = True
             Else
                 m_enabled = False
@@ -154,6 +153,8 @@ Public NotInheritable Class selPolyline
             newEditorUID = New UID
             newEditorUID.Value = "EvdaTo.excludePolygon"
 
+            If pGO_Bar.Find(pUID_f_All_Bar, False) Is Nothing Then Exit Sub
+
             ' *******************
             ' altes entfernen
             ' Toolbar entfernu
@@ -180,8 +181,8 @@ Public NotInheritable Class selPolyline
             pSketchBar = TryCast(pGO_Bar.Find(pUID_f_All_Bar, False), ICommandBar)
 
             pItemFinish = pGO_Bar.Find(pUID_f_All_Bar, False)
-            ' A missing sketch menu leaves pItemFinish as Nothing, so reading Index raises an
-            ' error that the Catch reports.
+            ' The sketch menu was confirmed present before the deletions, so its index can be
+            ' read here.
             pGO_Pos = pItemFinish.Index
 
             ' Inserting at the menu's index places the item directly before the menu and pushes

@@ -86,10 +86,9 @@ Public NotInheritable Class smootBezier
     Public Overrides Sub OnCreate(ByVal hook As Object)
         If hook Is Nothing Then Exit Sub
 
-        MapSession.MxApplication = CType(hook, IMxApplication)
-
         ' Disable if it is not in ArcMap.
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = CType(hook, IMxApplication)
             m_enabled = True
         Else
             m_enabled = False
@@ -130,6 +129,7 @@ Public NotInheritable Class smootBezier
         Dim pUID_f_Extra2 As IUID
 
         Try
+            lCount = 1
             pApp1 = CType(MapSession.MxApplication, IApplication)
             pDoc1 = pApp1.Document
 
@@ -153,6 +153,8 @@ Public NotInheritable Class smootBezier
             pUID_f_Extra1.Value = ""
             pUID_f_Extra2 = New UID
             pUID_f_Extra2.Value = ""
+            If pGO_Bar.Find(pUID_f_All_Bar, False) Is Nothing Then Exit Sub
+            lCount = 2
             ' *******************
             ' altes entfernen
             ' Toolbar entfernu
@@ -186,8 +188,8 @@ Public NotInheritable Class smootBezier
             pSketchBar = TryCast(pGO_Bar.Find(pUID_f_All_Bar, False), ICommandBar)
 
             pItemFinish = pGO_Bar.Find(pUID_f_All_Bar, False)
-            ' A missing sketch menu leaves pItemFinish as Nothing, so reading Index raises an
-            ' error that the Catch reports.
+            ' The sketch menu was confirmed present before the deletions, so its index can be
+            ' read here.
             pGO_Pos = pItemFinish.Index
 
 
@@ -206,7 +208,7 @@ Public NotInheritable Class smootBezier
 
 
         Catch ex As Exception
-            ' lCount is never assigned in this method, so the message ends in 0.
+            ' The message ends in lCount: 1 while setting up, 2 once the bar is being changed.
             MsgBox(Err.Description & "" & lCount)
         End Try
 

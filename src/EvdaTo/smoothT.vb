@@ -78,9 +78,8 @@ Public NotInheritable Class smoothT
         If hook Is Nothing Then Exit Sub
         ' OnClick reads the application from this shared property rather than from the hook, so
         ' clicking depends on this assignment.
-        MapSession.MxApplication = DirectCast(hook, IMxApplication)
-
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = DirectCast(hook, IMxApplication)
             m_enabled = True
         Else
             m_enabled = False
@@ -108,6 +107,7 @@ Public NotInheritable Class smoothT
             Dim pCmdItem As ICommandItem
 
 
+            intPos2 = 1
             pApp = MapSession.MxApplication
             mxDoc = pApp.Document
 
@@ -142,6 +142,7 @@ Public NotInheritable Class smoothT
             ' Without the large-vertices tool there is no position to insert at, so nothing is removed.
             If pPopupMenu.Find(pTarget, False) Is Nothing Then Exit Sub
 
+            intPos2 = 2
             'just to be sure, remove the tool from the custom toolbar separately
             pCmdItem = pPopupMenu.Find(pAdd)
             ' Find returns a single item, so each check removes at most one copy, and a command

@@ -76,9 +76,8 @@ Public NotInheritable Class splitAllVertices
         If hook Is Nothing Then Exit Sub
         ' OnClick reads the application from this shared property rather than from the hook, so
         ' clicking depends on this assignment.
-        MapSession.MxApplication = DirectCast(hook, IMxApplication)
-
         If TypeOf hook Is IMxApplication Then
+            MapSession.MxApplication = DirectCast(hook, IMxApplication)
             m_enabled = True
         Else
             m_enabled = False
@@ -134,6 +133,9 @@ Public NotInheritable Class splitAllVertices
             ' stays on the toolbar.
             pTarget3.Value = "RenveTia_tools_toolbar_All_SplineOneSmoothB_Command"
 
+            ' Without the large-vertices tool there is no position to insert at, so nothing is removed.
+            If pPopupMenu.Find(pTarget, False) Is Nothing Then Exit Sub
+
             'just to be sure, remove the tool from the custom toolbar separately
             pCmdItem = pPopupMenu.Find(pAdd)
             ' Find returns a single item, so each check removes at most one copy, and a command
@@ -165,8 +167,8 @@ Public NotInheritable Class splitAllVertices
             'get the CommandBar interface for the popup menu
             pCmdBarET = TryCast(pPopupMenu.Find((pTarget), False), ICommandBar)
             pCmdItemET2 = pPopupMenu.Find((pTarget), False)
-            ' If the large-vertices tool is not on the toolbar, the item is Nothing and reading
-            ' Index throws; the Catch reports it and nothing is inserted.
+            ' The large-vertices tool was confirmed present before the removals, so its index can be
+            ' read here.
             pCmdBarPosET = pCmdItemET2.Index
 
             'add the command at the position of the large vertices tool

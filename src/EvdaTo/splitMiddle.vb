@@ -38,14 +38,14 @@ Namespace EvdaTo
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-      ' This gives CLSID\9144b1a5-2d9e-4999-a1d4-a01cd3432369, because a Guid formats without
-      ' braces.
-      Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      ' This gives HKEY_CLASSES_ROOT\CLSID\{9144b1a5-2d9e-4999-a1d4-a01cd3432369}; a Guid formats
+      ' without braces, so the doubled braces add them.
+      Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       MxCommands.Register(sKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-      Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       MxCommands.Unregister(sKey)
     End Sub
 
@@ -67,8 +67,8 @@ Namespace EvdaTo
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
       If Not hook Is Nothing Then
-        MapSession.MxApplication = CType(hook, IMxApplication)
         If TypeOf hook Is IMxApplication Then
+          MapSession.MxApplication = CType(hook, IMxApplication)
           MyBase.m_enabled = True
         Else
           MyBase.m_enabled = False

@@ -40,15 +40,15 @@ Namespace EvdaTo
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-      ' For this class the key comes out as CLSID\7cc387cb-0cb2-45b6-8eb5-4b43aada7397, with no
-      ' braces.
-      Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      ' For this class the key comes out as
+      ' HKEY_CLASSES_ROOT\CLSID\{7cc387cb-0cb2-45b6-8eb5-4b43aada7397}.
+      Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       ' The Commands category entry makes the command available in ArcMap's Customize dialog.
       MxCommands.Register(sKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-      Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       MxCommands.Unregister(sKey)
     End Sub
 
@@ -70,8 +70,8 @@ Namespace EvdaTo
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
       If Not hook Is Nothing Then
-        MapSession.MxApplication = CType(hook, IMxApplication)
         If TypeOf hook Is IMxApplication Then
+          MapSession.MxApplication = CType(hook, IMxApplication)
           MyBase.m_enabled = True
         Else
           MyBase.m_enabled = False

@@ -39,16 +39,16 @@ Namespace EvdaTo
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-      ' A Guid formats without braces, so this class yields
-      ' CLSID\692e63f4-ac07-4417-a16b-0ea0685efe79.
-      Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      ' A Guid formats without braces, so the doubled braces add them and this class yields
+      ' HKEY_CLASSES_ROOT\CLSID\{692e63f4-ac07-4417-a16b-0ea0685efe79}.
+      Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       ' Listing the class in the ArcMap Commands category is what lets the Customize dialog offer
       ' it.
       MxCommands.Register(sKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-      Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+      Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
       MxCommands.Unregister(sKey)
     End Sub
 
@@ -70,8 +70,8 @@ Namespace EvdaTo
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
       If Not hook Is Nothing Then
-        MapSession.MxApplication = CType(hook, IMxApplication)
         If TypeOf hook Is IMxApplication Then
+          MapSession.MxApplication = CType(hook, IMxApplication)
           MyBase.m_enabled = True
         Else
           MyBase.m_enabled = False
