@@ -185,6 +185,7 @@ Public NotInheritable Class ETAddCogoFields
             msgTitle = ResourceStrings.GetString(4028)
             strTemp = String.Empty
             File_FC = pLocals.getModalResult(msgTitle, ResourceStrings.GetString(4059), strTemp, pEnv, ResourceStrings.GetString(4084), False, True)
+            pLocals.Dispose()
 
             ' An empty result counts as a cancel, so the command exits without a message.
             If Len(File_FC) = 0 Then

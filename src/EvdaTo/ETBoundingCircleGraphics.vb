@@ -51,14 +51,14 @@ Public NotInheritable Class ETBoundingCircleGraphics
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal o As Type)
-        ' The key is the category prefix plus the type's GUID, e.g. "MxCommands\{8388ecb0-...}",
-        ' and unregistering must build the same string.
-        Dim GUIDString As String = String.Format("MxCommands\{0}", o.GUID)
+        ' The key is the class's CLSID key, e.g. "HKEY_CLASSES_ROOT\CLSID\{8388ecb0-...}", and
+        ' unregistering must build the same string.
+        Dim GUIDString As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", o.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Register(GUIDString)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal o As Type)
-        Dim GUIDString As String = String.Format("MxCommands\{0}", o.GUID)
+        Dim GUIDString As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", o.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Unregister(GUIDString)
     End Sub
 
@@ -251,7 +251,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
 
             ' The combo text is the key used to find the layer. The label text is only the name
             ' handed on to the library.
-            strETSearchID = MapSession.Session.cmbSearchLayer.Text
+            strETSearchID = Trim(MapSession.Session.cmbSearchLayer.Text)
             strLayerName = MapSession.Session.lblSearchLayer.Text
 
             'Return the feature layer of the search layer and its feature class
@@ -264,7 +264,7 @@ Public NotInheritable Class ETBoundingCircleGraphics
             pSpaRef = pGeoDataset.SpatialReference
 
             'Track the envelope
-            pEnv = pRubberBand.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing) 'It return a geometery object
+            pEnv = pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing) 'It return a geometery object
             ' A Nothing envelope from tracking ends the click with no query.
             If pEnv Is Nothing Then Exit Sub
             ' The tracked envelope is in map coordinates, so it is tagged with the map's spatial

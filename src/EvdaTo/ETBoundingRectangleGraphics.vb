@@ -273,7 +273,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
 
             pIActiveView = pMap
-            ET_Path = MapSession.Session.ET_Search_Centre.Text '取得目标图层的路径
+            ET_Path = Trim(MapSession.Session.ET_Search_Centre.Text) '取得目标图层的路径
             ' This text names the output that receives the rectangle graphics. It is passed on
             ' without being checked here.
             ET_Path_Buffer = MapSession.Session.ET_Search_Data.Text '取得目标缓冲图层的地理处理缓存数据
@@ -294,7 +294,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
             ' TrackNew runs until the user releases the mouse and returns the envelope in map
             ' coordinates. If it returns Nothing, the click ends with nothing selected and no
             ' graphics built.
-            pBoundEnvelope = pRubberEnvelope.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pBoundEnvelope = pRubberEnvelope.TrackNew(pIActiveView.ScreenDisplay, Nothing)
 
             If pBoundEnvelope Is Nothing Then Exit Sub
             '如果地图的投影和沈寂的层的投影不一致，就必须先将地图的矩形投影到相同的投影之后再执行要素类的选择要素

@@ -167,6 +167,7 @@ Public NotInheritable Class ETBufferGraphics
         peForm = New NumericInputForm
         dDefault = peForm.getModalResult(cConst.csBufferValue,
                                         m_DefaultBufferValue, cConst.csMultiDes, False, m_activeView.Extent)
+        peForm.Dispose()
 
         ' Zero, a negative value or a cancelled entry keeps the previous distance; only a positive
         ' value replaces it.
@@ -197,6 +198,7 @@ Public NotInheritable Class ETBufferGraphics
                 peForm = New NumericInputForm
                 dReturn = peForm.getModalResult(cConst.csBufferValue,
                                                 m_DefaultBufferValue, cConst.csMultiDes, False, pEnvelop)
+                peForm.Dispose()
                 ' Same rule as OnClick: only a positive value replaces the stored distance.
                 If (dReturn > 0) Then
                     m_DefaultBufferValue = dReturn
@@ -265,7 +267,7 @@ Public NotInheritable Class ETBufferGraphics
             pGraphicsDataSpatialRef = pGraphicsGeoDataset.SpatialReference
 
             ''Track the rectangle, and define the spatial reference as the active map view
-            pEnvelope = CType(pEGrahphicsRubberEnvelope.TrackNew(pMxdocument.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pEnvelope = CType(pEGrahphicsRubberEnvelope.TrackNew(m_activeView.ScreenDisplay, Nothing), IEnvelope)
             ' TrackNew returns once the mouse is released; a Nothing result ends the drag without
             ' a message.
             If (pEnvelope Is Nothing) Then

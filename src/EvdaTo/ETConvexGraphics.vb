@@ -229,7 +229,7 @@ Public NotInheritable Class ETConvexGraphics
 
 			'
 
-			Dim strLayerName As String = MapSession.Session.TextBox_TileLayerName.Text
+			Dim strLayerName As String = Trim(MapSession.Session.TextBox_TileLayerName.Text)
 
 			Dim sLayerCreateTileBy As String = MapSession.Session.TextBox_TileLayerCreateBy.Text
 
@@ -253,7 +253,7 @@ Public NotInheritable Class ETConvexGraphics
 			pSpaRef = pDataset.SpatialReference
 			' TrackNew returns the rectangle the user dragged. Nothing means no rectangle was
 			' drawn, and the click ends without a query.
-			pEnv = m_pFillGraphicEnvelope.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+			pEnv = m_pFillGraphicEnvelope.TrackNew(pActiveView.ScreenDisplay, Nothing)
 
 			If pEnv Is Nothing Then
 				Exit Sub

@@ -59,13 +59,13 @@ Public NotInheritable Class ETDrawDupPolylines
 
 #Region "ArcGIS Component Category Registrar generated code"
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        ' Doubled braces emit literal braces, giving a key such as "CLSID\{9d432cde-...}".
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        ' Doubled braces emit literal braces, giving "HKEY_CLASSES_ROOT\CLSID\{9d432cde-...}".
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sKey)
 
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sKey)
 
     End Sub

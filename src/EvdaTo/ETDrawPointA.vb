@@ -285,6 +285,8 @@ Public NotInheritable Class ETDrawPointA
             End If
         Catch
             Dim msgResult As MsgBoxResult = MsgBox(Err.Description & ResourceStrings.GetString(106))
+        Finally
+            modalDialog.Dispose()
         End Try
     End Sub
 
@@ -310,6 +312,7 @@ Public NotInheritable Class ETDrawPointA
             End If
             Dim pEditor As IEditor = EditorAccess.GetEditor()
             Dim isEditing As Boolean = MapHelpers.IsEditingEnabled(pEditor)
+            If Not isEditing Then Exit Sub
             Dim app As IApplication = CType(MapSession.MxApplication, IApplication)
             doc = DirectCast(app.Document, IMxDocument)
             focusMap = doc.FocusMap
@@ -322,9 +325,9 @@ Public NotInheritable Class ETDrawPointA
 
             ' Button 1 is the left button. Every other button falls through to reading attributes.
             If Button = 1 Then
-                ' editPoint is the same object as m_pSnapPoint, so SpatialReference and Project
-                ' change the tool's stored snap point in place.
-                Dim editPoint As IPoint = m_pSnapPoint
+                ' editPoint is a copy of m_pSnapPoint, so SpatialReference and Project leave the
+                ' tool's stored snap point in map coordinates.
+                Dim editPoint As IPoint = DirectCast(DirectCast(m_pSnapPoint, IClone).Clone(), IPoint)
                 editPoint.SpatialReference = mapReference
                 editPoint.Project(layerReference)
                 Dim invalidArea As IInvalidArea = New InvalidAreaClass

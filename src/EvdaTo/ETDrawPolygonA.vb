@@ -272,6 +272,8 @@ Public NotInheritable Class ETDrawPolygonA
 
         Catch ex As Exception
             MsgBox(Err.Description & ResourceStrings.GetString(106), , Nothing)
+        Finally
+            fn.Dispose()
         End Try
     End Sub
     Public Overrides Sub OnKeyDown(ByVal keyCode As Integer, ByVal shift As Integer)
@@ -425,6 +427,7 @@ Public NotInheritable Class ETDrawPolygonA
 
             pEditor = EditorAccess.GetEditor()
             bEditing = MapHelpers.IsEditing(pEditor)
+            If Not bEditing Then Exit Sub
 
             ' The priority is read when the polygon is finished, so a change made with the A key
             ' applies to the next polygon completed.

@@ -267,6 +267,8 @@ Public NotInheritable Class ETDrawPolylineA
             End If
         Catch
             Dim sReturn As MsgBoxResult = MsgBox(Err.Description & ResourceStrings.GetString(106), MsgBoxStyle.OkOnly, Nothing)
+        Finally
+            fnAttMessages.Dispose()
         End Try
 
     End Sub
@@ -430,6 +432,7 @@ Public NotInheritable Class ETDrawPolylineA
             End If
             pEditor = EditorAccess.GetEditor()
             aEditOperation = MapHelpers.ETIsArcGISEditOperation(pEditor)
+            If Not aEditOperation Then Exit Sub
 
             fnLastLoopIterate = SettingsAccessor.Settings.Pl_PolylineAction
             ' If the stored action matches none of the cases, asMultiParts stays False and

@@ -197,6 +197,7 @@ Inherits BaseCommand
                                                     ResourceStrings.GetString(4059), _
                                                     bounds, _
                                                     ResourceStrings.GetString(4084), False, False)
+                    frmLayerForm.Dispose()
                     If Len(strInputValue) > 0 Then
                         SettingsAccessor.Settings.VerticesLayer = strInputValue
                     Else

@@ -243,7 +243,7 @@ Public NotInheritable Class ETEACircleGraphics
             pMxDoc = CType(pApp.Document(), IMxDocument)
             pMap = pMxDoc.FocusMap
             pActiveView = pMap
-            sLyrName = MapSession.Session.LayerName.Text
+            sLyrName = Trim(MapSession.Session.LayerName.Text)
             sFldName = MapSession.Session.FieldName.Text
 
             pFeatureLayer = GeoHelper.GetFeatureLayer(sLyrName)
@@ -260,7 +260,7 @@ Public NotInheritable Class ETEACircleGraphics
 
             ' TrackNew blocks until the user releases the drag and returns the rectangle in map
             ' coordinates. Nothing means no rectangle was drawn, so nothing is selected.
-            pEnv = pMosDisp.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pEnv = pMosDisp.TrackNew(pActiveView.ScreenDisplay, Nothing)
             If pEnv Is Nothing Then
                 Exit Sub
             End If

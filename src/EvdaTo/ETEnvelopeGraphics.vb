@@ -419,7 +419,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
             pSpatialReference = pGeoDataset.SpatialReference
             '
             'Create the new Envelope from the Tracked RubberBand
-            pEnvelope = pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pEnvelope = pRubberEnv.TrackNew(pAV.ScreenDisplay, Nothing)
             '
             If pEnvelope Is Nothing Then Exit Sub
             ' Order matters. The tracked box is in map units, so it is first tagged with the map's

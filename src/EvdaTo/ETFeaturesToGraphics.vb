@@ -234,7 +234,7 @@ Namespace EvdaTo
             pMap = pMxDoc.FocusMap
             pActiveView = pMap
 
-            FLN1 = MapSession.Session.InputLayerBox.Text
+            FLN1 = Trim(MapSession.Session.InputLayerBox.Text)
             FLN2 = MapSession.Session.TargetLayerBox.Text
 
             lgfe = GeoHelper.FindFeatureLayer(FLN1)
@@ -247,7 +247,7 @@ Namespace EvdaTo
 
             ' TrackNew waits until the user finishes dragging. A missing envelope ends the click
             ' without selecting or converting anything.
-            pEnv = CType(rbEnvelope.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing), ESRI.ArcGIS.Geometry.IEnvelope)
+            pEnv = CType(rbEnvelope.TrackNew(pActiveView.ScreenDisplay, Nothing), ESRI.ArcGIS.Geometry.IEnvelope)
             If pEnv Is Nothing Then Exit Sub
             pEnv.SpatialReference = pMap.SpatialReference
             ' The tracked envelope is in the map's coordinates. Its spatial reference is set first

@@ -177,6 +177,7 @@ Public NotInheritable Class ETGraphicsToShapes
         Dim pFormAt As New RensaVex
 
         Dim mBool As Boolean
+        Dim mOpStarted As Boolean
         Dim zLeft As Integer
         Dim zTop As Integer
         Dim pInvalidArea As IInvalidArea
@@ -233,12 +234,15 @@ Public NotInheritable Class ETGraphicsToShapes
             ' OK turns the chosen graphics into features of the current layer, in one operation.
             If pTitle.DialogResult = System.Windows.Forms.DialogResult.OK Then
                 m_editor.StartOperation()
+                mOpStarted = True
                 ET_GraphicsToFeatures(m_pCurrentLayer, pInvalidArea)
                 m_editor.StopOperation(ResourceStrings.atr(9228))
+                mOpStarted = False
                 pInvalidArea.Invalidate(-2)
             End If
 
         Catch ex As Exception
+            If mOpStarted Then m_editor.AbortOperation()
             Dim mSG As MsgBoxResult
             mSG = MsgBox(ResourceStrings.atr(339) & Err.Number & ResourceStrings.atr(352) & Err.Description & ResourceStrings.atr(357) & Err.Source & ResourceStrings.atr(4329))
         Finally

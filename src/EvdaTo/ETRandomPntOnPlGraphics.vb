@@ -286,7 +286,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
             pActiveView = CType(pMap, IActiveView)
             ' Layer and transformation names are read at each click, so a change in the session
             ' boxes applies to the next drag.
-            cLayer = MapSession.Session.cboQLayer.Text
+            cLayer = Trim(MapSession.Session.cboQLayer.Text)
             cTrans = MapSession.Session.cboTrans.Text
             pFLayer = GeoHelper.ETGetLayerByName(cLayer)
             If pFLayer Is Nothing Then
@@ -298,7 +298,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
             pSref = pExt.SpatialReference
             ' TrackNew follows the drag itself and returns after release, so OnMouseUp plays no
             ' part in the drag. A Nothing result ends the click.
-            pEnvelope = CType(pBand.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pEnvelope = CType(pBand.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
             If pEnvelope Is Nothing Then Exit Sub
             ' The rectangle arrives in map coordinates. It must carry the map's reference before
             ' Project can convert it into the layer's reference, so that search and selection work

@@ -164,6 +164,7 @@ Public NotInheritable Class ETRectangularArray
         Dim pGmetry As IGeometry
         Dim pSRef, pSRefz As ISpatialReference
         Dim bFormResult As Boolean
+        Dim bOpStarted As Boolean = False
         Dim pPointAP As IPoint
         Dim pEnvelope As IEnvelope
 
@@ -245,6 +246,7 @@ Public NotInheritable Class ETRectangularArray
                 pMouseCursor.SetCursor(2)
                 pIArea = New InvalidArea
                 m_pEditor.StartOperation()
+                bOpStarted = True
                 For iRow As Integer = 0 To iRows - 1
                     For iCol As Integer = 0 To iCols - 1
                         If iRow = 0 And iCol = 0 Then Continue For
@@ -260,12 +262,14 @@ Public NotInheritable Class ETRectangularArray
                     Next
                 Next
                 m_pEditor.StopOperation(ResourceStrings.GetTransString(59011))
+                bOpStarted = False
                 TableRefresher.ET_RefreshTable(pFLayer)
                 pIArea.Display = m_pEditor.Display
                 pIArea.Invalidate(-2)
             End If
 
         Catch ex As Exception
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim bt As MsgBoxResult = MsgBox(ResourceStrings.GetTransString(339) & Err.Number & ResourceStrings.GetTransString(352) & Err.Description & ResourceStrings.GetTransString(357) & Err.Source & ResourceStrings.GetTransString(4329))
 
         Finally

@@ -256,7 +256,7 @@ Public NotInheritable Class ETRemoveDupPoints
 
             '拉框
             pRubberEnv = New RubberEnvelope
-            pEnv = pRubberEnv.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing)
+            pEnv = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
             bIsDrawing = False
             ' TrackNew returns only after the user finishes the rubber band. Nothing means no
             ' rectangle was drawn.

@@ -360,6 +360,7 @@ Public NotInheritable Class ETReshapePolyline
             If MapSession.GenFunRunner Is Nothing Then MapSession.GenFunRunner = New GenFunRuntime.TGTEGenFunRunClass
             pEditor = EditorAccess.getEditor()
             str = MapHelpers.isExtends(pEditor)
+            If Not str Then Return
             pE = MapSession.MxApplication
             pDoc = CType(pE.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
             pMap = pDoc.FocusMap

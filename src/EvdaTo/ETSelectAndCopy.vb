@@ -302,6 +302,7 @@ Namespace EvdaTo
                         ' An empty answer resets the source layer to "<None>". A name that matches
                         ' no feature layer returns without saving and keeps the previous setting.
                         pResponseStr = ET.getModalResult("Set Layer To Highlight Selected Features", "Auto Add Selected Source Layer Features to Target Layer", sResponse, pEnv, "_ETSelecAndCopy::OnKeyUp::Layer Response String", False, True)
+                        ET.Dispose()
                         If Len(pResponseStr) > 0 Then
                             cliFeatureLayer = GeoHelper.GetFeatureLayer(pResponseStr)
                             If cliFeatureLayer Is Nothing Then
@@ -316,6 +317,8 @@ Namespace EvdaTo
 
             Catch ex As Exception
                 MsgBox(Err.Description & " Error in clsPLtest::OnKeyUp uncaughtError:Reset in ET Tool Options")
+            Finally
+                frmOpt.Dispose()
             End Try
         End Sub
 
@@ -382,7 +385,7 @@ Namespace EvdaTo
                 rectangle = New RubberEnvelope
                 ' TrackNew waits until the user finishes dragging. It returns Nothing when no
                 ' rectangle is made, and the method then ends.
-                pEvnlope = CType(rectangle.TrackNew(pDoc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+                pEvnlope = CType(rectangle.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
                 If pEvnlope Is Nothing Then Exit Sub
 
                 cliFeatureClass = cliFeatureLayer.FeatureClass
@@ -419,6 +422,7 @@ Namespace EvdaTo
                             If dblBufferDistance <= 0 Then
                                 ET = New NumericInputForm
                                 buffDist = ET.getModalResult("Buffer Distance", CStr(dblBufferDistance), "Zoom", False, m_pEnv)
+                                ET.Dispose()
                                 If buffDist > 0 Then
                                     dblBufferDistance = buffDist
                                     SettingsAccessor.Settings.Buffer_Distance = dblBufferDistance

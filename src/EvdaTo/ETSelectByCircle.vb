@@ -232,7 +232,7 @@ Public NotInheritable Class ETSelectByCircle : Inherits BaseTool
             Dim pRubberCircle As IRubberBand = New RubberCircleClass
             ' TrackNew blocks while the user drags the circle and returns Nothing when no circle
             ' was drawn. In that case the tool exits and leaves the selection unchanged.
-            pCircularArc = pRubberCircle.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pCircularArc = pRubberCircle.TrackNew(pActiveView.ScreenDisplay, Nothing)
             If pCircularArc Is Nothing Then
                 Exit Sub
             End If

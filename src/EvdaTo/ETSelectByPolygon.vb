@@ -264,7 +264,7 @@ Public NotInheritable Class ETSelectByPolygon
 
             'Call the Rubber Polygon's TrackNew event.
 
-            pPoly = pRubberPoly.TrackNew(thisDoc.ActiveView.ScreenDisplay, Nothing)
+            pPoly = pRubberPoly.TrackNew(thisView.ScreenDisplay, Nothing)
 
             ' No polygon means the sketch was abandoned. Exiting still runs Finally.
             If pPoly Is Nothing Then

@@ -297,7 +297,7 @@ Public NotInheritable Class ETSelectByPolyline
             pRubberEnv = New ESRI.ArcGIS.Display.RubberLine
             ' TrackNew blocks until the line is finished. It returns Nothing when cancelled, which
             ' leaves the selection untouched.
-            pPolyline = pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pPolyline = pRubberEnv.TrackNew(pActView.ScreenDisplay, Nothing)
             If pPolyline Is Nothing Then
                 Exit Sub
             End If

@@ -115,7 +115,7 @@ Public NotInheritable Class ETSplitPolygonByArea
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return m_bEnabled
+            Return m_bEnabled AndAlso MapHelpers.IsEditing(m_pEditor)
         End Get
     End Property
 
@@ -204,6 +204,8 @@ Public NotInheritable Class ETSplitPolygonByArea
 
         Catch ex As Exception
             Dim e As MsgBoxResult = MsgBox(Err.Description & ResourceStrings.GetString(106))
+        Finally
+            f.Dispose()
         End Try
     End Sub
 

@@ -262,7 +262,7 @@ Public NotInheritable Class ETVerticesToGraphics
             pMap = pMxDocument.FocusMap
             pActiveView = pMap
             Dim sDesLayer, vertices_string As String
-            sDesLayer = MapSession.Session.DestLayerInput.Text
+            sDesLayer = Trim(MapSession.Session.DestLayerInput.Text)
             vertices_string = MapSession.Session.VerticesInput.Text
 
             pFtrLayer = GeoHelper.FindFeatureLayer(sDesLayer)
@@ -275,7 +275,7 @@ Public NotInheritable Class ETVerticesToGraphics
 
             ' This waits while the user drags the box. It returns Nothing if the drag is
             ' abandoned.
-            pEnvelope = CType(pRubberBand.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pEnvelope = CType(pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
             If pEnvelope Is Nothing Then Exit Sub
             ' The box is in map coordinates. Its reference must be set before Project so that it
             ' can be converted into the layer's reference, and the query must use the layer's

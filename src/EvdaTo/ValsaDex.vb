@@ -300,7 +300,7 @@ Public NotInheritable Class ValsaDex
             editLayers = eds
 
             rubberEn = New RubberEnvelope
-            env_dis = rubberEn.TrackNew(m_pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            env_dis = rubberEn.TrackNew(pActiveView.ScreenDisplay, Nothing)
             bLockFoc = False
 
             ' A Nothing envelope means no rectangle was tracked, so nothing is edited.

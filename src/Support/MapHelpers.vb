@@ -138,6 +138,7 @@ Friend Module MapHelpers
         Dim pForm As New NumericInputForm
         Dim dFuzzy As Double = SettingsAccessor.Settings.Fuzzy
         dFuzzy = pForm.getModalResult("Fuzzy", CStr(dFuzzy), ResourceStrings.GetString(6825), False, pEnv)
+        pForm.Dispose()
         If dFuzzy > 0 Then
             SettingsAccessor.Settings.Fuzzy = dFuzzy
             SettingsAccessor.Settings.Save()
