@@ -4,7 +4,7 @@ Imports ESRI.ArcGIS.Geometry
 Imports Support
 
 ''' <summary>
-''' The COGO tools (issue 15) as the host drives them, around the traverse window, and the rules of
+''' The COGO tools as the host drives them, around the traverse window, and the rules of
 ''' the COGO fields they write. Clicks go through the window's pixels; the start and XY tools snap
 ''' to the edit layer's vertices, so their points are exact.
 ''' </summary>

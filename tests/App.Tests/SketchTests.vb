@@ -5,7 +5,7 @@ Imports ESRI.ArcGIS.Geometry
 Imports Support
 
 ''' <summary>
-''' The sketch and draw tools (issue 7), each driven as the host drives it, and the engine rules
+''' The sketch and draw tools, each driven as the host drives it, and the engine rules
 ''' they rest on. Coordinates go through the window's pixels, so sizes are checked within a pixel.
 ''' </summary>
 Public Class SketchTests
