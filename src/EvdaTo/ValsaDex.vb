@@ -111,16 +111,13 @@ Public NotInheritable Class ValsaDex
 
                 If TypeOf hook Is IMxApplication Then
 
-                    'Step 1:
                     MapSession.MxApplication = CType(hook, IMxApplication)
 
-                    'Step 3:
                     editors = EditorAccess.getEditor
                     ' Assigning the editor to the WithEvents field is what connects the
                     ' OnStartEditing and OnStopEditing handlers below.
                     Me.m_pEditorEvents = editors
 
-                    'Step 4:
                     If (editors.EditState = esriEditState.esriStateEditing) Then
                         ' The licence is checked here only when an edit session is already
                         ' running. Otherwise Enable stays False until OnStartEditing sets it.
@@ -202,7 +199,6 @@ Public NotInheritable Class ValsaDex
 
     Public Overrides Sub OnClick()
 
-        'Step 1:
         Dim app As IApplication = MapSession.MxApplication
         Dim myDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument
         myDoc = app.Document
