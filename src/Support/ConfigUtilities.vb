@@ -7,13 +7,12 @@ Namespace Support
     Friend Module ConfigUtilities
 
         ''' <summary>
-        ''' Reads value sName under key sKey of the hive lHive (a RegistryHive number, e.g.
-        ''' -2147483646 = HKEY_LOCAL_MACHINE, -2147483647 = HKEY_CURRENT_USER); sDefault when the key
-        ''' or the value is missing.
+        ''' Reads value sName under key sKey of the hive lHive; sDefault when the key or the value is
+        ''' missing.
         ''' </summary>
-        Public Function ea(ByVal lHive As Integer, ByVal sKey As String, ByVal sName As String, ByVal sDefault As String) As String
+        Public Function ReadRegistryString(ByVal lHive As RegistryHive, ByVal sKey As String, ByVal sName As String, ByVal sDefault As String) As String
             Try
-                Using pRoot As RegistryKey = RegistryKey.OpenBaseKey(CType(lHive, RegistryHive), RegistryView.Default)
+                Using pRoot As RegistryKey = RegistryKey.OpenBaseKey(lHive, RegistryView.Default)
                     Using pKey As RegistryKey = pRoot.OpenSubKey(sKey)
                         If pKey Is Nothing Then Return sDefault
                         Dim o As Object = pKey.GetValue(sName)
@@ -31,7 +30,7 @@ Namespace Support
         ''' under CommonApplicationData that transfer95to100 checks; a source that is not an
         ''' existing file is skipped and an existing copy is kept.
         ''' </summary>
-        Public Sub eb(ByVal sJob As String, ByVal sSource1 As String, ByVal sSource2 As String)
+        Public Sub CopyWeightings(ByVal sJob As String, ByVal sSource1 As String, ByVal sSource2 As String)
             Dim sTarget As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & MapHelpers.gsAttributeFactorsOnServerFolder
             For Each sSource As String In New String() {sSource1, sSource2}
                 If System.IO.File.Exists(sSource) Then

@@ -15,7 +15,7 @@ Partial Friend Module MapHelpers
     Public Const STR_ZOOM_OUT As String = "STR_ZOOM_OUT"
     Public Const STR_PAN As String = "STR_PAN"
     ''' <summary>
-    ''' What a registry read returns when it finds nothing (ConfigUtilities.ea's default).
+    ''' What a registry read returns when it finds nothing (ConfigUtilities.ReadRegistryString's default).
     ''' </summary>
     Public Const NO_BTEXT_NAME As String = "NO_BTEXT_NAME"
     ''' <summary>

@@ -101,21 +101,21 @@ Friend Module MapHelpers
             Dim msource1, msource2 As String
 
 
-            Dim mauftrag As String = ConfigUtilities.ea(-2147483646, "Deckgleich", "FremdeGewichtungen", NO_BTEXT_NAME)
+            Dim mauftrag As String = ConfigUtilities.ReadRegistryString(Microsoft.Win32.RegistryHive.LocalMachine, "Deckgleich", "FremdeGewichtungen", NO_BTEXT_NAME)
             ' If both lookups return NO_BTEXT_NAME, nothing is copied.
             If mauftrag = NO_BTEXT_NAME Then
-                mauftrag = ConfigUtilities.ea(-2147483647, "Alte Gewichtungen bernehmen", "FremdeGewichtungen", NO_BTEXT_NAME)
+                mauftrag = ConfigUtilities.ReadRegistryString(Microsoft.Win32.RegistryHive.CurrentUser, "Alte Gewichtungen bernehmen", "FremdeGewichtungen", NO_BTEXT_NAME)
                 If mauftrag <> NO_BTEXT_NAME Then
-                    msource1 = ConfigUtilities.ea(-2147483647, "Gewichtungen_gemeinsam.mdb", "FremdeGewichtungen1", NO_BTEXT_NAME)
-                    msource2 = ConfigUtilities.ea(-2147483647, "Gewichtungen_gemeinsam.mdb", "FremdeGewichtungen2", NO_BTEXT_NAME)
-                    Call ConfigUtilities.eb(mauftrag, msource1, msource2)
+                    msource1 = ConfigUtilities.ReadRegistryString(Microsoft.Win32.RegistryHive.CurrentUser, "Gewichtungen_gemeinsam.mdb", "FremdeGewichtungen1", NO_BTEXT_NAME)
+                    msource2 = ConfigUtilities.ReadRegistryString(Microsoft.Win32.RegistryHive.CurrentUser, "Gewichtungen_gemeinsam.mdb", "FremdeGewichtungen2", NO_BTEXT_NAME)
+                    Call ConfigUtilities.CopyWeightings(mauftrag, msource1, msource2)
 
                 End If
             Else
 
-                msource1 = ConfigUtilities.ea(-2147483646, "Gewichtungen_Allplan.mdb", "FremdeGewichtungen1", NO_BTEXT_NAME)
-                msource2 = ConfigUtilities.ea(-2147483646, "Gewichtungen_Allplan.mdb", "FremdeGewichtungen2", NO_BTEXT_NAME)
-                Call ConfigUtilities.eb(mauftrag, msource1, msource2)
+                msource1 = ConfigUtilities.ReadRegistryString(Microsoft.Win32.RegistryHive.LocalMachine, "Gewichtungen_Allplan.mdb", "FremdeGewichtungen1", NO_BTEXT_NAME)
+                msource2 = ConfigUtilities.ReadRegistryString(Microsoft.Win32.RegistryHive.LocalMachine, "Gewichtungen_Allplan.mdb", "FremdeGewichtungen2", NO_BTEXT_NAME)
+                Call ConfigUtilities.CopyWeightings(mauftrag, msource1, msource2)
 
             End If
 
