@@ -217,7 +217,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
         Try
             ' 113 is the Windows virtual-key code for F2, which opens the help topic named by
             ' resource 6015.
-            If keyCode = 113 Then
+            If keyCode = Keys.F2 Then
                 Dim i As String = ResourceStrings.GetString(6015)
                 MapSession.ET_ShowHelp(0, i)
             End If

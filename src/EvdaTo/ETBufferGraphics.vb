@@ -194,7 +194,7 @@ Public NotInheritable Class ETBufferGraphics
 
             ' keyCode is a Windows virtual-key code, so S matches with or without Shift; the shift
             ' argument is never checked.
-            If keyCode = 83 Then  ''S selected
+            If keyCode = Keys.S Then  ''S selected
                 peForm = New NumericInputForm
                 dReturn = peForm.getModalResult(cConst.csBufferValue,
                                                 m_DefaultBufferValue, cConst.csMultiDes, False, pEnvelop)
@@ -206,7 +206,7 @@ Public NotInheritable Class ETBufferGraphics
                     MsgBox(cConst.csFailGetMinAcceptValue)
                     Exit Sub
                 End If
-            ElseIf keyCode = 113 Then  ''Key F2 selected 
+            ElseIf keyCode = Keys.F2 Then  ''Key F2 selected 
                 MapSession.ET_ShowHelp(0, cConst.keyboard_buffergraphics)
             End If
         Catch ex As Exception

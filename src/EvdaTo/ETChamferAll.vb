@@ -181,7 +181,7 @@ Public NotInheritable Class ETChamferAll
             Dim dblCashew As Double
             ' Key code 83 is the Windows virtual key for S. The shift state is not checked, so s
             ' and S both open the dialog.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 dblCashew = SettingsAccessor.Settings.Chamfer
                 dblCashew = cFrm.getModalResult(ResourceStrings.atr(57098), CStr(dblCashew), ResourceStrings.atr(6825), False, pEnv)
                 ' Only a positive value replaces and saves the stored distance. Zero or a negative

@@ -238,7 +238,7 @@ Public NotInheritable Class ETChamferSingle
             Dim dSearchTolerance As Double
 
             ' 83 is the key code for S.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 dSearchTolerance = SettingsAccessor.Settings.Chamfer
 
                 dSearchTolerance = Slqx.getModalResult(ResourceStrings.GetString(57098), dSearchTolerance, ResourceStrings.GetString(6825), False, pEnv)

@@ -207,7 +207,7 @@ Namespace EvdaTo
                 m_pEnvelope.Expand(1.1, 1.1, True)
                 Dim myString As String
                 Dim myNewString As String
-                If keyCode = 83 Then    ' 'S'
+                If keyCode = Keys.S Then    ' 'S'
                     myString = SettingsAccessor.Settings.PseudoField
                     myNewString = pSpRefClass.getModalResult(ResourceStrings.GetString(33926), ResourceStrings.GetString(33963), myString, m_pEnvelope)
                     ' An empty result from the dialog stores the "no field" sentinel, which

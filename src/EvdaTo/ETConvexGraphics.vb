@@ -185,7 +185,7 @@ Public NotInheritable Class ETConvexGraphics
 	Public Overrides Sub OnKeyUp(ByVal keyCode As Integer, ByVal shift As Integer)
 		Try
 			' Key code 113 is F2, which opens the help topic.
-			If keyCode = 113 Then
+			If keyCode = Keys.F2 Then
 				MapSession.ET_ShowHelp(0, My.Resources.Constant_HelpDoc_hlp_1)
 			End If
 		Catch ex As Exception

@@ -292,7 +292,7 @@ Public NotInheritable Class ETDrawCircle
 
             ' The keys follow Windows virtual-key codes: 83 S, 82 R, 68 D, 65 A, 67 C.
             Select Case keyCode
-                Case 83 'Density Tolerence
+                Case Keys.S 'Density Tolerence
                     dblD1 = SettingsAccessor.Settings.DenTol1
                     dblD2 = SettingsAccessor.Settings.DenTol2
                     modCount = insert.getModalResult(ResourceStrings.GetString(12344), CStr(dblD1), CStr(dblD2), ResourceStrings.GetString(12359), ResourceStrings.GetString(12382), ResourceStrings.GetString(6825), ResourceStrings.GetString(6825), False, False, pEnv)
@@ -351,11 +351,11 @@ Public NotInheritable Class ETDrawCircle
 
                     End If
 
-                Case 68 'circles defined with a diamter not a radius
+                Case Keys.D 'circles defined with a diamter not a radius
                     m_blnUseRadius = False
                     m_pStatusBar.Message(0) = ResourceStrings.GetString(36017)
 
-                Case 65 'Attributes
+                Case Keys.A 'Attributes
                     'Draws Attributes window
                     Dim intP As Short
                     Dim strP As String

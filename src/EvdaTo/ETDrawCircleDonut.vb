@@ -407,7 +407,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
             Select Case keyCode
 
-                Case 83
+                Case Keys.S
                     ' Check that the keyCode captured by the KeyUp is indeed "S"
 
                     Dim d1, d2 As Double
@@ -473,7 +473,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
                     End If
 
-                Case 68
+                Case Keys.D
                     ' D returns to drag mode. The typed radius is kept but no longer used on
                     ' click.
                     pp_circleToolStarted = False
@@ -481,7 +481,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
                     ' Check if keyCode is 'A' to choose the polygon simplification priority
                     ' or the polygon - polyline conversion
-                Case 65
+                Case Keys.A
                     Dim iPriority As Short
                     Dim strList As String
                     If pp_feattype = True Then

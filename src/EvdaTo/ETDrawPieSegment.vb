@@ -275,7 +275,7 @@ Public NotInheritable Class ETDrawPieSegment
 
             ' Key code 83 is S and opens the pie values, while 65 is A and opens priority or
             ' polygon handling. All other keys do nothing.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 dblRadius = SettingsAccessor.Settings.PieRadius
                 dblAngle = SettingsAccessor.Settings.PieAngle
                 dblDirection = SettingsAccessor.Settings.PieDir
@@ -324,7 +324,7 @@ Public NotInheritable Class ETDrawPieSegment
 
                 SettingsAccessor.Settings.Save()
 
-            ElseIf keyCode = 65 Then
+            ElseIf keyCode = Keys.A Then
                 If m_bIsPolygon Then
                     iPriority = SettingsAccessor.Settings.Priority
                     sValue = MapHelpers.PriorityToText(CStr(iPriority))

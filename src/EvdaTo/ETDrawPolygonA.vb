@@ -252,7 +252,7 @@ Public NotInheritable Class ETDrawPolygonA
             pPoint = m_transform.ToMapPoint(m_X, m_Y)
             pEnvelope = pPoint.Envelope
             pEnvelope.Expand(1.1, 1.1, True)
-            If keyCode = 65 Then ' A
+            If keyCode = Keys.A Then ' A
                 Dim pModalReturn As String
                 Dim lPriority As Short
                 Dim sPriority As String

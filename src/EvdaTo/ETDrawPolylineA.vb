@@ -253,7 +253,7 @@ Public NotInheritable Class ETDrawPolylineA
 
             ' Virtual key code 65 is the A key. It opens the choice dialog for the polyline action
             ' near the last mouse position.
-            If keyCode = 65 Then
+            If keyCode = Keys.A Then
                 Dim strModalResult As String
                 Dim strAttList As String
                 strAttList = SettingsAccessor.Settings.Pl_PolylineAction

@@ -332,7 +332,7 @@ Public NotInheritable Class ETEnvelopeGraphics : Inherits BaseTool
 
         Try
             '
-            If keyCode = 113 Then
+            If keyCode = Keys.F2 Then
 
                 ' Key code 113 is F2 as a Windows virtual-key code; it opens help for this tool.
                 ' Other keys do nothing.

@@ -201,11 +201,11 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
             m_envelope = m_pPoint.Envelope
             m_envelope.Expand(1.1, 1.1, True)
 
-            If keyCode = 83 Then '如果按下S键
+            If keyCode = Keys.S Then '如果按下S键
                 Dim length As Double = MapHelpers.ET_ExtendGetLength(m_envelope)
                 Exit Sub
 
-            ElseIf keyCode = 65 Then
+            ElseIf keyCode = Keys.A Then
                 '按下A键
                 Dim m_select As String = SettingsAccessor.Settings.Extend_Action
                 Dim SegRelation As String = m_cls.getModalResult(ResourceStrings.GetString(41164), ResourceStrings.GetString(1178), m_select, m_envelope, ResourceStrings.GetString(41195))

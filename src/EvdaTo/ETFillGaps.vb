@@ -216,7 +216,7 @@ Namespace EvdaTo
 
             Select Case keyCode
                 ' 65 is the key code for A.
-                Case 65
+                Case Keys.A
                     strGaps_Method = SettingsAccessor.Settings.Gaps_Method
                     Dim pETAreaSelect As New ChoiceWithOptionsDialog
                     retValue = pETAreaSelect.getModalResult(ResourceStrings.GetString(41780), _

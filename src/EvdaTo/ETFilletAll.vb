@@ -192,7 +192,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
             Dim pdist As Double
             pmapEnv.Expand(1.1, 1.1, True)
             ' 83 is the key code for S; every other key is ignored.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
 
                 pdist = SettingsAccessor.Settings.Fillet
                 pdist = sdr.getModalResult(ResourceStrings.GetString(58170), CStr(pdist), ResourceStrings.GetString(6825), False, pmapEnv)

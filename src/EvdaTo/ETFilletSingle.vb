@@ -165,7 +165,7 @@ Namespace EvdaTo
             envelope.Expand(1.1, 1.1, True)
 
             Select Case keyCode
-                Case 83
+                Case Keys.S
 
                     Dim sout As Double = SettingsAccessor.Settings.Fillet
 

@@ -213,7 +213,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
     ''' </summary>
     Public Overrides Sub OnKeyUp(ByVal keyCode As Integer, ByVal shift As Integer)
         Try
-            If keyCode = 113 Then
+            If keyCode = Keys.F2 Then
                 Dim mot As String
                 mot = ResourceStrings.atr(6015)
                 MapSession.ET_ShowHelp(0, mot)

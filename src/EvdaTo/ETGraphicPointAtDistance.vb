@@ -186,7 +186,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
         Try
             ' Key code 113 opens the help topic. Other keys are ignored, and help errors are
             ' swallowed.
-            If keyCode = 113 Then
+            If keyCode = Keys.F2 Then
                 Support.MapSession.ET_ShowHelp(0, Support.ResourceStrings.GetString(6015))
             End If
         Catch ex As Exception

@@ -216,12 +216,12 @@ Public NotInheritable Class ETMergePolygons
 
             Dim resp, curr_act As String
 
-            If keyCode = 83 Then ' "S" capital key
+            If keyCode = Keys.S Then ' "S" capital key
                 area = MapHelpers.ETArea(curr_env)
                 Exit Sub
             End If
 
-            If keyCode = 65 Then   ' "A" capital key
+            If keyCode = Keys.A Then   ' "A" capital key
                 curr_act = SettingsAccessor.Settings.Extend_Action
                 resp = pAdvancedDisplay.getModalResult(ResourceStrings.GetString(41164), ResourceStrings.GetString(1178), curr_act, curr_env, ResourceStrings.GetString(41195))
                 ' An empty reply leaves the stored action unchanged and skips the save.

@@ -188,7 +188,7 @@ Public NotInheritable Class ETOffsetSingle
             m_ptselgeom = m_pDisplayTransform.ToMapPoint(m_iXPosition, m_iYPosition)
             m_envSearch = m_ptselgeom.Envelope
             m_envSearch.Expand(1.1, 1.1, True)
-            If keyCode = 83 Then 'S
+            If keyCode = Keys.S Then 'S
                 mOffsetValUnits = SettingsAccessor.Settings.OffDist
                 mOffsetValUnits = mVarForm.getModalResult(ResourceStrings.GetString(44810), CStr(mOffsetValUnits), ResourceStrings.GetString(6825), False, m_envSearch)
                 ' Only a positive value replaces and saves the stored distance. Zero, a negative

@@ -220,7 +220,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
             Dim fAnz As Double
             Dim sMessage As String
 
-            If keyCode = 83 Then 'S
+            If keyCode = Keys.S Then 'S
 
                 Dim m_frmRndNumOfPnt As NumericInputForm
                 m_frmRndNumOfPnt = New NumericInputForm
@@ -236,7 +236,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
                     Exit Sub
                 End If
 
-            ElseIf keyCode = 113 Then 'F2
+            ElseIf keyCode = Keys.F2 Then 'F2
                 sMessage = ResourceStrings.GetTransString(6015)
                 MapSession.ET_ShowHelp(0, sMessage)
             End If

@@ -204,7 +204,7 @@ Public NotInheritable Class ETRemoveDupPoints
 
             Select Case keyCode
                 ' 83 is the Windows key code for the S key.
-                Case 83
+                Case Keys.S
                     dblValue = MapHelpers.SelectFeaturesInEnvelope(pTempEnv)
             End Select
         Catch ex As Exception

@@ -203,7 +203,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
             pEnv.Expand(1.1, 1.1, True)
 
             ' Key code 83 is the S key.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 dFangAbstand = MapHelpers.ET_Find_RT_Bias(pEnv)
             End If
 

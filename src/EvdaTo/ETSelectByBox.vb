@@ -129,7 +129,7 @@ Public NotInheritable Class ETSelectByBox
 
             ' 83 and 68 are the virtual-key codes for S and D. Any other key changes nothing, but
             ' the settings are still saved below.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 ls_layer = SettingsAccessor.Settings.Selection_Layer
 
                 pForm = New PromptDialog()
@@ -152,7 +152,7 @@ Public NotInheritable Class ETSelectByBox
                     SettingsAccessor.Settings.Selection_Layer = ResourceStrings.MsgIn(51880)
                 End If
 
-            ElseIf keyCode = 68 Then
+            ElseIf keyCode = Keys.D Then
                 SettingsAccessor.Settings.Selection_Layer = ResourceStrings.MsgIn(51880)
             End If
             '관련됨 설정 저장

@@ -139,7 +139,7 @@ Public NotInheritable Class ETSelectByPolygon
         Try
             ' Key codes 83 and 68 are the S and D keys. S prompts for a target layer and D resets
             ' it to the edit layer.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 set_layer = SettingsAccessor.Settings.Selection_Layer
                 Dim l_as As New PromptDialog
                 pMyVie = MapSession.MxApplication.Display
@@ -159,7 +159,7 @@ Public NotInheritable Class ETSelectByPolygon
                 Else
                     SettingsAccessor.Settings.Selection_Layer = ResourceStrings.atr(51880)
                 End If
-            ElseIf keyCode = 68 Then
+            ElseIf keyCode = Keys.D Then
                 SettingsAccessor.Settings.Selection_Layer = ResourceStrings.atr(51880)
             End If
             ' Settings are saved after any key, including keys that change nothing.

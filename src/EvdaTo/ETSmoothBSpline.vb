@@ -213,7 +213,7 @@ Public NotInheritable Class ETSmoothBSpline
             envelope.Expand(1.1, 1.1, True)
 
             ' 83 is the key code of S.
-            If keyCode = 83 Then 'S-Alterar Parametros de Suavizacao
+            If keyCode = Keys.S Then 'S-Alterar Parametros de Suavizacao
                 Dim B_Smoothness As Short = SettingsAccessor.Settings.BSmoothness
                 Dim B_Freedom As Short = SettingsAccessor.Settings.BFreedom
 

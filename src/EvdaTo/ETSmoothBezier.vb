@@ -188,7 +188,7 @@ Public NotInheritable Class ETSmoothBezier
             Select Case keyCode
 
 
-                Case 83 ' S Key
+                Case Keys.S ' S Key
                     ' Reset the Tolerance
                     '
                     Dim myInput As ComboPromptForm = New ComboPromptForm()

@@ -201,7 +201,7 @@ Namespace EvdaTo
                 Dim eret As MsgBoxResult
                 ' Only keyCode 83, the S key, opens the settings prompt. Other keys do nothing
                 ' beyond the envelope above.
-                If keyCode = 83 Then
+                If keyCode = Keys.S Then
                     SmoothFlatness = SettingsAccessor.Settings.TSmoothness
                     SmoothTension = SettingsAccessor.Settings.TTension
                     pParameterInput = New ComboPromptForm()

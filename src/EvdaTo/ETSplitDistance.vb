@@ -192,7 +192,7 @@ Namespace EvdaTo
                 env.Expand(1.1, 1.1, True)
 
                 ' 83 is the key code of the S key.
-                If keyCode = 83 Then
+                If keyCode = Keys.S Then
                     Dim dd As Double
 
                     dd = MapHelpers.ETLength(env)

@@ -198,7 +198,7 @@ Public NotInheritable Class ETSplitMiddle
 
             ' Key code 83 is the S key; only that key zooms, to an envelope around the last mouse
             ' position.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 Call MapHelpers.ETZoom2Shape(pEnv)
             End If
         Catch

@@ -183,7 +183,7 @@ Public NotInheritable Class ETSplitPoint
 
 
             Select Case keyCode
-                Case 83 'S
+                Case Keys.S 'S
                     em = MapHelpers.asb(ei)
 
 

@@ -239,7 +239,7 @@ Public NotInheritable Class ETSplitVertex
             pEnv.Expand(1.1, 1.1, True)
             Select Case keyCode
                 ' Key code 83 is the S key.
-                Case 83
+                Case Keys.S
                     Dim lol As Double
                     lol = MapHelpers.MeasureEnvelope(pEnv)
             End Select

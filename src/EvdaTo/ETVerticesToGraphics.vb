@@ -213,7 +213,7 @@ Public NotInheritable Class ETVerticesToGraphics
 
     Public Overrides Sub OnKeyUp(ByVal keyCode As Integer, ByVal shift As Integer)
         Try
-            If keyCode = 113 Then 'the help doc shoud be displayed by pressing F2
+            If keyCode = Keys.F2 Then 'the help doc shoud be displayed by pressing F2
                 MapSession.ET_ShowHelp(0, ResourceStrings.GetString(6015))
             End If
         Catch ex As Exception

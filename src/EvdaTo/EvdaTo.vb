@@ -221,7 +221,7 @@ Public NotInheritable Class ETGRNameCombo
     Try
 
       'HANDLES 113 = F2 key
-      If keyCode = 113 Then
+      If keyCode = Keys.F2 Then
 
         strTopic = "ET_HELP_102"
         MapSession.ET_ShowHelp(0, strTopic)

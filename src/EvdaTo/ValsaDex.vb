@@ -226,7 +226,7 @@ Public NotInheritable Class ValsaDex
             Dim Tol2 As Double
             ' 83 is the virtual-key code of the S key. Any other key leaves the stored tolerances
             ' unchanged.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 Dim dr As New DualInputDialog
                 Tol1 = SettingsAccessor.Settings.DenTol1
                 Tol2 = SettingsAccessor.Settings.DenTol2

@@ -190,7 +190,7 @@ Public NotInheritable Class ValsaDexByAngle
 
             ' 83 is the Windows virtual key code for S. Other keys only build the envelope and do
             ' nothing more.
-            If keyCode = 83 Then
+            If keyCode = Keys.S Then
                 Dim mrb As New DualInputDialog
                 Dim myA1 As Double = SettingsAccessor.Settings.DenATol1
                 Dim myA2 As Double = SettingsAccessor.Settings.DenATol2
