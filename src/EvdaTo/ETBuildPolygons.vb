@@ -229,10 +229,10 @@ Public NotInheritable Class ETBuildPolygons
             bLastChecked = MapSession.GenFunRunner.ET_BuildPolygonRun(pInOutLayerName, pTargetFeatureLayer, daCurrentData, iPriority, _
                                                                       pInvalidArea, CType(MapSession.MxApplication, AppRef))
 
-            ' The whole input dataset extent is added after the run; -2 is esriAllScreenCaches, so
-            ' every screen cache is redrawn.
+            ' The whole input dataset extent is added after the run, and every screen cache is
+            ' redrawn.
             pInvalidArea.Add(pGeoDataset.Extent)
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
 
             m_editor.StopOperation(cConst.csBuildPolygs)
             bOperationOpen = False

@@ -299,7 +299,7 @@ Public NotInheritable Class ETChamferAll
             axu.StartOperation()
             bOpStarted = True
             ReturnValue = MapSession.GenFunRunner.ET_ChamferAllRun(pFeatCur, pFCb, pFeat, pInvalidArea, theCutoffPoint, False, CType(MapSession.MxApplication, AppRef))
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             axu.StopOperation(ResourceStrings.atr(57226))
             bOpStarted = False
             ' The table refresh comes after StopOperation, so it sees the committed edit.

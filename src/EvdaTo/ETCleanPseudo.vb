@@ -338,9 +338,9 @@ Namespace EvdaTo
                 ' ET_RemovePseudo gets the cursor, the field index, the count and the projected
                 ' envelope.
                 ret = MapSession.GenFunRunner.ET_RemovePseudo(pFeatureType, pFeatures, fNum, numFeatures, pSelectionFeedback, pEnvelope, CType(MapSession.MxApplication, AppRef))
-                ' -2 invalidates all screen caches, so every area touched during removal is
+                ' Invalidating all screen caches means every area touched during removal is
                 ' redrawn.
-                pSelectionFeedback.Invalidate(-2)
+                pSelectionFeedback.Invalidate(esriScreenCache.esriAllScreenCaches)
                 pEditor.StopOperation(ResourceStrings.GetString(34006))
                 opStarted = False
                 'Refresh the target table

@@ -302,7 +302,7 @@ Namespace EvdaTo
                 exit_flag = MapSession.GenFunRunner.ET_CogoInverse(pCurrentLayer, FeatureCursor, iStatus, myInvalidArea, pModelFeatureSpatialReference, _
                                             iSaveLinPrec, iSaveAngPrec, msg, Units, pApp)
 
-                myInvalidArea.Invalidate(-2)
+                myInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                 Me.m_editor.StopOperation(ResourceStrings.ReadString(5314))
                 bOperationStarted = False
 

@@ -788,9 +788,9 @@ Public NotInheritable Class ETDrawCircle
             TableRefresher.ET_RefreshTable(pFeatureLayer)
 
             pInvalidArea.Display = m_pEditor.Display
-            ' The -2 value is esriAllScreenCaches. It redraws every screen cache over the area the
-            ' add routine recorded in pInvalidArea.
-            pInvalidArea.Invalidate(-2)
+            ' This redraws every screen cache over the area the add routine recorded in
+            ' pInvalidArea.
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
         Catch
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(36485) & pa)

@@ -483,9 +483,8 @@ Public NotInheritable Class ETDrawPolygonA
 
                     ' Invalidate needs a display, so this must be set first.
                     pInvalidArea.Display = pEditor.Display
-                    ' -2 is the ArcObjects value for all screen caches, so every cached layer is
-                    ' redrawn, not just the edited one.
-                    pInvalidArea.Invalidate(CShort(-2))
+                    ' Every cached layer is redrawn, not just the edited one.
+                    pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                 End If
             End If
         Catch ex As Exception

@@ -583,7 +583,7 @@ Public NotInheritable Class ETDrawPolyline
                     TableRefresher.ET_RefreshTable(pFLayer)
 
                     pInvalidArea.Display = pEditor.Display
-                    pInvalidArea.Invalidate(CType(-2, Int16))
+                    pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                 End If
             End If
         Catch

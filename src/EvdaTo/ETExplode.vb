@@ -355,8 +355,8 @@ Namespace EvdaTo
             ' form one undo step.
             o = MapSession.GenFunRunner.ET_Explode(pFeatLayer, pFeatCursor, lInputCount, pInvalidArea, pSpatialReference, MapSession.MxApplication)
             '
-            pInvalidArea.Invalidate(-2)
-            ' -2 is esriAllScreenCaches, so every cache is redrawn for the collected areas. The
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
+            ' Every cache is redrawn for the collected areas. The
             ' operation is named with message 40934, the same text as the tool caption, so the
             ' undo entry carries the tool's name.
             m_pEditor.StopOperation(ResourceStrings.ET_Msg102(40934))

@@ -220,7 +220,7 @@ Public NotInheritable Class ETExplodeCommand
 
             bSuccess = CType(MapSession.GenFunRunner, GenFunRuntime._TGTEGenFunRun).ET_Explode(pFeatureLayer, pSelection, i, pInvalidArea, pSpatialRef, MapSession.MxApplication)
 
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
 
             Call m_pEditor.StopOperation(ResourceStrings.GetString(13515))
             bOpStarted = False

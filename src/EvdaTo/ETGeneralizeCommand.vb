@@ -230,7 +230,7 @@ Public NotInheritable Class ETGeneralizeCommand
             pInvalidArea.Add(pCurGeoDS.Extent)
             ' The whole dataset extent was added, so the full layer repaints rather than only the
             ' edited features.
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             '==================================================================================
 
             m_Editor.StopOperation(Support.ResourceStrings.GetString(14093))

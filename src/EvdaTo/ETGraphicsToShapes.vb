@@ -238,7 +238,7 @@ Public NotInheritable Class ETGraphicsToShapes
                 ET_GraphicsToFeatures(m_pCurrentLayer, pInvalidArea)
                 m_editor.StopOperation(ResourceStrings.atr(9228))
                 mOpStarted = False
-                pInvalidArea.Invalidate(-2)
+                pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             End If
 
         Catch ex As Exception

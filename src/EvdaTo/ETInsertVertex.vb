@@ -353,7 +353,7 @@ Public NotInheritable Class ETInsertVertex
             End If
             ' Both inserts of a shared boundary fall between one StartOperation and this
             ' StopOperation, so a single undo reverts them together.
-            pInvArea.Invalidate(-2)
+            pInvArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             m_pEditor.StopOperation(ResourceStrings.LoadResString(43460))
             mOpStarted = False
             TableRefresher.ET_RefreshTable(pFeatureLayer)

@@ -385,7 +385,7 @@ Public NotInheritable Class ETMergePolygons
             ' The table is refreshed only after the operation has closed.
             Call TableRefresher.ET_RefreshTable(pFLayer)
 
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
         Catch ex As Exception
             If bOpOpen Then

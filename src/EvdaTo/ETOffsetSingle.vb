@@ -392,9 +392,9 @@ Public NotInheritable Class ETOffsetSingle
                 TableRefresher.ET_RefreshTable(m_pFLayer)
 
                 iStep = 5
-                ' The invalid area collects the regions changed during the offset. -2 redraws them
+                ' The invalid area collects the regions changed during the offset. They are redrawn
                 ' in every screen cache.
-                m_pInvalidArea.Invalidate(-2)
+                m_pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             End With
         Catch

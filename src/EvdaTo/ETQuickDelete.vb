@@ -316,7 +316,7 @@ Public NotInheritable Class ETQuickDelete
                     ResourceStrings.GetString(47131), CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
             End If
 
-            invalidArea.Invalidate(-2)
+            invalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             ' The operation is named with the tool's caption, which is the same resource as
             ' m_caption, so Undo shows the tool's name.

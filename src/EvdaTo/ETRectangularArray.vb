@@ -265,7 +265,7 @@ Public NotInheritable Class ETRectangularArray
                 bOpStarted = False
                 TableRefresher.ET_RefreshTable(pFLayer)
                 pIArea.Display = m_pEditor.Display
-                pIArea.Invalidate(-2)
+                pIArea.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
             End If
 
         Catch ex As Exception

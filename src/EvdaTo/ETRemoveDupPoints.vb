@@ -304,8 +304,8 @@ Public NotInheritable Class ETRemoveDupPoints
 
             pAppRef = MapSession.MxApplication
             bReturn = MapSession.GenFunRunner.ET_RemoveDupPoints(pFeatureClass, pFeatureCursor, lngCount, pInvalidArea, dblFuzzyDistance, pAppRef)
-            ' -2 invalidates all screen caches, so every area recorded during the edit is redrawn.
-            pInvalidArea.Invalidate(-2)
+            ' Invalidating all screen caches redraws every area recorded during the edit.
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             pEditor.StopOperation(ResourceStrings.GetText(14612))
             bInOperation = False
             TableRefresher.ET_RefreshTable(pFeatureLayer)

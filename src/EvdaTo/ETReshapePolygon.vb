@@ -510,7 +510,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
                 Call Support.TableRefresher.ET_RefreshTable(pFeatureLayer)
 
                 pInvalidArea.Display = pEditor.Display
-                pInvalidArea.Invalidate(-2)
+                pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             End If
             Exit Try
 

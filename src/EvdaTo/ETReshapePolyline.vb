@@ -445,7 +445,7 @@ Public NotInheritable Class ETReshapePolyline
                 ' The attribute table is refreshed so it shows the reshaped feature.
                 TableRefresher.ET_RefreshTable(pFeatureLayer)
                 'clean up the sketch and selection
-                pInvalidArea.Invalidate(-2)
+                pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             End If
 
 

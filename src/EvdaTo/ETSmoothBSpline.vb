@@ -378,8 +378,8 @@ Public NotInheritable Class ETSmoothBSpline
             MCsr = New MouseCursor
             MCsr.SetCursor(2)
             Dim EErrors As Boolean = MapSession.GenFunRunner.ET_SmoothRun(FCl, FCr, ETMsg(15071), BSmoothness, BFreedom, Spss, Area, SpR, CType(MapSession.MxApplication, AppRef))
-            ' -2 is esriAllScreenCaches, so every cache in the area is redrawn.
-            Area.Invalidate(-2)
+            ' Every cache in the area is redrawn.
+            Area.Invalidate(esriScreenCache.esriAllScreenCaches)
             Editor.StopOperation(ETMsg(15086))
             OpStarted = False
 

@@ -186,8 +186,8 @@ Public NotInheritable Class ETSmoothBezierCommand
             ' The whole layer extent is invalidated, not just the changed features, so every
             ' reshaped curve is redrawn.
             pInvalidArea.Add(pTopCurEDlayerGeo.Extent)
-            ' -2 redraws all screen caches, not just the active one.
-            pInvalidArea.Invalidate(-2)
+            ' All screen caches are redrawn, not just the active one.
+            pInvalidArea.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
             mcapIEditor.StopOperation(ResourceStrings.GetString(14868))
             bOperationOpen = False
             TableRefresher.ET_RefreshTable(pTopCurEdLayer)

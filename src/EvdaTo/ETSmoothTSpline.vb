@@ -389,7 +389,7 @@ Namespace EvdaTo
 
                 ' The area collected in pDelAreaT during smoothing is invalidated before the
                 ' operation is closed, so the changed polygons are redrawn.
-                If Not pDelAreaT Is Nothing Then pDelAreaT.Invalidate(-2)
+                If Not pDelAreaT Is Nothing Then pDelAreaT.Invalidate(esriScreenCache.esriAllScreenCaches)
                 pEditor.StopOperation(ResourceStrings.GetETString(15312))
                 opStarted = False
 

@@ -301,7 +301,7 @@ Namespace EvdaTo
                 ' The whole dataset extent is added so the entire layer redraws, not only the
                 ' areas the engine reported.
                 pInvalidAreaOrig.Add(pMyDataSet.Extent)
-                pInvalidAreaOrig.Invalidate(-2)
+                pInvalidAreaOrig.Invalidate(esriScreenCache.esriAllScreenCaches)
 
                 ' The layer's table is refreshed after the operation closes, so it shows the
                 ' committed geometry.

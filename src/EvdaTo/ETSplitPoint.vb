@@ -314,7 +314,7 @@ Public NotInheritable Class ETSplitPoint
             ' redraw afterwards.
             re_val = MapSession.GenFunRunner.ET_SplitInPoint2(feat_lay, feat_curs, pnt, inf_area, ResourceStrings.atr(9170), _
                    fuzzy, sp, sp_temp, Nothing, ref, addi_ou, len_rt)
-            inf_area.Invalidate(-2)
+            inf_area.Invalidate(esriScreenCache.esriAllScreenCaches)
             m_pEditor.StopOperation(ResourceStrings.atr(56035))
             bOpStarted = False
             ' The table is refreshed after StopOperation, so it shows the committed split.

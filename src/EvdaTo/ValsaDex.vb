@@ -357,7 +357,7 @@ Public NotInheritable Class ValsaDex
             cp = New ESRI.ArcGIS.Framework.MouseCursor
             cp.SetCursor(2)
             result = MapSession.GenFunRunner.ET_Densify(feat_cursor, ResourceStrings.desc(12540), Tol1, Tol2, fSr, sr, n, Invalidation, MapSession.MxApplication)
-            Invalidation.Invalidate(-2)
+            Invalidation.Invalidate(esriScreenCache.esriAllScreenCaches)
             eds.StopOperation(ResourceStrings.desc(12553))
             bOpStarted = False
             TableRefresher.ET_RefreshTable(pFLyr)

@@ -250,7 +250,7 @@ Public NotInheritable Class ValsaDexCommand
             ' Adds the full dataset extent, so features changed outside the current view are
             ' redrawn as well.
             pInvalidArea.Add(pGeoDataset.Extent)
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
             m_pEditor.StopOperation(ResourceStrings.GetString(12553))
             bInOperation = False
             ' Keeps an open attribute table in step with the edited features.
