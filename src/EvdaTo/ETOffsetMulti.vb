@@ -53,7 +53,7 @@ Namespace EvdaTo
             Dim CurCursor As New System.IO.MemoryStream(ImageResources.sel_new1)
             m_cursor = New System.Windows.Forms.Cursor(CurCursor)
         Catch ex As Exception
-            MsgBox(Err.Description & ResourceStrings.GetString(5210), 0, Nothing)
+            MsgBox(Err.Description & ResourceStrings.GetString(5210), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
@@ -137,7 +137,7 @@ Namespace EvdaTo
 
         Catch
             m_LayerEnabled = False
-            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546), 0, Nothing)
+            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
@@ -147,7 +147,7 @@ Namespace EvdaTo
             m_LayerEnabled = GeoHelper.ET_LayerCheck(ResourceStrings.GetString(3078))
 
         Catch
-            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629), 0, Nothing)
+            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Namespace EvdaTo
             End If
 
         Catch
-            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698), 0, Nothing)
+            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
@@ -235,7 +235,7 @@ Namespace EvdaTo
                     End If
             End Select
         Catch
-            MsgBox(Err.Description & ResourceStrings.GetString(106), 0, Nothing)
+            MsgBox(Err.Description & ResourceStrings.GetString(106), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
@@ -273,7 +273,7 @@ Namespace EvdaTo
             m_pt1 = m_DispTrans.ToMapPoint(X, Y)
 
         Catch
-            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765), 0, Nothing)
+            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4765), MsgBoxStyle.OkOnly, Nothing)
         Finally
 
         End Try
@@ -467,7 +467,7 @@ Namespace EvdaTo
             pInvalidArea.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
         Catch
             If i = 41 Then m_Editor.AbortOperation()
-            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(45774) & i, 0, Nothing)
+            MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(45774) & i, MsgBoxStyle.OkOnly, Nothing)
         Finally
             ' Finally also runs after each Exit Sub above, so these references are released on
             ' every path.
