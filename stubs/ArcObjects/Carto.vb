@@ -432,14 +432,14 @@ Namespace ESRI.ArcGIS.Carto
                 Dim f = fc.GetFeatureOrNothing(oid)
                 If f IsNot Nothing AndAlso f.Shape IsNot Nothing AndAlso Not f.Shape.IsEmpty Then
                     Dim g = ToMap(f.Shape)
-                    If selected AndAlso fc.ShapeType = esriGeometryType.esriGeometryPolygon Then g = DirectCast(DirectCast(g, GeometryBase).Boundary, IGeometry)
+                    If selected AndAlso fc.ShapeType = esriGeometryType.esriGeometryPolygon Then g = DirectCast(g, GeometryBase).Boundary
                     m_display.Paint(gr, g, sym)
                 End If
             Next
         End Sub
 
         Private Function ToMap(ByVal g As IGeometry) As IGeometry
-            Dim c = DirectCast(DirectCast(g, GeometryBase).Copy(), IGeometry)
+            Dim c = DirectCast(g, GeometryBase).Copy()
             c.Project(SpatialReference)
             Return c
         End Function

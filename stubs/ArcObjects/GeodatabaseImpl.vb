@@ -106,7 +106,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public ReadOnly Property ShapeCopy As IGeometry Implements IFeature.ShapeCopy
             Get
                 Dim g = TryCast(Values(Owner.ShapeIndex), GeometryBase)
-                Return If(g Is Nothing, Nothing, DirectCast(g.Copy(), IGeometry))
+                Return If(g Is Nothing, Nothing, g.Copy())
             End Get
         End Property
 

@@ -90,7 +90,7 @@ Namespace ArcMapHost
             Dim i = 0
             For Each w In wkts
                 Dim buffer = DirectCast(fc.CreateFeatureBuffer(), Feature)
-                buffer.Shape = DirectCast(Shape(w, shapeType, fc.SpatialReference), IGeometry)
+                buffer.Shape = Shape(w, shapeType, fc.SpatialReference)
                 If i < rows.Count Then
                     For k = 0 To rows(i).Length - 1
                         buffer.Value(k + 2) = rows(i)(k)

@@ -32,7 +32,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 While reader.Read()
                     Dim buffer = DirectCast(fc.CreateFeatureBuffer(), Feature)
                     If reader.Geometry IsNot Nothing AndAlso Not reader.Geometry.IsEmpty Then
-                        buffer.Shape = DirectCast(GeometryBase.FromNts(reader.Geometry, kind, fc.SpatialReference), IGeometry)
+                        buffer.Shape = GeometryBase.FromNts(reader.Geometry, kind, fc.SpatialReference)
                     End If
                     For i = 0 To reader.Fields.Count - 1
                         Dim v = reader.Fields(i).Value
