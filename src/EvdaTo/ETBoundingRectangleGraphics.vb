@@ -67,7 +67,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 #End Region
 
     Private m_enabled As Boolean
-    Private III_ItemsName As String
+    Private m_refreshState As String
     Private JJJ_Gx As IActiveView
     Private WithEvents m_pActiveViewEvents As Map
     Private JJJ_TransFormation As IDisplayTransformation
@@ -180,11 +180,11 @@ Public NotInheritable Class ETBoundingRectangleGraphics
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal Phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
-            ' A refresh is requested only while III_ItemsName holds resource 94. The value is then
+            ' A refresh is requested only while m_refreshState holds resource 94. The value is then
             ' switched to resource 101, so the draws that follow do not keep requesting refreshes.
-            If III_ItemsName = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 JJJ_Gx.Refresh()
-                III_ItemsName = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
 
         Catch ex As Exception

@@ -59,7 +59,7 @@ Public NotInheritable Class ETBufferGraphics
 
 
     Dim m_bEnabled As Boolean
-    Dim m_startMessage As String
+    Dim m_refreshState As String
     Dim m_activeView As ESRI.ArcGIS.Carto.IActiveView
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Dim m_DisplayTrans As IDisplayTransformation
@@ -135,11 +135,11 @@ Public NotInheritable Class ETBufferGraphics
 
     Private Sub ETSetCursor(ByVal hookCursor As ESRI.ArcGIS.Display.IDisplay, ByVal X As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            ' Refreshes the view once after the extent prompt, then clears the message so later
+            ' Refreshes the view once after the extent prompt, then clears m_refreshState so later
             ' calls do nothing.
-            If (m_startMessage = cConst.csPromptSelExtent) Then
+            If (m_refreshState = cConst.csPromptSelExtent) Then
                 m_activeView.Refresh()
-                m_startMessage = cConst.csNothing
+                m_refreshState = cConst.csNothing
             End If
         Catch ex As Exception
             MsgBox(cConst.csErr & Err.Number & cConst.csErrDes & Err.Description & cConst.csErrSours & Err.Source & cConst.csFailSetCurFinish)

@@ -63,7 +63,7 @@ Public NotInheritable Class ETCentroidGraphics
     End Sub
 #End Region
 
-    Private sPOLYDRAW As String
+    Private m_refreshState As String
     Private bLayerOK As Boolean
     Private activeView As IActiveView
     Private WithEvents m_pActiveViewEvents As Map
@@ -155,9 +155,9 @@ Public NotInheritable Class ETCentroidGraphics
         Try
             ' Resetting the flag after the refresh stops the next after-draw call from refreshing
             ' again.
-            If sPOLYDRAW = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 activeView.Refresh()
-                sPOLYDRAW = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
 
         Catch ex As Exception

@@ -56,7 +56,7 @@ Public NotInheritable Class ETChamferAll
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Private bMatched As Boolean
 
-    Private drawType As String
+    Private m_refreshState As String
 
     Private pActiveView As IActiveView
     Private pDispTrans As IDisplayTransformation
@@ -143,9 +143,9 @@ Public NotInheritable Class ETChamferAll
 #Region "DrawTheBox"
     Private Sub DrawTheBox(ByVal theDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            If drawType = ResourceStrings.atr(94) Then
+            If m_refreshState = ResourceStrings.atr(94) Then
                 pActiveView.Refresh()
-                drawType = ResourceStrings.atr(101)
+                m_refreshState = ResourceStrings.atr(101)
             End If
         Catch ex As Exception
             Dim str As String() = {ResourceStrings.atr(339), Err.Number, ResourceStrings.atr(352), Err.Description, ResourceStrings.atr(357), Err.Source, ResourceStrings.atr(4698)}

@@ -186,7 +186,7 @@ Public NotInheritable Class ETCleanDangles
     End Sub
 
 #Region "Feedback code"
-    Private m_viewType As String
+    Private m_refreshState As String
 
     Private m_activeView As IActiveView
     Private m_displayTransformation As IDisplayTransformation
@@ -198,11 +198,11 @@ Public NotInheritable Class ETCleanDangles
 
     Private Sub refreshAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            ' This is a one-shot refresh: switching m_viewType afterwards stops the refresh from
+            ' This is a one-shot refresh: switching m_refreshState afterwards stops the refresh from
             ' triggering again on every draw.
-            If m_viewType = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_activeView.Refresh()
-                m_viewType = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch ex As Exception
             Dim result As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698), , Nothing)

@@ -80,7 +80,7 @@ Namespace EvdaTo
         Private WithEvents m_pEditorEvents As Editor
         Private WithEvents m_pActiveViewEvents As Map
         Private m_bFlg As Boolean
-        Private m_strCurrentTool As String
+        Private m_refreshState As String
         Private m_pActiveView As IActiveView
         Private m_pDisplayTransformation As IDisplayTransformation
         Private m_pScreenDisplay As IScreenDisplay
@@ -145,9 +145,9 @@ Namespace EvdaTo
             Try
                 ' Refresh causes another draw, so the marker is switched after refreshing; the
                 ' next AfterDraw then does not refresh again.
-                If m_strCurrentTool = ResourceStrings.GetString(94) Then
+                If m_refreshState = ResourceStrings.GetString(94) Then
                     m_pActiveView.Refresh()
-                    m_strCurrentTool = ResourceStrings.GetString(101)
+                    m_refreshState = ResourceStrings.GetString(101)
                 End If
             Catch ex As Exception
                 MsgBox(ResourceStrings.GetString(339) & CStr(Err.Number) & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698))

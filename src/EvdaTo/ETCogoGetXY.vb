@@ -75,7 +75,7 @@ Namespace EvdaTo
         Private m_displayTransform As IDisplayTransformation
         Private m_rbf As INewLineFeedback
         Private m_screenDisplay As IScreenDisplay
-        Private m_SnapType As String
+        Private m_refreshState As String
         Private m_trackingTheFeedback As Boolean
         Private m_trackingMouseX As Integer
         Private m_trackingMouseY As Integer
@@ -177,11 +177,11 @@ Namespace EvdaTo
 
         Private Sub ActiveView_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
-                ' Refresh causes another draw. m_SnapType is moved off the value of resource 94,
+                ' Refresh causes another draw. m_refreshState is moved off the value of resource 94,
                 ' so the next AfterDraw does not refresh again.
-                If (m_SnapType = ResourceStrings.ResolveResString(94)) Then
+                If (m_refreshState = ResourceStrings.ResolveResString(94)) Then
                     m_activeView.Refresh()
-                    m_SnapType = ResourceStrings.ResolveResString(101)
+                    m_refreshState = ResourceStrings.ResolveResString(101)
                 End If
             Catch exc As Exception
                 Dim returnValue As MsgBoxResult = MsgBox(ResourceStrings.ResolveResString(339) & CStr(Err.Number) & ResourceStrings.ResolveResString(352) & Err.Description & ResourceStrings.ResolveResString(357) & Err.Source & ResourceStrings.ResolveResString(4698), MsgBoxStyle.OkOnly)

@@ -71,7 +71,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
     Private WithEvents m_pEditorEvents As Editor
     Private WithEvents m_pActiveViewEvents As Map
     Private m_enbl As Boolean
-    Dim strPrevToolName As String
+    Dim m_refreshState As String
     Dim pActiveView As IActiveView
     Dim m_pDispTrans As IDisplayTransformation
     Dim m_pScreenDisplay As IScreenDisplay
@@ -138,11 +138,11 @@ Public NotInheritable Class ETCogoSelectGetTraverse
     Private Sub ETCogoSelectGetTraverse_OnAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
-            ' The stored name is changed right after the refresh, so the next draw does not
+            ' m_refreshState is changed right after the refresh, so the next draw does not
             ' refresh again.
-            If strPrevToolName = ResourceStrings.GetETString(94) Then
+            If m_refreshState = ResourceStrings.GetETString(94) Then
                 pActiveView.Refresh()
-                strPrevToolName = ResourceStrings.GetETString(101)
+                m_refreshState = ResourceStrings.GetETString(101)
             End If
         Catch ex As Exception
             Dim answer As MsgBoxResult = MsgBox(ResourceStrings.GetETString(339) & Err.Number & ResourceStrings.GetETString(352) & _

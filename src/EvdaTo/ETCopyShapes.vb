@@ -70,7 +70,7 @@ Namespace EvdaTo
     Dim CurDisplayTrans As ESRI.ArcGIS.Display.IDisplayTransformation
     Dim etNewLine As ESRI.ArcGIS.Display.INewLineFeedback
     Dim etSD As ESRI.ArcGIS.Display.IScreenDisplay
-    Dim etSCommand As String
+    Dim m_refreshState As String
     Dim ETbDown As Boolean
     Dim etX As Integer, etY As Integer
     Dim etPA As ESRI.ArcGIS.Geometry.IPoint, etPB As ESRI.ArcGIS.Geometry.IPoint
@@ -265,12 +265,12 @@ Namespace EvdaTo
     Private Sub ETAddTempGraphic(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal pPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
-            ' A one-time refresh: after it runs, the command changes to another value, so later
+            ' A one-time refresh: after it runs, m_refreshState changes to another value, so later
             ' draw phases skip it.
-            If etSCommand = ResourceStrings.atr(94) Then
+            If m_refreshState = ResourceStrings.atr(94) Then
 
                 etDoc.Refresh()
-                etSCommand = ResourceStrings.atr(101)
+                m_refreshState = ResourceStrings.atr(101)
 
             End If
 

@@ -46,7 +46,7 @@ Public NotInheritable Class ETDrawOverlaps
     Private WithEvents m_pEditorEvents As Editor
     Private WithEvents m_pActiveViewEvents As Map
     Private m_enabled As Boolean
-    Private m_pMouse_Now As String
+    Private m_refreshState As String
     Private m_pActiveView As IActiveView
     Private m_pDisplayTrans As IDisplayTransformation
     Private m_pScreneDisplay As IScreenDisplay
@@ -169,9 +169,9 @@ Public NotInheritable Class ETDrawOverlaps
         Try
             ' The marker is switched after one refresh. Refreshing raises another draw event, and
             ' without the switch this would refresh again on every draw.
-            If m_pMouse_Now = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_pMouse_Now = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch ex As Exception
             Dim result = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698))

@@ -38,7 +38,7 @@ Public NotInheritable Class ETEACircleGraphics
     Private Shared m_ControlsCommandz As List(Of WeakReference) = New List(Of WeakReference)()
     Private mb_Enable As Boolean
     Private mbefw As Boolean  'Flag to see if we are in the drag operation
-    Private mbefx As String
+    Private m_refreshState As String
     Private pGlobalActiveView As IActiveView
     Private WithEvents m_pActiveViewEvents As Map
     Private pDispTran As IDisplayTransformation
@@ -153,9 +153,9 @@ Public NotInheritable Class ETEACircleGraphics
         Try
             ' The refresh runs once per matching flag value. Switching the flag afterwards keeps
             ' later events from refreshing again.
-            If mbefx = ResourceStrings.g_StringTable(94) Then
+            If m_refreshState = ResourceStrings.g_StringTable(94) Then
                 pGlobalActiveView.Refresh()
-                mbefx = ResourceStrings.g_StringTable(101)
+                m_refreshState = ResourceStrings.g_StringTable(101)
             End If
         Catch ex As Exception
             sMsg = New String() {ResourceStrings.g_StringTable(339) & Err.Number, ResourceStrings.g_StringTable(352) & Err.Description, ResourceStrings.g_StringTable(357) & _

@@ -170,13 +170,13 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private m_DisplayType As String
+    Private m_refreshState As String
     ' Called on each paint event 
     Private Sub pScrnDsp_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            If m_DisplayType = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_DisplayType = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
             Exit Sub
 

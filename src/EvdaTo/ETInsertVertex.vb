@@ -41,7 +41,7 @@ Public NotInheritable Class ETInsertVertex
     Private WithEvents m_pEditorEvents As Editor
     Private WithEvents m_pActiveViewEvents As Map
     Private m_enabled As Boolean
-    Private Event_OnPaint As String
+    Private m_refreshState As String
     Private m_activeview As IActiveView
     Private m_ScreenDisplay As IDisplayTransformation
     Private m_ScreenDisplay2 As IScreenDisplay
@@ -148,9 +148,9 @@ Public NotInheritable Class ETInsertVertex
         Try
             ' The flag is switched after one refresh, so the redraw that Refresh causes does not
             ' refresh again.
-            If Event_OnPaint = ResourceStrings.LoadResString(94) Then
+            If m_refreshState = ResourceStrings.LoadResString(94) Then
                 m_activeview.Refresh()
-                Event_OnPaint = ResourceStrings.LoadResString(101)
+                m_refreshState = ResourceStrings.LoadResString(101)
             End If
 
         Catch e As Exception

@@ -76,7 +76,7 @@ Public NotInheritable Class ETMergePolygons
     Private m_pDisplayTransformation As IDisplayTransformation
     Private m_pNewLineFeedback As INewLineFeedback
     Private m_ScrDisp As IScreenDisplay
-    Private m_prev_draw As String
+    Private m_refreshState As String
     Private m_bMouseDown As Boolean
     Private m_iXMouse As Integer
     Private m_iYMouse As Integer
@@ -166,9 +166,9 @@ Public NotInheritable Class ETMergePolygons
         Try
             ' Refreshes once, then switches the marker so the redraw caused by Refresh does not
             ' trigger another refresh.
-            If m_prev_draw = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_prev_draw = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch ex As Exception
             Dim Msg = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & _

@@ -91,7 +91,7 @@ Public NotInheritable Class ETMoveShapes
 	Private m_displayTransformation As IDisplayTransformation
 	Private m_feedback As INewLineFeedback
 	Private m_screenDisplay As IScreenDisplay
-	Private orig_editsketchGeom As String
+	Private m_refreshState As String
 	Private mx, my As Integer
 
 	Private m_pSnapEnv As ISnapEnvironment
@@ -242,9 +242,9 @@ Public NotInheritable Class ETMoveShapes
 		Try
 			' Refreshes the view once. Switching the marker value stops repeated refreshes on
 			' later draw phases.
-			If (orig_editsketchGeom = ResourceStrings.etxt(94)) Then
+			If (m_refreshState = ResourceStrings.etxt(94)) Then
 				m_activeView.Refresh()
-				orig_editsketchGeom = ResourceStrings.etxt(101)
+				m_refreshState = ResourceStrings.etxt(101)
 			End If
 		Catch
             Dim m As String() = {ResourceStrings.etxt(339), CType(Err.Number, String), ResourceStrings.etxt(352), Err.Description, ResourceStrings.etxt(357), Err.Source, ResourceStrings.etxt(4698)}

@@ -43,7 +43,7 @@ Public NotInheritable Class ETMoveSharedNode
 
     Private success As Boolean
     'Edit
-    Private edittool As String
+    Private m_refreshState As String
     Private m_activeview As IActiveView
     Private m_displayTrans As IDisplayTransformation
     Private pScreenDisplay As IScreenDisplay
@@ -217,9 +217,9 @@ Public NotInheritable Class ETMoveSharedNode
     End Sub
     Private Sub Class1_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            If edittool = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_activeview.Refresh()
-                edittool = ResourceStrings.GetString(101)  'removes flickering effect from attribute boxes in new layers
+                m_refreshState = ResourceStrings.GetString(101)  'removes flickering effect from attribute boxes in new layers
             End If
         Catch b As Exception
             Dim q As MsgBoxResult

@@ -28,7 +28,7 @@ Namespace EvdaTo
     Dim m_DispTrans As IDisplayTransformation
     Dim m_NewLineFeedback As INewLineFeedback
     Dim m_Screend As IScreenDisplay
-    Dim m_MouseDown As String
+    Dim m_refreshState As String
     Dim m_Active As Boolean
     Dim mouseX As Integer
     Dim mouseY As Integer
@@ -155,9 +155,9 @@ Namespace EvdaTo
     Private Sub m_ActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The flag is switched after one refresh so later draws do not refresh again.
-            If m_MouseDown = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_ActiveView.Refresh()
-                m_MouseDown = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
 
         Catch

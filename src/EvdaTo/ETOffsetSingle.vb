@@ -84,7 +84,7 @@ Public NotInheritable Class ETOffsetSingle
     Dim m_pDisplayTransform As IDisplayTransformation
     Dim m_pNewLineFeedback As INewLineFeedback
     Dim m_pDisplay As IScreenDisplay
-    Dim m_clsID As String
+    Dim m_refreshState As String
     Dim m_bMouseDown As Boolean
     Dim m_iXPosition As Integer
     Dim m_iYPosition As Integer
@@ -144,11 +144,11 @@ Public NotInheritable Class ETOffsetSingle
 
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            ' Refresh causes another draw and therefore another AfterDraw. Switching m_clsID away
+            ' Refresh causes another draw and therefore another AfterDraw. Switching m_refreshState away
             ' makes this a single refresh instead of a loop.
-            If m_clsID = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_clsID = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch
             MsgBox(ResourceStrings.GetString(339) & CStr(Err.Number) & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698))

@@ -97,7 +97,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
     '------------------------------------
 
     Private boolCurEnabled As Boolean
-    Private LastSymbol As String
+    Private m_refreshState As String
     'Used to reset back to last color for general edit graphics
 
     Private ETActiveView As ESRI.ArcGIS.Carto.IActiveView
@@ -160,11 +160,11 @@ Public NotInheritable Class ETRandomPntInPgGraphic
 	 ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 		Try
 
-			' Refreshes once per change of LastSymbol. Resetting it afterwards stops each later
+			' Refreshes once per change of m_refreshState. Resetting it afterwards stops each later
 			' draw from refreshing again.
-			If LastSymbol = ResourceStrings.GetString(94) Then
+			If m_refreshState = ResourceStrings.GetString(94) Then
 				ETActiveView.Refresh()
-				LastSymbol = ResourceStrings.GetString(101)
+				m_refreshState = ResourceStrings.GetString(101)
 			End If
 		Catch
             Dim msg As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) + CStr(Err.Number) + ResourceStrings.GetString(352) + Err.Description + ResourceStrings.GetString(357) + Err.Source + ResourceStrings.GetString(4698))

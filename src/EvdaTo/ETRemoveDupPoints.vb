@@ -36,7 +36,7 @@ Public NotInheritable Class ETRemoveDupPoints
 
     '---------------------变量定义------------------'
     Private p_Enable As Boolean
-    Private strTempAly As String
+    Private m_refreshState As String
     Private m_activeView As IActiveView
     Private m_displayTransformation As IDisplayTransformation
     Private pScreenDisplay As IScreenDisplay
@@ -162,9 +162,9 @@ Public NotInheritable Class ETRemoveDupPoints
         Try
             ' The flag allows one refresh per request. Resetting it keeps the redraw caused by
             ' Refresh from refreshing again.
-            If strTempAly = ResourceStrings.GetText(94) Then
+            If m_refreshState = ResourceStrings.GetText(94) Then
                 m_activeView.Refresh()
-                strTempAly = ResourceStrings.GetText(101)
+                m_refreshState = ResourceStrings.GetText(101)
             End If
         Catch ex As Exception
             MsgBox(ResourceStrings.GetText(339) & Err.Number & _

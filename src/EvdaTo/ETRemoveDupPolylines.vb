@@ -103,7 +103,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     ' Class Substitute for the cCommon Object
     '**************************************************************
     Private m_bEnabled As Boolean
-    Private mscFast As String
+    Private m_refreshState As String
 
     Private ActiveView As IActiveView
     Private Screen_Transformatio As IDisplayTransformation
@@ -174,9 +174,9 @@ Public NotInheritable Class ETRemoveDupPolylines
 
             ' The "Fast" flag allows a single refresh. Clearing it stops the next draw from
             ' refreshing again.
-            If mscFast = "Fast" Then
+            If m_refreshState = "Fast" Then
                 ActiveView.Refresh()
-                mscFast = ""
+                m_refreshState = ""
             End If
         Catch x As Exception
             MsgBox(AN_ERRER & Err.Number & vbCrLf & AN_DES & Err.Description & vbCrLf & AN_IN & Err.Source & TXT_glfastdraw & vbCrLf & CONTACT)

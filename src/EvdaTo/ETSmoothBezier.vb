@@ -29,7 +29,7 @@ Public NotInheritable Class ETSmoothBezier
     Private WithEvents m_pEditorEvents As Editor
     Private WithEvents m_pActiveViewEvents As Map
     Private m_enabled As Boolean
-    Private selectedTool As String
+    Private m_refreshState As String
     Private m_pActiveView As IActiveView
     Private m_pdisplayTransformation As IDisplayTransformation
     Private m_pScreenDis As IScreenDisplay
@@ -148,9 +148,9 @@ Public NotInheritable Class ETSmoothBezier
         Try
             ' The marker is switched right after the refresh, so the redraw that the refresh
             ' causes does not trigger another refresh.
-            If selectedTool = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
-                selectedTool = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch
             s = MsgBox(ResourceStrings.GetString(339) & CStr(Err.Number) & _

@@ -149,9 +149,9 @@ Namespace EvdaTo
             Try
                 ' The flag is changed after one Refresh so the redraw it causes does not start
                 ' another refresh.
-                If m_sActiveView = ResourceStrings.GetLangStr(94) Then
+                If m_refreshState = ResourceStrings.GetLangStr(94) Then
                     m_pActiveView.Refresh()
-                    m_sActiveView = ResourceStrings.GetLangStr(101)
+                    m_refreshState = ResourceStrings.GetLangStr(101)
                 End If
 
             Catch ex As Exception
@@ -166,7 +166,7 @@ Namespace EvdaTo
         Private m_iCurrentY As Integer
 
         Private m_bDrawing As Boolean
-        Private m_sActiveView As String
+        Private m_refreshState As String
 
         REM Get application object
         Public Overrides Sub OnClick()

@@ -43,7 +43,7 @@ Public NotInheritable Class ETVerticesToGraphics
     ''' Enabled has ever run the tool starts disabled.
     ''' </summary>
     Private m_bEnabled As Boolean
-    Private m_sMouseMove As String
+    Private m_refreshState As String
     Private m_pActiveView As IActiveView
     ''' <summary>
     ''' Declared WithEvents so that assigning the focus map in OnClick connects AfterDraw. Until
@@ -167,9 +167,9 @@ Public NotInheritable Class ETVerticesToGraphics
     ''' </summary>
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            If m_sMouseMove = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_sMouseMove = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
 
         Catch ex As Exception

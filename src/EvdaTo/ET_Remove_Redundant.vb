@@ -75,7 +75,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
     ' Declare new ActiveView object with events
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Private m_bEnabled As Boolean
-    Private m_Command As String
+    Private m_refreshState As String
     Private m_pActiveView As ESRI.ArcGIS.Carto.IActiveView
     Private m_pDisplayTrans As IDisplayTransformation
     Private m_pScreenDisplay As IScreenDisplay
@@ -194,13 +194,13 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         Dim dummy As MsgBoxResult
         Try
 
-            ' The refresh runs only while m_Command holds the first resource value, and then
-            ' m_Command is switched to the second. One request gives one refresh, not a refresh on
+            ' The refresh runs only while m_refreshState holds the first resource value, and then
+            ' m_refreshState is switched to the second. One request gives one refresh, not a refresh on
             ' every later draw phase.
-            If (m_Command = ResourceStrings.GetString(94)) Then
+            If (m_refreshState = ResourceStrings.GetString(94)) Then
                 'How to Refresh Direct Screen 
                 m_pActiveView.Refresh()
-                m_Command = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch ex As Exception
             ' New String(6) creates seven slots, 0 through 6, which String.Concat joins in order.

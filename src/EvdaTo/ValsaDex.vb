@@ -36,7 +36,7 @@ Public NotInheritable Class ValsaDex
     Dim WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Dim WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Dim Enable As Boolean
-    Dim enableModuleStr As String
+    Dim m_refreshState As String
 
     ''' <summary>
     ''' Weak references record every tool created without keeping any of them alive. The lock guards
@@ -179,9 +179,9 @@ Public NotInheritable Class ValsaDex
 
             ' The flag is reset after one Refresh so the redraw that Refresh causes does not
             ' refresh again.
-            If enableModuleStr = ResourceStrings.desc(94) Then
+            If m_refreshState = ResourceStrings.desc(94) Then
                 myActiveView.Refresh()
-                enableModuleStr = ResourceStrings.desc(101)
+                m_refreshState = ResourceStrings.desc(101)
             End If
 
         Catch ex As Exception

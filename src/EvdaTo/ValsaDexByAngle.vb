@@ -91,7 +91,7 @@ Public NotInheritable Class ValsaDexByAngle
     Private WithEvents m_pActiveViewEvents As Map
 
     Private pEnabled As Boolean
-    Private pTableName As String
+    Private m_refreshState As String
     Private pActiveView As IActiveView
     Private pDispTrans As IDisplayTransformation
     Private pDisplay As IScreenDisplay
@@ -154,12 +154,12 @@ Public NotInheritable Class ValsaDexByAngle
 
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            ' Refresh triggers another draw and another AfterDraw. Switching pTableName to a
+            ' Refresh triggers another draw and another AfterDraw. Switching m_refreshState to a
             ' different value right after the refresh makes it happen once instead of on every
             ' draw.
-            If pTableName = ResourceStrings.GetString(94) Then
+            If m_refreshState = ResourceStrings.GetString(94) Then
                 pActiveView.Refresh()
-                pTableName = ResourceStrings.GetString(101)
+                m_refreshState = ResourceStrings.GetString(101)
             End If
         Catch ex As Exception
             Dim st As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4698), MsgBoxStyle.OkOnly, Nothing)
