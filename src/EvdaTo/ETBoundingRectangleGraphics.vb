@@ -238,7 +238,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
     Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
 
         Dim bResult As Boolean
-        Dim i_Meters As Integer
+        Dim featureCount As Integer
         Dim pIActiveView As ESRI.ArcGIS.Carto.IActiveView
         Dim pBoundEnvelope As ESRI.ArcGIS.Geometry.IEnvelope
         Dim pFeatureClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
@@ -307,8 +307,8 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
             ' A result of zero or less ends the click before any selection is made. A positive
             ' value is passed unchanged to ET_BoundingRectangleGraphics.
-            i_Meters = GeoHelper.CountFeatures(pBoundEnvelope, pFeatureClass, pSpaRef, ResourceStrings.GetString(266))
-            If i_Meters <= 0 Then
+            featureCount = GeoHelper.CountFeatures(pBoundEnvelope, pFeatureClass, pSpaRef, ResourceStrings.GetString(266))
+            If featureCount <= 0 Then
                 Exit Sub
             End If
 
@@ -322,7 +322,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
             pcursor2 = New MouseCursor
             pcursor2.SetCursor(2)
 
-            bResult = MapSession.GenFunRunner.ET_BoundingRectangleGraphics(pFeatureCursor, ET_Path_Buffer, i_Meters, CType(MapSession.MxApplication, AppRef))
+            bResult = MapSession.GenFunRunner.ET_BoundingRectangleGraphics(pFeatureCursor, ET_Path_Buffer, featureCount, CType(MapSession.MxApplication, AppRef))
         Catch ex As Exception
             Dim n As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(1275), MsgBoxStyle.OkOnly)
 

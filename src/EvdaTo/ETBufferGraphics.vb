@@ -227,7 +227,7 @@ Public NotInheritable Class ETBufferGraphics
         Dim pGraphicsDataSpatialRef As ISpatialReference
         Dim pInvalidArea As IInvalidArea
         Dim strGraphicsDataFeatureClassName, strEditGraphicsSelValue As String
-        Dim lGraphicsBufferSelID As Integer
+        Dim featureCount As Integer
         Dim pCurrentApp As IApplication
         Dim bBuffered As Boolean
         Dim pGraphicsGeoDataset As IGeoDataset
@@ -279,10 +279,10 @@ Public NotInheritable Class ETBufferGraphics
             pEnvelope.SpatialReference = pEditMap.SpatialReference ''Input the Spatial Reference
             pEnvelope.Project(pGraphicsDataSpatialRef)
 
-            lGraphicsBufferSelID = GeoHelper.CountFeatures(pEnvelope, pDataFeatureClass,
+            featureCount = GeoHelper.CountFeatures(pEnvelope, pDataFeatureClass,
                                                                                 pGraphicsDataSpatialRef, cConst.ET_csFeatureClass)
             ' A result of zero or less ends the drag silently, without buffering.
-            If lGraphicsBufferSelID <= 0 Then
+            If featureCount <= 0 Then
                 Exit Sub
             End If
 
@@ -295,7 +295,7 @@ Public NotInheritable Class ETBufferGraphics
             pMouseCursor.SetCursor(2)
 
             ' Uses the last accepted distance; until one is accepted it is the Double default 0.
-            bBuffered = MapSession.GenFunRunner.ET_BufferGraphics(pFeatureCursor, strEditGraphicsSelValue, lGraphicsBufferSelID,
+            bBuffered = MapSession.GenFunRunner.ET_BufferGraphics(pFeatureCursor, strEditGraphicsSelValue, featureCount,
                                                        m_DefaultBufferValue, CType(MapSession.MxApplication, AppRef))
 
         Catch ex As Exception

@@ -202,7 +202,7 @@ Public NotInheritable Class ETChamferAll
     Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
         Dim ReturnValue As Boolean
         Dim theCutoffPoint As Double
-        Dim pMatchedFC As Integer
+        Dim featureCount As Integer
         Dim pActView As IActiveView
         Dim pEditLayers As IEditLayers
         Dim axh As IEditor
@@ -265,11 +265,11 @@ Public NotInheritable Class ETChamferAll
             pbSearchGeom.SpatialReference = prjSR1
             pbSearchGeom.Project(pbSR)
 
-            pMatchedFC = GeoHelper.CountFeatures(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266))
+            featureCount = GeoHelper.CountFeatures(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266))
 
             ' Only a result of exactly 1 goes on. Any other value beeps and exits before an edit
             ' operation is started.
-            If pMatchedFC <> 1 Then
+            If featureCount <> 1 Then
                 Beep()
                 Exit Sub
             End If

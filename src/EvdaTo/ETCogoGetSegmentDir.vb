@@ -189,7 +189,7 @@ Namespace EvdaTo
         ''' </summary>
         Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
             Dim bResult As Boolean
-            Dim pPro As Integer
+            Dim featureCount As Integer
             Dim pActiveView As IActiveView
             Dim editEvent As ESRI.ArcGIS.Editor.IEditLayers
             Dim pEditor As IEditor
@@ -245,11 +245,11 @@ Namespace EvdaTo
                 pEnv.SpatialReference = pSRef
                 pEnv.Project(pSpaRef)
 
-                pPro = GeoHelper.CountFeatures(pEnv, pFeatClass, pSpaRef, ResourceStrings.GetString(266))
+                featureCount = GeoHelper.CountFeatures(pEnv, pFeatClass, pSpaRef, ResourceStrings.GetString(266))
 
                 ' Exactly one feature must fall inside the tolerance box. With none, or several
                 ' where the click would be ambiguous, the tool only beeps and reports nothing.
-                If pPro <> 1 Then
+                If featureCount <> 1 Then
                     Beep()
                     Exit Sub
                 End If

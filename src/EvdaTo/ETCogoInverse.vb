@@ -232,7 +232,7 @@ Namespace EvdaTo
             Dim oRubberBand As IRubberBand
             Dim FeatureCursor As IFeatureCursor = Nothing
             Dim iNumberOfFeatures As Double
-            Dim iStatus As Integer
+            Dim featureCount As Integer
             Dim app As ESRI.ArcGIS.Framework.IApplication
             Dim msg, Units As String
             Dim iSaveLinPrec As Short
@@ -265,9 +265,9 @@ Namespace EvdaTo
                 pEnvelope.SpatialReference = p_Map.SpatialReference
                 pEnvelope.Project(pModelFeatureSpatialReference)
 
-                iStatus = GeoHelper.CountFeatures(pEnvelope, pCurrentFeatureClass, pModelFeatureSpatialReference, ResourceStrings.ReadString(266))
-                ' A zero status ends the click before any edit operation is started.
-                If iStatus = 0 Then Exit Sub
+                featureCount = GeoHelper.CountFeatures(pEnvelope, pCurrentFeatureClass, pModelFeatureSpatialReference, ResourceStrings.ReadString(266))
+                ' A zero featureCount ends the click before any edit operation is started.
+                If featureCount = 0 Then Exit Sub
                 myInvalidArea = New InvalidArea
                 myInvalidArea.Display = Me.m_editor.Display
 
@@ -299,7 +299,7 @@ Namespace EvdaTo
                 pApp = CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef)
 
 
-                exit_flag = MapSession.GenFunRunner.ET_CogoInverse(pCurrentLayer, FeatureCursor, iStatus, myInvalidArea, pModelFeatureSpatialReference, _
+                exit_flag = MapSession.GenFunRunner.ET_CogoInverse(pCurrentLayer, FeatureCursor, featureCount, myInvalidArea, pModelFeatureSpatialReference, _
                                             iSaveLinPrec, iSaveAngPrec, msg, Units, pApp)
 
                 myInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)

@@ -285,7 +285,7 @@ Public NotInheritable Class ETDeleteVerices
         Dim pFeatureLayer As IFeatureLayer 'FeatureLayer
         Dim pFeatureClass As IFeatureClass 'FeatureClass
         Dim pGeoDataset As IGeoDataset
-        Dim lGeoType As Integer '几何类型
+        Dim featureCount As Integer '要素数量
         Dim pSpatialReference As ISpatialReference '空间参考系
         Dim pTilteFeatureCursor As IFeatureCursor = Nothing
         Dim pRubberEnv As IRubberBand
@@ -335,14 +335,14 @@ Public NotInheritable Class ETDeleteVerices
             ' reference gives Project a source, so the next line can bring it into the feature
             ' class's coordinates.
             pDataEnv.SpatialReference = pMap.SpatialReference
-            ' The geometry type and the feature query below rely on the envelope being in the
+            ' The feature count and the feature query below rely on the envelope being in the
             ' feature class's coordinates.
             pDataEnv.Project(pSpatialReference)
 
-            lGeoType = GeoHelper.CountFeatures(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"))
+            featureCount = GeoHelper.CountFeatures(pDataEnv, pFeatureClass, pSpatialReference, RenveTiaLanguage102.GetLanguageInfo("ET_SYS"))
 
-            ' A geometry type of 0 ends the click without touching any data.
-            If lGeoType = 0 Then
+            ' A feature count of 0 ends the click without touching any data.
+            If featureCount = 0 Then
                 Exit Sub
             End If
             pAreaGeometry = pDataEnv
@@ -352,7 +352,7 @@ Public NotInheritable Class ETDeleteVerices
             pInvalidArea.Display = pEditor.Display
 
             ' The edit operation starts only after every early exit above, so cancelling the drag
-            ' or getting a geometry type of 0 leaves no open operation. Everything between here
+            ' or getting a feature count of 0 leaves no open operation. Everything between here
             ' and StopOperation becomes a single undo step.
             pEditor.StartOperation()
             bOperStarted = True
@@ -363,7 +363,7 @@ Public NotInheritable Class ETDeleteVerices
             pMouseCursor.SetCursor(2)
 
 
-            bSuccess = MapSession.GenFunRunner.ET_DeleteMultiVertices(pFeatureLayer, pTilteFeatureCursor, pDataEnv, lGeoType, pInvalidArea, MapSession.MxApplication)
+            bSuccess = MapSession.GenFunRunner.ET_DeleteMultiVertices(pFeatureLayer, pTilteFeatureCursor, pDataEnv, featureCount, pInvalidArea, MapSession.MxApplication)
             ' Redraws every screen cache so that removed vertices vanish from all drawing layers,
             ' not only the geometry cache.
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))

@@ -624,7 +624,7 @@ Public NotInheritable Class ETDrawCircle
         Dim dblDen2 As Double
 
         Dim DenType As Boolean
-        Dim intGeomCode As Integer
+        Dim featureCount As Integer
 
         Dim pApp As IApplication
         Dim pMxDoc As IMxDocument = Nothing
@@ -764,7 +764,7 @@ Public NotInheritable Class ETDrawCircle
             pTopOp.IsKnownSimple = False
             pTopOp.Simplify()
 
-            intGeomCode = GeoHelper.CountFeatures(pPolygon, pFeatureClass, pSpatialRef, ResourceStrings.GetString(266))
+            featureCount = GeoHelper.CountFeatures(pPolygon, pFeatureClass, pSpatialRef, ResourceStrings.GetString(266))
 
             ' StartOperation and StopOperation wrap the single add so it forms one edit operation
             ' for undo and redo.
@@ -777,7 +777,7 @@ Public NotInheritable Class ETDrawCircle
                 CreateCircleFeature = MapSession.GenFunRunner.ET_AddPolygonRun(pFeatureLayer, pPolygon, priority, pInvalidArea, MapSession.MxApplication)
 
             Else
-                CreateCircleFeature = MapSession.GenFunRunner.ET_PolygonAsPolylineRun(pFeatureLayer, pPolygon, pInvalidArea, intGeomCode, DenType, strGeometryAction, blnAddOverSO, MapSession.MxApplication)
+                CreateCircleFeature = MapSession.GenFunRunner.ET_PolygonAsPolylineRun(pFeatureLayer, pPolygon, pInvalidArea, featureCount, DenType, strGeometryAction, blnAddOverSO, MapSession.MxApplication)
 
             End If
 

@@ -208,7 +208,7 @@ Public NotInheritable Class ETDrawOverlaps
 
     Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
         Dim nEditState As Long
-        Dim lgFieldid As Integer
+        Dim featureCount As Integer
         Dim pActiveView As IActiveView
         Dim mEditLayers As IEditLayers
         Dim mEditor As IEditor
@@ -263,9 +263,9 @@ Public NotInheritable Class ETDrawOverlaps
             pEnvelope.SpatialReference = m_pMap.SpatialReference
             pEnvelope.Project(mSpaRefTarget)
 
-            lgFieldid = GeoHelper.CountFeatures(pEnvelope, mFeatureClass, mSpaRefTarget, ResourceStrings.GetString(266))
-            ' A field id of zero or below ends the tool silently with nothing drawn.
-            If lgFieldid <= 0 Then
+            featureCount = GeoHelper.CountFeatures(pEnvelope, mFeatureClass, mSpaRefTarget, ResourceStrings.GetString(266))
+            ' A feature count of zero or below ends the tool silently with nothing drawn.
+            If featureCount <= 0 Then
                 Return
             End If
 
@@ -349,13 +349,13 @@ Public NotInheritable Class ETDrawOverlaps
                     Dim lfVerification As Double
                     lfVerification = 1.0E-50
                     If Not MapSession.GenFunRunner.ET_DrawOverlaps_Topo(mFeatureLayer, pEnvelope, lfVerification, ResourceStrings.GetString(26474), pLineFillSymbol, CType(MapSession.MxApplication, AppRef)) Then
-                        Call MapSession.GenFunRunner.ET_DrawOverlaps(mFeatureLayer, lgFieldid, pInvalidArea, pEnvelope, pLineFillSymbol, CType(MapSession.MxApplication, AppRef))
+                        Call MapSession.GenFunRunner.ET_DrawOverlaps(mFeatureLayer, featureCount, pInvalidArea, pEnvelope, pLineFillSymbol, CType(MapSession.MxApplication, AppRef))
                     End If
                 Else
-                    Call MapSession.GenFunRunner.ET_DrawOverlaps(mFeatureLayer, lgFieldid, pInvalidArea, pEnvelope, pLineFillSymbol, CType(MapSession.MxApplication, AppRef))
+                    Call MapSession.GenFunRunner.ET_DrawOverlaps(mFeatureLayer, featureCount, pInvalidArea, pEnvelope, pLineFillSymbol, CType(MapSession.MxApplication, AppRef))
                 End If
             Else
-                Call MapSession.GenFunRunner.ET_DrawOverlaps(mFeatureLayer, lgFieldid, pInvalidArea, pEnvelope, pLineFillSymbol, CType(MapSession.MxApplication, AppRef))
+                Call MapSession.GenFunRunner.ET_DrawOverlaps(mFeatureLayer, featureCount, pInvalidArea, pEnvelope, pLineFillSymbol, CType(MapSession.MxApplication, AppRef))
             End If
 
         Catch ex As Exception

@@ -486,7 +486,7 @@ Public NotInheritable Class ETDrawPieSegment
         Dim Priority As Long
         Dim dblDenseTol1, dblDenseTol2 As Double
         Dim rtnValue As Boolean
-        Dim PolygonTest As Integer
+        Dim featureCount As Integer
         Dim pEditLayers As IEditLayers
         Dim pFeatureClass As IFeatureClass
         Dim pFLayer As IFeatureLayer
@@ -571,7 +571,7 @@ Public NotInheritable Class ETDrawPieSegment
             pTopo.Simplify()
 
             ' Computed before the edit operation starts and passed only to the polyline run.
-            PolygonTest = GeoHelper.CountFeatures(pCurve, pFeatureClass, pSpatialRef, ResourceStrings.GetResourceString(266))
+            featureCount = GeoHelper.CountFeatures(pCurve, pFeatureClass, pSpatialRef, ResourceStrings.GetResourceString(266))
 
             ' Both run calls sit in one edit operation, so a single undo removes the whole pie
             ' segment.
@@ -589,7 +589,7 @@ Public NotInheritable Class ETDrawPieSegment
                 pArea = pCurve
                 pRunAppRef = MapSession.MxApplication
                 rtnValue = MapSession.GenFunRunner.ET_PolygonAsPolylineRun(pFLayer, pArea, _
-                    pInvalidArea, PolygonTest, bPolylineIsArea, OpStr, _
+                    pInvalidArea, featureCount, bPolylineIsArea, OpStr, _
                     bAddressOver, pRunAppRef)
             End If
 

@@ -541,7 +541,7 @@ Namespace EvdaTo
             Dim lCntr As Integer
             Dim pPoint As IPoint
             Dim bAddressOverlap As Boolean
-            Dim iPolyId As Integer
+            Dim featureCount As Integer
             Dim sUniqueVtx As String
             Dim lstVtx As List(Of String) = Nothing
             Dim pPolygon As IPolygon
@@ -679,12 +679,12 @@ Namespace EvdaTo
                             bSuccess = MapSession.GenFunRunner.ET_AddPolygonRun(pFLayer, pPolygon, DensifyPts, pInvalidArea, pAppRef)
                         Else
                             bAddressOverlap = SettingsAccessor.Settings.AddressOver
-                            ' The id of the polygon that the new line overlaps is looked up before
+                            ' The number of features that the new line meets is counted before
                             ' the line is added and passed to ET_AddPolyline.
-                            iPolyId = GeoHelper.CountFeatures(pMGeometry, pFeatureClass, pSRS, ResourceStrings.GetString(266)) 'find id of overlapping polygon
+                            featureCount = GeoHelper.CountFeatures(pMGeometry, pFeatureClass, pSRS, ResourceStrings.GetString(266)) 'count features the line meets
                             pPolyline = CType(pMGeometry, IPolyline)
                             pAppRef = CType(MapSession.MxApplication, AppRef)
-                            bSuccess = MapSession.GenFunRunner.ET_AddPolyline(pFLayer, pPolyline, pInvalidArea, iPolyId, bPolyline, sOpName, bAddressOverlap, pAppRef)
+                            bSuccess = MapSession.GenFunRunner.ET_AddPolyline(pFLayer, pPolyline, pInvalidArea, featureCount, bPolyline, sOpName, bAddressOverlap, pAppRef)
                         End If
 
                         pgetEditor.StopOperation(ResourceStrings.GetString(40602))

@@ -209,7 +209,7 @@ Public NotInheritable Class ETInsertVertex
     Public Overloads Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
         Dim mRes As Boolean
         Dim m_fuzzy As Double
-        Dim mes As Integer
+        Dim featureCount As Integer
         Dim pActiveView As IActiveView
         Dim pClsEditor As IEditLayers
         Dim pEditor As IEditor
@@ -276,9 +276,9 @@ Public NotInheritable Class ETInsertVertex
             ' call must stay before the point is projected.
             m_fuzzy = MapHelpers.ET_GSR(pMapPoint, m_fuzzy, pSpatialReference, sRef)
             pGeometry.Project(pSpatialReference)
-            ' mes is the number of features in the search square. For polygons, 1 means a single
+            ' featureCount is the number of features in the search square. For polygons, 1 means a single
             ' polygon and 2 means a boundary shared by two polygons.
-            mes = GeoHelper.CountFeatures(pGeometry, pFeatureClass, pSpatialReference, ResourceStrings.LoadResString(266))
+            featureCount = GeoHelper.CountFeatures(pGeometry, pFeatureClass, pSpatialReference, ResourceStrings.LoadResString(266))
 
             pMapPoint.SpatialReference = sRef
             ' After this, the click point is in the layer's spatial reference, the same system as
@@ -305,14 +305,14 @@ Public NotInheritable Class ETInsertVertex
                 ' starts. ShapeCopy means the boundary is built from a copy, so the stored shape
                 ' is not changed by this test.
                 If pProximityOperator.ReturnDistance(pMapPoint) > m_dSearchTol Then Exit Sub
-                If mes = 1 Then
+                If featureCount = 1 Then
                     m_bSearch = False
                     m_pEditor.StartOperation()
                     mOpStarted = True
                     Dim mcRun As TGTEGenFunRun = MapSession.GenFunRunner
                     pAppRef = MapSession.MxApplication
                     mRes = mcRun.ET_InsertVertexRun(pFeatureCursor, pFeatureLayer, pFeature, pMapPoint, m_dSearchTol, pInvArea, pInputPoint, m_bSearch, pAppRef)
-                ElseIf mes = 2 Then
+                ElseIf featureCount = 2 Then
                     m_bSearch = False
                     m_pEditor.StartOperation()
                     mOpStarted = True
@@ -337,7 +337,7 @@ Public NotInheritable Class ETInsertVertex
             ElseIf pFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
                 ' Lines are edited only when exactly one feature is under the click. Any other
                 ' count exits without editing.
-                If mes = 1 Then
+                If featureCount = 1 Then
                     m_bSearch = False
                     m_pEditor.StartOperation()
                     mOpStarted = True

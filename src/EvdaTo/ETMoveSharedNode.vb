@@ -293,7 +293,7 @@ Public NotInheritable Class ETMoveSharedNode
         Dim gds As IGeoDataset
         Dim pSpatialReference As ISpatialReference
         Dim moveFCur As IFeatureCursor = Nothing
-        Dim originFound As Integer
+        Dim featureCount As Integer
         Dim success As Boolean
         Dim anchorPts As IPointCollection
 
@@ -336,13 +336,13 @@ Public NotInheritable Class ETMoveSharedNode
             ' class's spatial reference, so the queries compare against coordinates as they are
             ' stored.
             searchgeom.Project(pSpatialReference)
-            originFound = GeoHelper.CountFeatures(searchgeom, fc, pSpatialReference, ResourceStrings.GetString(266))
+            featureCount = GeoHelper.CountFeatures(searchgeom, fc, pSpatialReference, ResourceStrings.GetString(266))
 
 
 
             ' A result of 0 means no node was found near the click. The anchor and drag state are
             ' cleared, and the view is refreshed to remove any leftover marker.
-            If originFound = 0 Then
+            If featureCount = 0 Then
                 m_anchorpoint = Nothing
                 tempanchorexists = False
                 m_dragging = False

@@ -321,13 +321,13 @@ Public NotInheritable Class ETOffsetDouble
             pEnv.Project(pTransformedProjectSP)
 
 
-            Dim twoLayers As Integer = 0
+            Dim featureCount As Integer = 0
 
             'Determine selected objects that lie within the provided extent.
-            twoLayers = GeoHelper.CountFeatures(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266))
+            featureCount = GeoHelper.CountFeatures(pEnv, pFC, pTransformedProjectSP, ResourceStrings.GetString(266))
             ' Leaving before StartOperation means an empty selection never creates an empty edit
             ' operation on the undo stack.
-            If twoLayers <= 0 Then Exit Sub
+            If featureCount <= 0 Then Exit Sub
 
 
             pArea = pEnv
@@ -352,7 +352,7 @@ Public NotInheritable Class ETOffsetDouble
             CmyMouseCursor.SetCursor(2)
 
             pAppRef = MapSession.MxApplication
-            bResult = MapSession.GenFunRunner.ET_OffsetDouble(pFC, pFeatCursor, twoLayers, intAlongDistinct, dblOffset, bIsEsaretli, pInvArea, pTransformedProjectSP, pMap_Sp, pAppRef)
+            bResult = MapSession.GenFunRunner.ET_OffsetDouble(pFC, pFeatCursor, featureCount, intAlongDistinct, dblOffset, bIsEsaretli, pInvArea, pTransformedProjectSP, pMap_Sp, pAppRef)
             ' Invalidates every screen cache over the area collected during the offset, so the new
             ' features are redrawn.
             pInvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))

@@ -222,7 +222,7 @@ Public NotInheritable Class ETQuickDelete
         Dim theGeodataset As IGeoDataset
         Dim FCSpatialReference As ISpatialReference
         Dim invalidArea As IInvalidArea
-        Dim radius As Integer
+        Dim featureCount As Integer
         Dim displayRB As IRubberBand
         Dim displayMessage As Boolean
         Dim ArcApp As IApplication
@@ -284,10 +284,10 @@ Public NotInheritable Class ETQuickDelete
 
             ' A count of 0 exits before StartOperation, so an empty drag leaves nothing on the
             ' undo stack. The count is also passed to ET_QuickDelete.
-            radius = GeoHelper.CountFeatures(searchEnvelope, sourceFC, FCSpatialReference, workingmode)
+            featureCount = GeoHelper.CountFeatures(searchEnvelope, sourceFC, FCSpatialReference, workingmode)
 
             'checking if value is given back
-            If radius = 0 Then Exit Sub
+            If featureCount = 0 Then Exit Sub
             Area = DirectCast(searchEnvelope, IArea)
 
             'Invalid area for output
@@ -309,10 +309,10 @@ Public NotInheritable Class ETQuickDelete
 
             'Check for kind of datasource
             If GeoHelper.GetDataSourceType(sourceFC) = ResourceStrings.GetString(19909) Then
-                myRes = MapSession.GenFunRunner.ET_QuickDelete(selGeoFeat, radius, invalidArea, _
+                myRes = MapSession.GenFunRunner.ET_QuickDelete(selGeoFeat, featureCount, invalidArea, _
                                         ResourceStrings.GetString(19909), CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
             Else
-                myRes = MapSession.GenFunRunner.ET_QuickDelete(selGeoFeat, radius, invalidArea, _
+                myRes = MapSession.GenFunRunner.ET_QuickDelete(selGeoFeat, featureCount, invalidArea, _
                     ResourceStrings.GetString(47131), CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
             End If
 

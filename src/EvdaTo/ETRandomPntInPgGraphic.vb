@@ -274,7 +274,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
         Dim pSpatialReference As ISpatialReference
         Dim pMouseCursor As IMouseCursor
         Dim pArea As IArea
-        Dim lngpolyID As Integer
+        Dim featureCount As Integer
         Dim pAppRef As AppRef
 
         Dim sLineName As String
@@ -326,9 +326,9 @@ Public NotInheritable Class ETRandomPntInPgGraphic
             ' The count is taken before opening the cursor, so the external routine only runs when
             ' at least one polygon lies in the dragged rectangle. It receives this count along
             ' with the cursor.
-            lngpolyID = GeoHelper.CountFeatures(pNewEnvelope, pPointFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
+            featureCount = GeoHelper.CountFeatures(pNewEnvelope, pPointFeatureClass, pSpatialReference, ResourceStrings.GetString(266))
 
-            If lngpolyID <= 0 Then Exit Sub
+            If featureCount <= 0 Then Exit Sub
 
             pArea = CType(pNewEnvelope, IArea)
 
@@ -340,7 +340,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
             pAppRef = CType(MapSession.MxApplication, AppRef)
             ' nTargets is 0 until set on click or with the S key, so the routine may be called
             ' with 0 points.
-            boolArcSDE = MapSession.GenFunRunner.ET_RandomGraphicsPg(pPointFeatureCursor, sDisplayText, lngpolyID, nTargets, pAppRef)
+            boolArcSDE = MapSession.GenFunRunner.ET_RandomGraphicsPg(pPointFeatureCursor, sDisplayText, featureCount, nTargets, pAppRef)
 
         Catch
             Dim msg As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) + CStr(Err.Number) + ResourceStrings.GetString(352) + Err.Description + ResourceStrings.GetString(357) + Err.Source + ResourceStrings.GetString(1275))

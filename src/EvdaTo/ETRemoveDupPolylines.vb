@@ -235,7 +235,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
 
 
-        Dim FieldValue As Integer
+        Dim featureCount As Integer
         Dim mFact As Double
         Dim FeatText As IFeatureClass
         Dim LyrFeatureLayer As IFeatureLayer
@@ -298,9 +298,9 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' Project so the conversion to the layer's reference has a source.
             new_Env.SpatialReference = pMap.SpatialReference
             new_Env.Project(pSrc)
-            FieldValue = GeoHelper.CountFeatures(new_Env, FeatText, pSrc, GF_DB_ID)
+            featureCount = GeoHelper.CountFeatures(new_Env, FeatText, pSrc, GF_DB_ID)
             ' A result of zero or less ends the click before any edit operation is started.
-            If FieldValue <= 0 Then Exit Sub
+            If featureCount <= 0 Then Exit Sub
             pArea = new_Env
 
             ' Converts the tolerance between the layer's and the map's spatial references, using
@@ -322,7 +322,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             pMouseCursor.SetCursor(2)
 
             Dim is_removed As Boolean
-            is_removed = MapSession.GenFunRunner.ET_RemoveDupPolylines(FeatText, pCursor, FieldValue, pInvalidArea, CType(MapSession.MxApplication, AppRef))
+            is_removed = MapSession.GenFunRunner.ET_RemoveDupPolylines(FeatText, pCursor, featureCount, pInvalidArea, CType(MapSession.MxApplication, AppRef))
 
             ' Redraws the areas collected during removal across all screen caches, before the
             ' operation is closed.

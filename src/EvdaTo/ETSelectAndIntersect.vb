@@ -240,7 +240,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
         Dim pMouseCursor As IMouseCursor
         Dim bAddressOver As Boolean
         Dim dFangAbstand As Double
-        Dim TableID As Integer
+        Dim featureCount As Integer
         Dim pApp As IApplication
         Dim pAppRef As AppRef
         Dim blnBreak As Boolean
@@ -295,13 +295,13 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
             ' the search below expect.
             pEnv.Project(psr)
 
-            'TableID reicht somit schon für die Intersecttabelle 
+            'featureCount reicht somit schon für die Intersecttabelle 
             '(muss zusammen mit dem ersten WhereClause verwendet werden)
-            TableID = GeoHelper.CountFeatures(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266))
+            featureCount = GeoHelper.CountFeatures(pEnv, pFeatClass, psr, ResourceStrings.TextStr(266))
 
             ' Leaving here happens before StartOperation, so no empty operation is left on the
             ' undo stack.
-            If TableID <= 0 Then
+            If featureCount <= 0 Then
                 Exit Sub
             End If
             Dim pArea2ETArea As IArea
@@ -330,7 +330,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
             pAppRef = CType(MapSession.MxApplication, AppRef)
             ' The runner is created once, at the start of this method, and reused on later clicks;
             ' it receives the cursor that is released in Finally.
-            blnBreak = MapSession.GenFunRunner.ET_SelectAndIntersectRun(pFeatLayer, pFcursor, TableID, pInvalidArea, _
+            blnBreak = MapSession.GenFunRunner.ET_SelectAndIntersectRun(pFeatLayer, pFcursor, featureCount, pInvalidArea, _
                                                                   dFangAbstand, bAddressOver, pAppRef)
 
             ' Invalidating all screen caches redraws the changed features before the operation is

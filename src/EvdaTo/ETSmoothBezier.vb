@@ -224,7 +224,7 @@ Public NotInheritable Class ETSmoothBezier
     End Sub
 
     Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
-        Dim fSet As Integer
+        Dim featureCount As Integer
         Dim pMxDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing
         Dim pFeatureLayer As IFeatureLayer
@@ -316,8 +316,8 @@ Public NotInheritable Class ETSmoothBezier
 
             ' A count of zero or less ends the click before StartOperation, so no edit operation
             ' is opened. The count is also passed on to ET_SmoothRun.
-            fSet = GeoHelper.CountFeatures(pEnv, pFCls, pSpRef, ResourceStrings.GetString(266))
-            If fSet <= 0 Then
+            featureCount = GeoHelper.CountFeatures(pEnv, pFCls, pSpRef, ResourceStrings.GetString(266))
+            If featureCount <= 0 Then
                 Exit Sub
             End If
 
@@ -342,7 +342,7 @@ Public NotInheritable Class ETSmoothBezier
 
             pCursor = New ESRI.ArcGIS.Framework.MouseCursor
             pCursor.SetCursor(2)
-            bProcessed = MapSession.GenFunRunner.ET_SmoothRun(pFCls, pFCur, ResourceStrings.GetString(14816), intSmooth, 0, fSet, pInvalidArea, pSpRef, CType(MapSession.MxApplication, AppRef))
+            bProcessed = MapSession.GenFunRunner.ET_SmoothRun(pFCls, pFCur, ResourceStrings.GetString(14816), intSmooth, 0, featureCount, pInvalidArea, pSpRef, CType(MapSession.MxApplication, AppRef))
 
             ' pInvalidArea is handed to ET_SmoothRun, and its areas are redrawn here in all screen
             ' caches.

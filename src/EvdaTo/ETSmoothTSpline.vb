@@ -259,7 +259,7 @@ Namespace EvdaTo
         Public Overrides Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
 
             Dim rvboll As Boolean
-            Dim faces As Integer
+            Dim featureCount As Integer
             Dim pActiveView2 As IActiveView
             Dim pEditLayers As ESRI.ArcGIS.Editor.IEditLayers
             Dim pEditor As ESRI.ArcGIS.Editor.IEditor
@@ -357,9 +357,9 @@ Namespace EvdaTo
 
                 ' Counting first lets an empty rectangle leave before StartOperation, so no empty
                 ' edit operation is created. The count is also handed to the smoothing run.
-                faces = GeoHelper.CountFeatures(pEnvelope4T, pGFeatureClass3, pSpacR2, ResourceStrings.GetETString(266))
+                featureCount = GeoHelper.CountFeatures(pEnvelope4T, pGFeatureClass3, pSpacR2, ResourceStrings.GetETString(266))
 
-                If faces <= 0 Then Exit Sub
+                If featureCount <= 0 Then Exit Sub
 
                 pArea = pEnvelope4T
 
@@ -385,7 +385,7 @@ Namespace EvdaTo
                 pMouseCursor.SetCursor(2)
 
                 rvboll = MapSession.GenFunRunner.ET_SmoothRun(pGFeatureClass3, pGFeatureCursor4, ResourceStrings.GetETString(15297), _
-                                            SmoothFlatness, SmoothTension, faces, pDelAreaT, pSpacR2, MapSession.MxApplication)
+                                            SmoothFlatness, SmoothTension, featureCount, pDelAreaT, pSpacR2, MapSession.MxApplication)
 
                 ' The area collected in pDelAreaT during smoothing is invalidated before the
                 ' operation is closed, so the changed polygons are redrawn.

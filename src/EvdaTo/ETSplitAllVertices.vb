@@ -229,7 +229,7 @@ Namespace EvdaTo
             REM the filter is file geodatbase features only.
             Dim blnResult As Boolean
             Dim dbSearchTol As Double
-            Dim iWhat As Integer
+            Dim featureCount As Integer
             Dim pView As IActiveView
             Dim pEditLayers As IEditLayers
             Dim pEditor As IEditor
@@ -297,11 +297,11 @@ Namespace EvdaTo
 
                 REM Search feature within this tolerance
                 pOriEnvelope.Project(pSpatialReference)
-                iWhat = GeoHelper.CountFeatures(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266))
+                featureCount = GeoHelper.CountFeatures(pOriEnvelope, pFeatureClass, pSpatialReference, ResourceStrings.GetLangStr(266))
                 ' Exactly one feature must lie in the search box; with none or several the click
                 ' only beeps. The check runs before StartOperation, so this exit leaves no edit
                 ' operation open.
-                If iWhat <> 1 Then
+                If featureCount <> 1 Then
                     Beep()
                     m_bDrawing = False
                     Exit Sub
