@@ -96,7 +96,7 @@ Public NotInheritable Class ETBuildPolygons
     End Sub
 
     ''' <summary>
-    ''' Returns the cached flag only. In this file it is written only by ETchangedDataSetting and
+    ''' Returns the cached flag only. In this file it is written only by m_pEditorEvents_OnStopEditing and
     ''' ETchangedDataStart, so the command stays disabled until one of them sets it.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
@@ -104,7 +104,7 @@ Public NotInheritable Class ETBuildPolygons
             Enabled = m_bEnabled
         End Get
     End Property
-    Private Sub ETchangedDataSetting() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.CheckLicense(cConst.csOutLinkerActivatedIsSet, False, False)
         Catch
@@ -112,7 +112,7 @@ Public NotInheritable Class ETBuildPolygons
             MsgBox(cConst.csErr & Err.Number & cConst.csErrDes & Err.Description & cConst.csErrSours & Err.Source & cConst.csFailOutLinkerData)
             Exit Sub
         End Try
-    End Sub ''ETchangedDataSetting
+    End Sub ''m_pEditorEvents_OnStopEditing
 
     Private Sub ETchangedDataStart() Handles m_pEditorEvents.OnStartEditing
         Try

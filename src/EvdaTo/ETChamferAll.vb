@@ -120,7 +120,7 @@ Public NotInheritable Class ETChamferAll
     End Property
 
 #Region "DrawReferenceBox"
-    Private Sub DrawReferenceBox() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             bMatched = GeoHelper.da(ResourceStrings.atr(4537))
         Catch ex As Exception
@@ -131,7 +131,7 @@ Public NotInheritable Class ETChamferAll
     End Sub
 #End Region
 #Region "ClearReferenceBox"
-    Private Sub ClearReferenceBox() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             bMatched = GeoHelper.da(ResourceStrings.atr(4537))
         Catch ex As Exception

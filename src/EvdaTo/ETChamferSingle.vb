@@ -148,7 +148,7 @@ Public NotInheritable Class ETChamferSingle
         End Get
     End Property
 
-    Private Sub OnPropertyChange() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.IsAuthorized(ResourceStrings.GetString(4537))
 

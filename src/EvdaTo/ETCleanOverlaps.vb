@@ -154,7 +154,7 @@ Namespace EvdaTo
         ''' <summary>
         ''' Same registry read, but on error m_IsEnabled keeps its previous value.
         ''' </summary>
-        Private Sub CheckIfEditingStarted2() Handles m_pEditorEvents.OnStopEditing
+        Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
             Try
                 m_IsEnabled = GeoHelper.ETGetRegistryKey(ResourceStrings.GetString(2053), False, False)
             Catch ex As Exception

@@ -119,7 +119,7 @@ Namespace EvdaTo
                 Reply = MsgBox(ResourceStrings.GetString(339) + CStr(Err.Number) + ResourceStrings.GetString(352) + Err.Description + ResourceStrings.GetString(357) + Err.Source + ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly)
             End Try
         End Sub
-        Private Sub CheckIfEditingStarted2() Handles m_pEditorEvents.OnStopEditing
+        Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
             Try
                 ' On error m_IsEnabled keeps its previous value.
                 m_IsEnabled = GeoHelper.ETGetRegistryKey(ResourceStrings.GetString(2053), False, False)

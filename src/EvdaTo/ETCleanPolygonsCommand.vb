@@ -121,7 +121,7 @@ Public NotInheritable Class ETCleanPolygonsCommand
     End Get
   End Property
 
-  Private Sub CheckSelected() Handles m_pEditorEvents.OnStartEditing
+  Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
     Try
       m_pEnabled = CheckLicense(GetString(2053))
@@ -132,12 +132,12 @@ Public NotInheritable Class ETCleanPolygonsCommand
     End Try
   End Sub
 
-  Private Sub CheckToolbar() Handles m_pEditorEvents.OnStopEditing
+  Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
 
     Try
       m_pEnabled = CheckLicense(GetString(2053), False, False)
     Catch
-      ' Unlike CheckSelected, a failure here leaves m_pEnabled as it was.
+      ' Unlike m_pEditorEvents_OnStartEditing, a failure here leaves m_pEnabled as it was.
       MsgBox(GetString(339) & Err.Number & GetString(352) & Err.Description & GetString(357) & Err.Source & GetString(4629))
     End Try
   End Sub

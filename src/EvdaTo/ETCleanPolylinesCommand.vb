@@ -119,7 +119,7 @@ Public NotInheritable Class ETCleanPolylinesCommand
     End Get
   End Property
 
-  Private Sub CheckSelected() Handles m_pEditorEvents.OnStartEditing
+  Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
     Try
       m_pEnabled = CheckLicense(GetString(3078))
@@ -130,7 +130,7 @@ Public NotInheritable Class ETCleanPolylinesCommand
     End Try
   End Sub
 
-  Private Sub CheckToolbar() Handles m_pEditorEvents.OnStopEditing
+  Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
     Try
       m_pEnabled = CheckLicense(GetString(3078), False, False)
     Catch

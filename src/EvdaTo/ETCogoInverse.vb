@@ -65,7 +65,7 @@ Namespace EvdaTo
         ''' </summary>
         Private WithEvents m_pEditorEvents As Editor
         ''' <summary>
-        ''' Only copydata and SDECopyData change this flag, so the tool stays disabled until one of
+        ''' Only m_pEditorEvents_OnStartEditing and m_pEditorEvents_OnStopEditing change this flag, so the tool stays disabled until one of
         ''' them runs.
         ''' </summary>
         Private m_pEnabled As Boolean
@@ -175,7 +175,7 @@ Namespace EvdaTo
         ''' <summary>
         ''' If the check fails, the tool is disabled before the error is shown.
         ''' </summary>
-        Private Sub copydata() Handles m_pEditorEvents.OnStartEditing
+        Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
             Try
                 m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 
@@ -188,9 +188,9 @@ Namespace EvdaTo
         End Sub
 
         ''' <summary>
-        ''' Unlike copydata, a failure here keeps the previous enabled value.
+        ''' Unlike m_pEditorEvents_OnStartEditing, a failure here keeps the previous enabled value.
         ''' </summary>
-        Private Sub SDECopyData() Handles m_pEditorEvents.OnStopEditing
+        Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
             Try
                 m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 

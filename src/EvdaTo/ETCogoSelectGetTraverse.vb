@@ -114,7 +114,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
 
     Private Sub ETCogoSelectGetTraverse_OnUpdateState() Handles m_pEditorEvents.OnStartEditing
         Try
-            ' A failed connection check disables the tool here, while the solution explorer
+            ' A failed connection check disables the tool here, while the stop-editing
             ' handler below keeps the previous state on failure.
             m_enbl = GeoHelper.SetConnection(ResourceStrings.GetETString(4537))
         Catch ex As Exception
@@ -124,7 +124,7 @@ Public NotInheritable Class ETCogoSelectGetTraverse
         End Try
     End Sub
 
-    Private Sub ETCogoSelectGetTraverse_OnSolutionExplorerChange() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_enbl = GeoHelper.SetConnection(ResourceStrings.GetETString(4537))
         Catch ex As Exception

@@ -125,7 +125,7 @@ Public NotInheritable Class ETCogoStart
     ''' so the next click builds a new one. On failure the command is disabled and the error is
     ''' reported.
     ''' </summary>
-    Private Sub CheckSentry() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Dim sRecord() As String
         Try
             CmdEnabled = GeoHelper.da(ResourceStrings.atr(4537))
@@ -142,10 +142,10 @@ Public NotInheritable Class ETCogoStart
         End Try
     End Sub
     ''' <summary>
-    ''' Same as CheckSentry, except that a failure leaves CmdEnabled unchanged and ends the message
+    ''' Same as m_pEditorEvents_OnStartEditing, except that a failure leaves CmdEnabled unchanged and ends the message
     ''' with a different resource string.
     ''' </summary>
-    Private Sub CheckSentry_1() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Dim sRecord() As String
         Try
             CmdEnabled = GeoHelper.da(ResourceStrings.atr(4537))

@@ -146,7 +146,7 @@ Namespace EvdaTo
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            ' ETbEdit is set only by the ETSetBoolValueEdit methods, so the tool stays disabled
+            ' ETbEdit is set only by the m_pEditorEvents handlers, so the tool stays disabled
             ' until one of them finds a selection.
             Return ETbEdit
         End Get
@@ -157,7 +157,7 @@ Namespace EvdaTo
     ''' Enables the tool only when the editor has a current layer with a feature class and at least
     ''' one selected feature.
     ''' </summary>
-    Private Sub ETSetBoolValueEdit_Copy() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Dim ETTmpEditLayer As ESRI.ArcGIS.Editor.IEditLayers
         Dim ETTmpFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim ETTmpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -194,7 +194,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub ETSetBoolValueEdit_Point() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Dim ETTmpEditLayer As ESRI.ArcGIS.Editor.IEditLayers
         Dim ETTmpFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim ETTmpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -228,7 +228,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub ETSetBoolValueEdit_Line() Handles m_pEditorEvents.OnSelectionChanged
+    Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
         Dim ETTmpEditLayer As ESRI.ArcGIS.Editor.IEditLayers
         Dim ETTmpFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim ETTmpFLayer As ESRI.ArcGIS.Carto.IFeatureLayer

@@ -196,7 +196,7 @@ Public NotInheritable Class ETDrawCircle
 
     End Sub
 
-    Private Sub UpdateOnResize() Handles m_pEditorEvents.OnCurrentLayerChanged
+    Private Sub m_pEditorEvents_OnCurrentLayerChanged() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_blnEnabled = GeoHelper.CheckLayerType(ResourceStrings.GetString(3078)) Or GeoHelper.CheckLayerTypeEx(ResourceStrings.GetString(2053), False, False)
             If m_blnEnabled = True Then

@@ -126,12 +126,12 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            ' Reflects only the last result of sets or sethighlight, and stays False until one of
+            ' Reflects only the last result of m_pEditorEvents_OnStartEditing or m_pEditorEvents_OnStopEditing, and stays False until one of
             ' them runs.
             Return m_EnableTool
         End Get
     End Property
-    Private Sub sets() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_EnableTool = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 
@@ -141,7 +141,7 @@ Public NotInheritable Class ETExtendPolyline : Inherits ESRI.ArcGIS.ADF.BaseClas
         End Try
     End Sub
 
-    Private Sub sethighlight() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_EnableTool = GeoHelper.CheckLicense(ResourceStrings.GetString(3078))
 

@@ -107,7 +107,7 @@ Public NotInheritable Class ETGeneralizeCommand
     End Sub
 
     ''' <summary>
-    ''' Returns the cached flag. Only RegisterEditorEvents and UnRegisterEditorEvents change it.
+    ''' Returns the cached flag. Only m_pEditorEvents_OnStartEditing and m_pEditorEvents_OnStopEditing change it.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
@@ -119,7 +119,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' Enables the command only while a feature layer is selected for editing. Any error disables
     ''' it and is reported.
     ''' </summary>
-    Private Sub RegisterEditorEvents() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537))
         Catch ex As Exception
@@ -133,9 +133,9 @@ Public NotInheritable Class ETGeneralizeCommand
     End Sub
 
     ''' <summary>
-    ''' Unlike RegisterEditorEvents, a failure here leaves the flag at its previous value.
+    ''' Unlike m_pEditorEvents_OnStartEditing, a failure here leaves the flag at its previous value.
     ''' </summary>
-    Private Sub UnRegisterEditorEvents() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_blEnabled = Support.GeoHelper.CheckLicense(Support.ResourceStrings.GetString(4537))
         Catch ex As Exception

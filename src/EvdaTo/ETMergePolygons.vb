@@ -123,7 +123,7 @@ Public NotInheritable Class ETMergePolygons
                     m_pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_pEditor, Editor)
                     ' The enabled state follows m_paused, which starts False, so the tool stays
-                    ' disabled until a pause or resume read sets it.
+                    ' disabled until a start- or stop-editing handler sets it.
                     MyBase.m_enabled = m_paused
                 Else
                     MyBase.m_enabled = False
@@ -139,7 +139,7 @@ Public NotInheritable Class ETMergePolygons
             Return m_paused
         End Get
     End Property
-    Private Sub m_pause_state() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             'paused
             m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
@@ -151,7 +151,7 @@ Public NotInheritable Class ETMergePolygons
                    Err.Source & ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly)
         End Try
     End Sub
-    Private Sub m_resume_state() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             'paused
             m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)

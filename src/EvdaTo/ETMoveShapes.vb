@@ -176,7 +176,7 @@ Public NotInheritable Class ETMoveShapes
         End Try
     End Sub
 
-    Private Sub F_Enable_Disable_Point() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
 
             m_enabled = False
@@ -207,7 +207,7 @@ Public NotInheritable Class ETMoveShapes
     End Sub
 
 
-    Private Sub F_Enable_Disable_Node() Handles m_pEditorEvents.OnSelectionChanged
+    Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
         Try
 
             m_enabled = False

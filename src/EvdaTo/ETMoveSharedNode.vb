@@ -153,7 +153,7 @@ Public NotInheritable Class ETMoveSharedNode
     End Sub
 
     ''' <summary>
-    ''' The tool is enabled only after the edit-operation handlers have set success.
+    ''' The tool is enabled only after the editor event handlers have set success.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
@@ -166,7 +166,7 @@ Public NotInheritable Class ETMoveSharedNode
     ''' Re-checks the edit session and the current layer's shape type. success enables the tool and
     ''' PolygonNode selects the polygon or polyline path. Any error disables the tool.
     ''' </summary>
-    Private Sub WhenEditOpLowered() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Dim edit As IEditLayers
         Dim fc As IFeatureClass
 
@@ -190,10 +190,10 @@ Public NotInheritable Class ETMoveSharedNode
         End Try
     End Sub
     ''' <summary>
-    ''' Performs the same check as WhenEditOpLowered. On an error it reports the problem but leaves
+    ''' Performs the same check as m_pEditorEvents_OnStartEditing. On an error it reports the problem but leaves
     ''' success unchanged.
     ''' </summary>
-    Private Sub WhenEditOpRaised() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Dim edit As IEditLayers
         Dim fc As IFeatureClass
 
@@ -570,7 +570,7 @@ Public NotInheritable Class ETMoveSharedNode
                 m_editor.StartOperation()
                 opOpen = True
 
-                ' PolygonNode is set from the current layer's shape type by the edit-operation
+                ' PolygonNode is set from the current layer's shape type by the editor event
                 ' handlers. A layer that is neither polyline nor polygon leaves the previous
                 ' value.
                 If PolygonNode = True Then

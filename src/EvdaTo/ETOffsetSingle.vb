@@ -125,7 +125,7 @@ Public NotInheritable Class ETOffsetSingle
         End Get
     End Property
 
-    Private Sub get_ExtDistUnit() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.get_EtGeoTool(ResourceStrings.GetString(3078))
         Catch
@@ -134,7 +134,7 @@ Public NotInheritable Class ETOffsetSingle
         End Try
     End Sub
 
-    Private Sub get_ActivViewContent() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.get_EtGeoTool(ResourceStrings.GetString(3078))
         Catch

@@ -128,7 +128,7 @@ Public NotInheritable Class ETRemoveDupPolylines
                     ' editor's events.
                     m_pEditorEvents = m_cEditor_Renamed
 
-                    ' m_bEnabled stays False until initStius or initStius1 sets it.
+                    ' m_bEnabled stays False until m_pEditorEvents_OnStartEditing or m_pEditorEvents_OnStopEditing sets it.
                     MyBase.m_enabled = m_bEnabled
                 Else
                     MyBase.m_enabled = False
@@ -146,12 +146,12 @@ Public NotInheritable Class ETRemoveDupPolylines
         End Get
     End Property
 
-    Private Sub initStius() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.ET_EdittingIsAllowed(TXT_REMOVE_DUP_POLYLINE_MSG)
 
         Catch d As Exception
-            ' If the check fails, the tool is disabled. initStius1 keeps the previous value
+            ' If the check fails, the tool is disabled. m_pEditorEvents_OnStopEditing keeps the previous value
             ' instead.
             m_bEnabled = False
             MsgBox(AN_ERRER & Err.Number & vbCrLf & AN_DES & Err.Description & vbCrLf & AN_IN & Err.Source & TXT_remove_dup_polylies_init & vbCrLf & CONTACT, MsgBoxStyle.OkOnly)
@@ -159,7 +159,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     End Sub
 
-    Private Sub initStius1() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.ET_EdittingIsAllowed(TXT_REMOVE_DUP_POLYLINE_MSG)
 

@@ -122,7 +122,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     End Property
 
 
-    Private Sub GetViewStatus() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
         Try
 
@@ -136,7 +136,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     End Sub
 
 
-    Private Sub Check4Lic() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.TextStr(3078))

@@ -88,7 +88,7 @@ Public NotInheritable Class ETSmoothBezierCommand
         End Get
     End Property
 
-    Private Sub EventsAAAAA() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             mcapEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch
@@ -98,7 +98,7 @@ Public NotInheritable Class ETSmoothBezierCommand
     End Sub
     Private Sub m_pEditorEvents_OnCurrentTaskChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
         Try
-            ' On failure this handler keeps the previous enabled state, while EventsAAAAA sets it
+            ' On failure this handler keeps the previous enabled state, while m_pEditorEvents_OnStartEditing sets it
             ' to False.
             mcapEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch

@@ -119,7 +119,7 @@ Namespace EvdaTo
 
         ''' <summary>
         ''' The framework polls this value. It follows the stored setting, which is re-read only at
-        ''' create time, on a task change and in RefreshGlobleVariable.
+        ''' create time, on a task change and in m_pEditorEvents_OnStartEditing.
         ''' </summary>
         Public Overrides ReadOnly Property Enabled() As Boolean
             Get
@@ -127,7 +127,7 @@ Namespace EvdaTo
             End Get
         End Property
 
-        Private Sub RefreshGlobleVariable() Handles m_pEditorEvents.OnStartEditing
+        Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
             Try
                 blnEnabled = GeoHelper.ETGetSysSetting(ResourceStrings.GetLangStr(3078))
             Catch ex As Exception

@@ -173,7 +173,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
         End Get
     End Property
 
-    Private Sub GetDocumentPermissions() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
         Try
 
@@ -190,7 +190,7 @@ Public NotInheritable Class ETSquarePgCorners : Inherits ESRI.ArcGIS.ADF.BaseCla
 
     End Sub
 
-    Private Sub GetDocumentPermissions_old() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
 
         Try
 

@@ -43,7 +43,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
     Private m_pEditor As IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     ''' <summary>
-    ''' Enabled returns this flag. It stays False unless GetDocumentPermissions sets it from the
+    ''' Enabled returns this flag. It stays False unless m_pEditorEvents_OnStartEditing sets it from the
     ''' "Move Corner North East" permission.
     ''' </summary>
     Private m_boolAutoMoveNEPnt As Boolean
@@ -127,7 +127,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
         End Get
     End Property
 
-    Private Sub GetDocumentPermissions() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
         Try
 
@@ -145,7 +145,7 @@ Public NotInheritable Class ETValidateEdits : Inherits ESRI.ArcGIS.ADF.BaseClass
 
     End Sub
 
-    Private Sub GetDocumentPermissions_old() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
 
         Try
 

@@ -100,7 +100,7 @@ Public NotInheritable Class ValsaDexCommand
 
     End Property
 
-    Private Sub bind() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             'Get the Enabled state
             m_bEnabled = GeoHelper.GetExtCheck(ResourceStrings.GetString(4537))
