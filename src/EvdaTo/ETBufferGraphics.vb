@@ -133,7 +133,7 @@ Public NotInheritable Class ETBufferGraphics
     End Property
 
 
-    Private Sub ETSetCursor(ByVal hookCursor As ESRI.ArcGIS.Display.IDisplay, ByVal X As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hookCursor As ESRI.ArcGIS.Display.IDisplay, ByVal X As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refreshes the view once after the extent prompt, then clears m_refreshState so later
             ' calls do nothing.
@@ -145,7 +145,7 @@ Public NotInheritable Class ETBufferGraphics
             MsgBox(cConst.csErr & Err.Number & cConst.csErrDes & Err.Description & cConst.csErrSours & Err.Source & cConst.csFailSetCurFinish)
             Exit Sub
         End Try
-    End Sub ''ETSetCursor
+    End Sub ''m_pActiveViewEvents_AfterDraw
 
     Public Overrides Sub OnClick()
         Dim pApplication As IApplication

@@ -141,7 +141,7 @@ Public NotInheritable Class ETChamferAll
     End Sub
 #End Region
 #Region "DrawTheBox"
-    Private Sub DrawTheBox(ByVal theDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal theDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_refreshState = ResourceStrings.atr(94) Then
                 pActiveView.Refresh()

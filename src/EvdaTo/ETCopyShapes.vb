@@ -262,7 +262,7 @@ Namespace EvdaTo
         End Try
     End Sub
 
-    Private Sub ETAddTempGraphic(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal pPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal pPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             ' A one-time refresh: after it runs, m_refreshState changes to another value, so later

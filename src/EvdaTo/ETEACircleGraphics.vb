@@ -147,7 +147,7 @@ Public NotInheritable Class ETEACircleGraphics
         End Get
     End Property
 
-    Private Sub OnViewSelectionChanged(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim sMsg() As String
 
         Try

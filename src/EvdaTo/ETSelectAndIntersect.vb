@@ -147,7 +147,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
     End Sub
 
 
-    Private Sub Check4MapChange(ByVal Display As IDisplay, ByVal viewDrawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal viewDrawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refresh only once per pending status; switching sondStatus stops later draw events
             ' from refreshing again.
@@ -162,7 +162,7 @@ Public NotInheritable Class ETSelectAndIntersect : Inherits BaseTool
 
 
     ''' <summary>
-    ''' OnKeyUp and Check4MapChange use m_ActiveView and m_DisplayTransformation, so before the
+    ''' OnKeyUp and m_pActiveViewEvents_AfterDraw use m_ActiveView and m_DisplayTransformation, so before the
     ''' first click those calls fail inside their Try blocks.
     ''' </summary>
     Public Overrides Sub OnClick()

@@ -143,7 +143,7 @@ Public NotInheritable Class ETSmoothBezier
 
     End Sub
 
-    Private Sub ET_ooAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim s As MsgBoxResult
         Try
             ' The marker is switched right after the refresh, so the redraw that the refresh

@@ -145,7 +145,7 @@ Namespace EvdaTo
                 Dim dummyRet As MsgBoxResult = MsgBox(ResourceStrings.GetLangStr(339) & CStr(Err.Number) & ResourceStrings.GetLangStr(352) & Err.Description & ResourceStrings.GetLangStr(357) & Err.Source & ResourceStrings.GetLangStr(4629), , Nothing)
             End Try
         End Sub
-        Private Sub esriSystemCanvas_Drawn(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal eventPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+        Private Sub m_pActiveViewEvents_AfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal eventPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
                 ' The flag is changed after one Refresh so the redraw it causes does not start
                 ' another refresh.

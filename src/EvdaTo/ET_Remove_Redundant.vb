@@ -189,7 +189,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         End Try
     End Sub
 
-    Private Sub ETPostDrawPhaseGUID(ByVal hookHelper As IDisplay, ByVal Phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hookHelper As IDisplay, ByVal Phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim er As String()
         Dim dummy As MsgBoxResult
         Try
@@ -218,7 +218,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
 
     ''' <summary>
     ''' The active view, display transformation and screen display are cached here. The focus map is
-    ''' also bound to m_pActiveViewEvents so its events reach this class. ETPostDrawPhaseGUID uses
+    ''' also bound to m_pActiveViewEvents so its events reach this class. m_pActiveViewEvents_AfterDraw uses
     ''' m_pActiveView, so it depends on OnClick having run first.
     ''' </summary>
     Public Overrides Sub OnClick()
