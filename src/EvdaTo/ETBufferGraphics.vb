@@ -133,7 +133,7 @@ Public NotInheritable Class ETBufferGraphics
     End Property
 
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hookCursor As ESRI.ArcGIS.Display.IDisplay, ByVal X As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refreshes the view once after the extent prompt, then clears m_refreshState so later
             ' calls do nothing.

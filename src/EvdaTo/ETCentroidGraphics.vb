@@ -151,7 +151,7 @@ Public NotInheritable Class ETCentroidGraphics
         End Get
     End Property
 
-    Private Sub ActiveViewEventsAfterDrawDelegate(ByVal pDisplayTransformationObj As ESRI.ArcGIS.Display.IDisplay, ByVal drawingphasetype As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub ActiveViewEventsAfterDrawDelegate(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Resetting the flag after the refresh stops the next after-draw call from refreshing
             ' again.

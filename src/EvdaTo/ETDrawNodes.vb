@@ -250,11 +250,11 @@ Public NotInheritable Class ETDrawNodes
 
 
     ''' <summary>
-    ''' Draws the editor's current line layer's nodes when the ShiftDown draw phase is
+    ''' Draws the editor's current line layer's nodes when the phase draw phase is
     ''' esriViewGeography, drawing is switched on and an edit session is active; any other call
     ''' draws nothing.
     ''' </summary>
-    Private Sub DrawNodesOnDisplay(ByVal pDisplay As IDisplay, ByVal ShiftDown As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub DrawNodesOnDisplay(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim pErrLine As Long
         Dim pDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing
@@ -279,7 +279,7 @@ Public NotInheritable Class ETDrawNodes
             ' Returns before building any symbols when no edit session is running.
             If m_pEditor.EditState <> esriEditState.esriStateEditing Then Return
 
-            If ShiftDown = esriViewDrawPhase.esriViewGeography And m_bDrawNodes = True Then
+            If phase = esriViewDrawPhase.esriViewGeography And m_bDrawNodes = True Then
 
                 Dim pApp As IApplication
                 pApp = MapSession.MxApplication

@@ -154,7 +154,7 @@ ProgId("RenveTia10.ETFilletAll")> Public NotInheritable Class ETFilletAll
 
 #End Region
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hdc As ESRI.ArcGIS.Display.IDisplay, ByVal ViewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal ViewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_Event = ResourceStrings.GetString(94) Then 'localize text
                 m_pActiveView.Refresh()

@@ -238,7 +238,7 @@ Public NotInheritable Class ETMoveShapes
     End Sub
 
 
-	Private Sub F_Draw_Feedback(ByVal hookDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal PLD As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+	Private Sub F_Draw_Feedback(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 		Try
 			' Refreshes the view once. Switching the marker value stops repeated refreshes on
 			' later draw phases.

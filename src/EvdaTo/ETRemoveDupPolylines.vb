@@ -169,7 +169,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     End Sub
 
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hDC As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             ' The "Fast" flag allows a single refresh. Clearing it stops the next draw from

@@ -203,7 +203,7 @@ Public NotInheritable Class ETReshapePolygon : Inherits BaseTool
 
 #Region "Editing Tools"
 
-    Private Sub RefreshEverything(ByVal o As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub RefreshEverything(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim sError() As String
         Try
             ' Refreshes the view once when m_sName matches resource 94, then sets it to resource

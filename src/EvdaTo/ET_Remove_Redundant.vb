@@ -189,7 +189,7 @@ ProgId("RenveTia10.ETRemoveRedundant") _
         End Try
     End Sub
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal hookHelper As IDisplay, ByVal Phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal Phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim er As String()
         Dim dummy As MsgBoxResult
         Try
