@@ -51,7 +51,7 @@ Public NotInheritable Class ETChamferAll
     Public Const EventsId As String = "a1fbc7cc-5ef4-4d41-b19b-7bf505152589"
 #End Region
 
-    Private axu As IEditor
+    Private m_pEditor As IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Private bMatched As Boolean
@@ -93,11 +93,11 @@ Public NotInheritable Class ETChamferAll
             If Not hook Is Nothing Then
                 If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
                     MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-                    axu = EditorAccess.ats()
-                    m_pEditorEvents = CType(axu, ESRI.ArcGIS.Editor.Editor)
+                    m_pEditor = EditorAccess.ats()
+                    m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
                     ' bMatched is worked out only when an edit session is already running as the
                     ' tool is created. Otherwise it stays False.
-                    If axu.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+                    If m_pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                         bMatched = GeoHelper.da(ResourceStrings.atr(3078))
                     End If
                     m_enabled = bMatched
@@ -235,7 +235,7 @@ Public NotInheritable Class ETChamferAll
 
             prjSR1 = myMap.SpatialReference
             pActView = myMap
-            pEditLayers = axu
+            pEditLayers = m_pEditor
 
             theCutoffPoint = SettingsAccessor.Settings.Chamfer
             ' A zero or negative stored distance stops the click here, with a message, before any
@@ -251,7 +251,7 @@ Public NotInheritable Class ETChamferAll
             ' tolerance of 2 map units gives a box 4 units wide, centred on the click.
             pbSearchGeom.Expand(pMxDoc.SearchTolerance, pMxDoc.SearchTolerance, False)
 
-            pEditLayers = axu
+            pEditLayers = m_pEditor
             ' Only the editor's current target layer is searched, so lines in other layers are
             ' ignored.
             pEditFL = pEditLayers.CurrentLayer
@@ -278,7 +278,7 @@ Public NotInheritable Class ETChamferAll
             pTopLeftPoint.Project(pbSR)
 
             pInvalidArea = New InvalidAreaClass()
-            pInvalidArea.Display = axu.Display
+            pInvalidArea.Display = m_pEditor.Display
 
             strAddressOver = SettingsAccessor.Settings.AddressOver
 
@@ -296,17 +296,17 @@ Public NotInheritable Class ETChamferAll
             ' StartOperation and StopOperation wrap the chamfer run so that every corner change on
             ' the feature is undone as a single edit. The invalid area is redrawn before the
             ' operation is closed.
-            axu.StartOperation()
+            m_pEditor.StartOperation()
             bOpStarted = True
             ReturnValue = MapSession.GenFunRunner.ET_ChamferAllRun(pFeatCur, pFCb, pFeat, pInvalidArea, theCutoffPoint, False, CType(MapSession.MxApplication, AppRef))
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
-            axu.StopOperation(ResourceStrings.atr(57226))
+            m_pEditor.StopOperation(ResourceStrings.atr(57226))
             bOpStarted = False
             ' The table refresh comes after StopOperation, so it sees the committed edit.
             TableRefresher.ET_RefreshTable(pEditFL)
 
         Catch ex As Exception
-            If bOpStarted Then axu.AbortOperation()
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim str As String() = {ResourceStrings.atr(339), Err.Number, ResourceStrings.atr(352), Err.Description, ResourceStrings.atr(357), Err.Source, ResourceStrings.atr(4765)}
             MsgBox(String.Concat(str))
         Finally

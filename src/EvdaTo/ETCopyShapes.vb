@@ -64,7 +64,7 @@ Namespace EvdaTo
 #End Region
 
 #Region "Class Members"
-    Dim etTT As ESRI.ArcGIS.Editor.IEditor
+    Dim m_pEditor As ESRI.ArcGIS.Editor.IEditor
     Dim ETbEdit As Boolean
     Dim etDoc As ESRI.ArcGIS.Carto.IActiveView
     Dim CurDisplayTrans As ESRI.ArcGIS.Display.IDisplayTransformation
@@ -127,12 +127,12 @@ Namespace EvdaTo
                     MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
 
                     'intialize variable need further
-                    etTT = EditorAccess.ats
-                    Me.m_pEditorEvents = CType(etTT, ESRI.ArcGIS.Editor.Editor)
+                    m_pEditor = EditorAccess.ats
+                    Me.m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
                     MyBase.m_enabled = ETbEdit
                     etPC = New ESRI.ArcGIS.Geometry.PointClass
                     ' The editor object also acts as the snapping environment used while hovering.
-                    ETSnapEnv = etTT
+                    ETSnapEnv = m_pEditor
 
                 Else
                     ' Any hook other than the ArcMap application leaves the tool disabled.
@@ -167,7 +167,7 @@ Namespace EvdaTo
         Try
             ' Reset first, so any early exit or error leaves the tool disabled.
             ETbEdit = False
-            ETTmpEditLayer = etTT
+            ETTmpEditLayer = m_pEditor
             ETTmpFLayer = ETTmpEditLayer.CurrentLayer
 
             If ETTmpFLayer Is Nothing Then
@@ -203,7 +203,7 @@ Namespace EvdaTo
         Dim ETSubCount As Long
         Try
             ETbEdit = False
-            ETTmpEditLayer = etTT
+            ETTmpEditLayer = m_pEditor
             ETTmpFLayer = ETTmpEditLayer.CurrentLayer
 
             If ETTmpFLayer Is Nothing Then
@@ -237,7 +237,7 @@ Namespace EvdaTo
         Dim ETSubCount As Long
         Try
             ETbEdit = False
-            ETTmpEditLayer = etTT
+            ETTmpEditLayer = m_pEditor
             ETTmpFLayer = ETTmpEditLayer.CurrentLayer
 
             If ETTmpFLayer Is Nothing Then
@@ -330,7 +330,7 @@ Namespace EvdaTo
 
 
             If bHasTempAgent Then
-                etTT.InvertAgent(etPC, 0)
+                m_pEditor.InvertAgent(etPC, 0)
             End If
             bHasTempAgent = True
             ' XOR drawing: inverting the agent a second time at the same point erases it. The old
@@ -343,7 +343,7 @@ Namespace EvdaTo
             Dim bb As Boolean = ETSnapEnv.SnapPoint(etPC)
             ' Draws the agent at the snapped position. The next move or Refresh inverts it again
             ' at this same point.
-            etTT.InvertAgent(etPC, 0)
+            m_pEditor.InvertAgent(etPC, 0)
 
             etNewLine.MoveTo(etPC)
 
@@ -363,7 +363,7 @@ Namespace EvdaTo
             ' A new feedback object per drag, bound to the editor's display, so each drag starts a
             ' fresh rubber line.
             etNewLine = New ESRI.ArcGIS.Display.NewLineFeedbackClass
-            etNewLine.Display = etTT.Display
+            etNewLine.Display = m_pEditor.Display
 
             ' The drag starts at the last snapped hover point, not at the X and Y of this event.
             ' Later moves give etPC a new point, so etPA keeps this start.
@@ -454,7 +454,7 @@ Namespace EvdaTo
             ' A repaint wipes XOR graphics, so the agent and any rubber line are drawn again on
             ' the given device context. Failures here are ignored so a repaint cannot raise a
             ' message box.
-            etTT.InvertAgent(etPC, hDC)
+            m_pEditor.InvertAgent(etPC, hDC)
             If Not etNewLine Is Nothing Then
                 etNewLine.Refresh(hDC)
             End If

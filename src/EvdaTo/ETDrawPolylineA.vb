@@ -32,7 +32,7 @@ Public NotInheritable Class ETDrawPolylineA
 #End Region
 
 
-    Private GPR_Editor As IEditor
+    Private m_pEditor As IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Private CfgFI As Boolean
@@ -101,17 +101,17 @@ Public NotInheritable Class ETDrawPolylineA
             If Not hook Is Nothing Then
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = CType(hook, IMxApplication)
-                    GPR_Editor = EditorAccess.GetEditor()
-                    m_pEditorEvents = CType(GPR_Editor, ESRI.ArcGIS.Editor.Editor)
+                    m_pEditor = EditorAccess.GetEditor()
+                    m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
 
                     ' The flag is read only when editing has already started. Otherwise
                     ' OnStartEditing sets it later.
-                    If GPR_Editor.EditState = esriEditState.esriStateEditing Then
+                    If m_pEditor.EditState = esriEditState.esriStateEditing Then
                         CfgFI = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
                     End If
                     mPoint = New PointClass
                     ' The editor also serves as the snap environment used in OnMouseMove.
-                    dispanchor = CType(GPR_Editor, ISnapEnvironment)
+                    dispanchor = CType(m_pEditor, ISnapEnvironment)
 
                 Else
                     ' Outside ArcMap the tool stays disabled.
@@ -154,7 +154,7 @@ Public NotInheritable Class ETDrawPolylineA
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass
             If CfgFI = True Then
-                pEditLayers = CType(GPR_Editor, IEditLayers)
+                pEditLayers = CType(m_pEditor, IEditLayers)
                 ' Reads the feature class only to check that a current layer exists. If none does,
                 ' the Catch disables the tool.
                 pFeatureClass = pEditLayers.CurrentLayer.FeatureClass
@@ -176,7 +176,7 @@ Public NotInheritable Class ETDrawPolylineA
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass
             If CfgFI = True Then
-                pEditLayers = CType(GPR_Editor, IEditLayers)
+                pEditLayers = CType(m_pEditor, IEditLayers)
                 pFeatureClass = pEditLayers.CurrentLayer.FeatureClass
             End If
             If MapSession.LayerHandler IsNot Nothing Then
@@ -315,7 +315,7 @@ Public NotInheritable Class ETDrawPolylineA
                 Dim pFeatureLayer As IFeatureLayer
                 Dim pFeatureClass As IFeatureClass
                 Dim pDataset As IGeoDataset
-                pEditlayer = CType(GPR_Editor, IEditLayers)
+                pEditlayer = CType(m_pEditor, IEditLayers)
                 pFeatureLayer = pEditlayer.CurrentLayer
                 pFeatureClass = pFeatureLayer.FeatureClass
                 pDataset = CType(pFeatureClass, IGeoDataset)
@@ -342,14 +342,14 @@ Public NotInheritable Class ETDrawPolylineA
                 ' InvertAgent draws the snap marker by inverting pixels, so drawing it again at
                 ' the same point erases it. The old marker must be erased before mPoint is
                 ' replaced. On the first move there is none to erase, so started guards that call.
-                GPR_Editor.InvertAgent(mPoint, 0)
+                m_pEditor.InvertAgent(mPoint, 0)
             End If
             started = True
             mPoint = m_pDisplayTransformation.ToMapPoint(X, Y)
             ' Snapping moves mPoint in place. OnMouseDown uses this snapped point, not the raw
             ' click position.
             dispanchor.SnapPoint(mPoint)
-            Call GPR_Editor.InvertAgent(mPoint, 0)
+            Call m_pEditor.InvertAgent(mPoint, 0)
             If Not m_pNewLineFeedback Is Nothing Then
                 m_pPoint = mPoint
                 m_pNewLineFeedback.MoveTo(m_pPoint)
@@ -373,7 +373,7 @@ Public NotInheritable Class ETDrawPolylineA
         Try
             ' Called when the view repaints. It redraws the marker and the rubber-band line on the
             ' given device context so they are not lost.
-            GPR_Editor.InvertAgent(mPoint, hDC)
+            m_pEditor.InvertAgent(mPoint, hDC)
             If Not m_pNewLineFeedback Is Nothing Then
                 m_pNewLineFeedback.Refresh(hDC)
             End If

@@ -27,7 +27,7 @@ Public NotInheritable Class ETRemoveDupPoints
     Public Const EventsId As String = "d5fde997-68c9-4f5f-bf0e-0befebafc815"
 #End Region
 
-    Private m_hookHelper As IEditor
+    Private m_pEditor As IEditor
 
     Private WithEvents m_pEditorEvents As Editor
 
@@ -107,9 +107,9 @@ Public NotInheritable Class ETRemoveDupPoints
                 'Disable if it is not ArcMap
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = hook
-                    m_hookHelper = EditorAccess.GetEditor()
+                    m_pEditor = EditorAccess.GetEditor()
                     ' Assigning to the WithEvents field subscribes to the editor's events.
-                    m_pEditorEvents = m_hookHelper
+                    m_pEditorEvents = m_pEditor
                     ' p_Enable stays False until RefreshEnabled or RefreshAll runs the licence
                     ' check.
                     MyBase.m_enabled = p_Enable

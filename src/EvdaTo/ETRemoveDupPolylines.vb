@@ -71,7 +71,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     Public Const EventsId As String = "93a2d432-088b-4cdc-90f0-e2b9747aa368"
 
 #Region "Class definition"
-    Private m_cEditor_Renamed As IEditor
+    Private m_pEditor As IEditor
 
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As Map
@@ -123,10 +123,10 @@ Public NotInheritable Class ETRemoveDupPolylines
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = hook
 
-                    m_cEditor_Renamed = EditorAccess.GetEditor()
+                    m_pEditor = EditorAccess.GetEditor()
                     ' Assigning to the WithEvents field is what subscribes this tool to the
                     ' editor's events.
-                    m_pEditorEvents = m_cEditor_Renamed
+                    m_pEditorEvents = m_pEditor
 
                     ' m_bEnabled stays False until m_pEditorEvents_OnStartEditing or m_pEditorEvents_OnStopEditing sets it.
                     MyBase.m_enabled = m_bEnabled

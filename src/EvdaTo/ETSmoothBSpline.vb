@@ -88,7 +88,7 @@ Public NotInheritable Class ETSmoothBSpline
         MxCommands.Unregister(sKey)
     End Sub
 
-    Private mObjEditor As IEditor
+    Private m_pEditor As IEditor
 
     Private Property EditorEvents() As Editor
         Get
@@ -128,12 +128,12 @@ Public NotInheritable Class ETSmoothBSpline
 
                 MapSession.MxApplication = hook
 
-                mObjEditor = EditorAccess.GetEditor()
-                EditorEvents = mObjEditor
+                m_pEditor = EditorAccess.GetEditor()
+                EditorEvents = m_pEditor
 
                 ' Enabled_BT is set only when editing has already started. Otherwise it keeps its
                 ' default of False and the tool stays disabled.
-                If mObjEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+                If m_pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                     Enabled_BT = GeoHelper.CheckExtension(ETMsg(3078))
                 End If
 

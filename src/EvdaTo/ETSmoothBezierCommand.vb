@@ -41,7 +41,7 @@ Public NotInheritable Class ETSmoothBezierCommand
     End Sub
 #End Region
 
-    Private mcapIEditor As ESRI.ArcGIS.Editor.IEditor
+    Private m_pEditor As ESRI.ArcGIS.Editor.IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
 
 
@@ -67,10 +67,10 @@ Public NotInheritable Class ETSmoothBezierCommand
                 ' disabled.
                 If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
                     MapSession.MxApplication = hook
-                    mcapIEditor = EditorAccess.GetEditor()
+                    m_pEditor = EditorAccess.GetEditor()
                     ' Assigning the editor to the WithEvents field is what connects
                     ' OnCurrentTaskChanged.
-                    m_pEditorEvents = mcapIEditor
+                    m_pEditorEvents = m_pEditor
                     m_enabled = mcapEnabled
                 Else : m_enabled = False
                 End If
@@ -137,7 +137,7 @@ Public NotInheritable Class ETSmoothBezierCommand
             m_MapExtent = m_pMxDoc.ActiveView.Extent
             '
             'Get the edit layers
-            m_pEditLayers = mcapIEditor
+            m_pEditLayers = m_pEditor
             pTopCurEdLayer = m_pEditLayers.CurrentLayer
             theFC = pTopCurEdLayer.FeatureClass
             pTopCurEDlayerGeo = theFC
@@ -170,7 +170,7 @@ Public NotInheritable Class ETSmoothBezierCommand
             SettingsAccessor.Settings.Save()
             '
             pInvalidArea = New ESRI.ArcGIS.Carto.InvalidArea
-            pInvalidArea.Display = mcapIEditor.Display
+            pInvalidArea.Display = m_pEditor.Display
             pC = New ESRI.ArcGIS.Framework.MouseCursor
 
             '0  crsrDefault()  Default cursor
@@ -180,7 +180,7 @@ Public NotInheritable Class ETSmoothBezierCommand
             pC.SetCursor(2)
             ' StartOperation and StopOperation wrap the smoothing and the redraw, so all changed
             ' features undo as one edit.
-            mcapIEditor.StartOperation()
+            m_pEditor.StartOperation()
             bOperationOpen = True
             plreturn = MapSession.GenFunRunner.ET_SmoothRun(theFC, lFeaCursor, ResourceStrings.GetString(14816), lAOIShapeDivide, 0, lFeaCount, pInvalidArea, pTopCurEDlayerSpatRef, CType(MapSession.MxApplication, ESRI.ArcGIS.Framework.AppRef))
             ' The whole layer extent is invalidated, not just the changed features, so every
@@ -188,14 +188,14 @@ Public NotInheritable Class ETSmoothBezierCommand
             pInvalidArea.Add(pTopCurEDlayerGeo.Extent)
             ' All screen caches are redrawn, not just the active one.
             pInvalidArea.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
-            mcapIEditor.StopOperation(ResourceStrings.GetString(14868))
+            m_pEditor.StopOperation(ResourceStrings.GetString(14868))
             bOperationOpen = False
             TableRefresher.ET_RefreshTable(pTopCurEdLayer)
 
         Catch
             If bOperationOpen Then
                 bOperationOpen = False
-                mcapIEditor.AbortOperation()
+                m_pEditor.AbortOperation()
             End If
             MsgBox(ResourceStrings.GetString(339) & (Err.Number) & ResourceStrings.GetString(352) & (Err.Description) & ResourceStrings.GetString(357) & (Err.Source) & ResourceStrings.GetString(4329))
         Finally
