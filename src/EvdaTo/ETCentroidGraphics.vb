@@ -64,7 +64,7 @@ Public NotInheritable Class ETCentroidGraphics
 #End Region
 
     Private m_refreshState As String
-    Private bLayerOK As Boolean
+    Private m_bEnabled As Boolean
     Private activeView As IActiveView
     Private WithEvents m_pActiveViewEvents As Map
     Private displayA As IDisplayTransformation
@@ -115,8 +115,8 @@ Public NotInheritable Class ETCentroidGraphics
             If Not (hook Is Nothing) Then
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = CType(hook, IMxApplication)
-                    ' Until Enabled has been evaluated, bLayerOK still holds its default of False.
-                    m_enabled = bLayerOK
+                    ' Until Enabled has been evaluated, m_bEnabled still holds its default of False.
+                    m_enabled = m_bEnabled
                 Else
                     m_enabled = False 'Toolbar disabled
                 End If
@@ -136,18 +136,18 @@ Public NotInheritable Class ETCentroidGraphics
                 sLayer = Trim(MapSession.Session.cboLayer.Text)
                 pFL = GeoHelper.ETGetLayerByName(sLayer)
                 If pFL Is Nothing Then
-                    bLayerOK = False
+                    m_bEnabled = False
                     ' Leaving here before Enabled is assigned returns False, the default for a
                     ' Boolean property.
                     Exit Property
                 Else
-                    ' bLayerOK is kept as a field so OnCreate can reuse the last result.
-                    bLayerOK = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), pFL)
+                    ' m_bEnabled is kept as a field so OnCreate can reuse the last result.
+                    m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), pFL)
                 End If
             Else
-                bLayerOK = False
+                m_bEnabled = False
             End If
-            Enabled = bLayerOK
+            Enabled = m_bEnabled
         End Get
     End Property
 

@@ -54,7 +54,7 @@ Public NotInheritable Class ETChamferAll
     Private m_pEditor As IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
-    Private bMatched As Boolean
+    Private m_bEnabled As Boolean
 
     Private m_refreshState As String
 
@@ -95,12 +95,12 @@ Public NotInheritable Class ETChamferAll
                     MapSession.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                     m_pEditor = EditorAccess.ats()
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
-                    ' bMatched is worked out only when an edit session is already running as the
+                    ' m_bEnabled is worked out only when an edit session is already running as the
                     ' tool is created. Otherwise it stays False.
                     If m_pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
-                        bMatched = GeoHelper.da(ResourceStrings.atr(3078))
+                        m_bEnabled = GeoHelper.da(ResourceStrings.atr(3078))
                     End If
-                    m_enabled = bMatched
+                    m_enabled = m_bEnabled
                 Else
                     m_enabled = False
                 End If
@@ -111,20 +111,20 @@ Public NotInheritable Class ETChamferAll
     End Sub
 
     ''' <summary>
-    ''' This reads bMatched, not m_enabled.
+    ''' This reads m_bEnabled, not m_enabled.
     ''' </summary>
     Public Overloads Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return bMatched
+            Return m_bEnabled
         End Get
     End Property
 
 #Region "DrawReferenceBox"
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            bMatched = GeoHelper.da(ResourceStrings.atr(4537))
+            m_bEnabled = GeoHelper.da(ResourceStrings.atr(4537))
         Catch ex As Exception
-            bMatched = False
+            m_bEnabled = False
             Dim str As String() = {ResourceStrings.atr(339), Err.Number, ResourceStrings.atr(352), Err.Description, ResourceStrings.atr(357), Err.Source, ResourceStrings.atr(4546)}
             MsgBox(String.Concat(str))
         End Try
@@ -133,7 +133,7 @@ Public NotInheritable Class ETChamferAll
 #Region "ClearReferenceBox"
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            bMatched = GeoHelper.da(ResourceStrings.atr(4537))
+            m_bEnabled = GeoHelper.da(ResourceStrings.atr(4537))
         Catch ex As Exception
             Dim str As String() = {ResourceStrings.atr(339), Err.Number, ResourceStrings.atr(352), Err.Description, ResourceStrings.atr(357), Err.Source, ResourceStrings.atr(4629)}
             MsgBox(String.Concat(str))

@@ -68,7 +68,7 @@ Namespace EvdaTo
         ''' Only m_pEditorEvents_OnStartEditing and m_pEditorEvents_OnStopEditing change this flag, so the tool stays disabled until one of
         ''' them runs.
         ''' </summary>
-        Private m_pEnabled As Boolean
+        Private m_bEnabled As Boolean
 
 #Region "Component Category Registration"
 
@@ -150,7 +150,7 @@ Namespace EvdaTo
 
                         ' This copies the flag as it is at creation time, which is False unless a
                         ' registration check has already run.
-                        MyBase.m_enabled = m_pEnabled
+                        MyBase.m_enabled = m_bEnabled
 
                     Else
                         MyBase.m_enabled = False
@@ -163,12 +163,12 @@ Namespace EvdaTo
         End Sub
 
         ''' <summary>
-        ''' ArcMap reads the flag here, so a later change to m_pEnabled takes effect without
+        ''' ArcMap reads the flag here, so a later change to m_bEnabled takes effect without
         ''' touching m_enabled.
         ''' </summary>
         Public Overrides ReadOnly Property Enabled() As Boolean
             Get
-                Return m_pEnabled
+                Return m_bEnabled
             End Get
         End Property
 
@@ -177,10 +177,10 @@ Namespace EvdaTo
         ''' </summary>
         Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
             Try
-                m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
+                m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 
             Catch
-                m_pEnabled = False
+                m_bEnabled = False
                 Dim msgBoxResult As MsgBoxResult = MsgBox(ResourceStrings.ReadString(339) & Err.Number & ResourceStrings.ReadString(352) & _
                                         Err.Description & ResourceStrings.ReadString(357) & _
                                        Err.Source & ResourceStrings.ReadString(4546), , Nothing)
@@ -192,7 +192,7 @@ Namespace EvdaTo
         ''' </summary>
         Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
             Try
-                m_pEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
+                m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.ReadString(3078))
 
             Catch
                 MsgBox(ResourceStrings.ReadString(339) & Err.Number & ResourceStrings.ReadString(352) & _

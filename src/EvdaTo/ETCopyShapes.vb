@@ -65,7 +65,7 @@ Namespace EvdaTo
 
 #Region "Class Members"
     Dim m_pEditor As ESRI.ArcGIS.Editor.IEditor
-    Dim ETbEdit As Boolean
+    Dim m_bEnabled As Boolean
     Dim etDoc As ESRI.ArcGIS.Carto.IActiveView
     Dim CurDisplayTrans As ESRI.ArcGIS.Display.IDisplayTransformation
     Dim etNewLine As ESRI.ArcGIS.Display.INewLineFeedback
@@ -129,7 +129,7 @@ Namespace EvdaTo
                     'intialize variable need further
                     m_pEditor = EditorAccess.ats
                     Me.m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
-                    MyBase.m_enabled = ETbEdit
+                    MyBase.m_enabled = m_bEnabled
                     etPC = New ESRI.ArcGIS.Geometry.PointClass
                     ' The editor object also acts as the snapping environment used while hovering.
                     ETSnapEnv = m_pEditor
@@ -146,9 +146,9 @@ Namespace EvdaTo
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            ' ETbEdit is set only by the m_pEditorEvents handlers, so the tool stays disabled
+            ' m_bEnabled is set only by the m_pEditorEvents handlers, so the tool stays disabled
             ' until one of them finds a selection.
-            Return ETbEdit
+            Return m_bEnabled
         End Get
     End Property
 
@@ -166,7 +166,7 @@ Namespace EvdaTo
         Dim ETSubCount As Long
         Try
             ' Reset first, so any early exit or error leaves the tool disabled.
-            ETbEdit = False
+            m_bEnabled = False
             ETTmpEditLayer = m_pEditor
             ETTmpFLayer = ETTmpEditLayer.CurrentLayer
 
@@ -185,10 +185,10 @@ Namespace EvdaTo
             ETSubCount = etTmpSSet.Count
 
             If ETSubCount > 0 Then
-                ETbEdit = True
+                m_bEnabled = True
             End If
         Catch
-            ETbEdit = False
+            m_bEnabled = False
             MsgBox(ResourceStrings.atr(339) _
                        & Err.Number & ResourceStrings.atr(352) & Err.Description & ResourceStrings.atr(357) & Err.Source & ResourceStrings.atr(4546))
         End Try
@@ -202,7 +202,7 @@ Namespace EvdaTo
         Dim etTmpSSet As ESRI.ArcGIS.Geodatabase.ISelectionSet2
         Dim ETSubCount As Long
         Try
-            ETbEdit = False
+            m_bEnabled = False
             ETTmpEditLayer = m_pEditor
             ETTmpFLayer = ETTmpEditLayer.CurrentLayer
 
@@ -220,7 +220,7 @@ Namespace EvdaTo
             ETSubCount = etTmpSSet.Count
 
             If ETSubCount > 0 Then
-                ETbEdit = True
+                m_bEnabled = True
             End If
         Catch
             MsgBox(ResourceStrings.atr(339) _
@@ -236,7 +236,7 @@ Namespace EvdaTo
         Dim etTmpSSet As ESRI.ArcGIS.Geodatabase.ISelectionSet2
         Dim ETSubCount As Long
         Try
-            ETbEdit = False
+            m_bEnabled = False
             ETTmpEditLayer = m_pEditor
             ETTmpFLayer = ETTmpEditLayer.CurrentLayer
 
@@ -254,7 +254,7 @@ Namespace EvdaTo
             ETSubCount = etTmpSSet.Count
 
             If ETSubCount > 0 Then
-                ETbEdit = True
+                m_bEnabled = True
             End If
         Catch
             MsgBox(ResourceStrings.atr(339) _

@@ -32,7 +32,7 @@ Public NotInheritable Class ETDrawCircleDonut
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
 
-    Private pp_hasAccess As Boolean
+    Private m_bEnabled As Boolean
     Private pp_strSelToolName As String
     Private pp_ActiveView As IActiveView
     Private pp_DisplayTransformation As IDisplayTransformation
@@ -147,7 +147,7 @@ Public NotInheritable Class ETDrawCircleDonut
                     ' Access is only computed when editing is already running at creation time.
                     ' Otherwise Enabled stays False until a CheckGeom routine runs.
                     If m_Editor.EditState = esriEditState.esriStateEditing Then
-                        pp_hasAccess = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
+                        m_bEnabled = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
                     End If
 
                     ' Starts with a point so the first InvertAgent, in Refresh or OnMouseMove, has
@@ -179,15 +179,15 @@ Public NotInheritable Class ETDrawCircleDonut
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return pp_hasAccess
+            Return m_bEnabled
         End Get
     End Property
 
     Private Sub CheckGeom() Handles m_pEditorEvents.OnStartEditing
         Try
-            pp_hasAccess = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
+            m_bEnabled = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
 
-            If pp_hasAccess Then
+            If m_bEnabled Then
                 Dim editlayers As IEditLayers = m_Editor
                 Dim featLayPoly As IFeatureClass = editlayers.CurrentLayer.FeatureClass
                 If featLayPoly.ShapeType = esriGeometryType.esriGeometryPolyline Then
@@ -199,15 +199,15 @@ Public NotInheritable Class ETDrawCircleDonut
 
         Catch ex As Exception
             ' Unlike CheckGeomSingle, a failure here also disables the tool.
-            pp_hasAccess = False
+            m_bEnabled = False
             MsgBox(ResourceStrings.GetString(339) & Err.Number & " - " & Err.Description & vbNewLine & _
                    " - Error Source: " & Err.Source & ResourceStrings.GetString(4546))
         End Try
     End Sub
     Private Sub CheckGeomSingle() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
-            pp_hasAccess = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
-            If pp_hasAccess Then
+            m_bEnabled = GeoHelper.ETCheckExtension("ArcInfo") Or GeoHelper.ETCheckExtension("ArcEditor", False, False)
+            If m_bEnabled Then
                 Dim editlayers As IEditLayers = m_Editor
                 Dim featLayPoly As IFeatureClass = editlayers.CurrentLayer.FeatureClass
                 If featLayPoly.ShapeType = esriGeometryType.esriGeometryPolyline Then

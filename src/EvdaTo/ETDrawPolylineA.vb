@@ -35,7 +35,7 @@ Public NotInheritable Class ETDrawPolylineA
     Private m_pEditor As IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
-    Private CfgFI As Boolean
+    Private m_bEnabled As Boolean
     Private m_curItem As String
     Private m_pActiveView As IActiveView
     Private m_pDisplayTransformation As IDisplayTransformation
@@ -107,7 +107,7 @@ Public NotInheritable Class ETDrawPolylineA
                     ' The flag is read only when editing has already started. Otherwise
                     ' OnStartEditing sets it later.
                     If m_pEditor.EditState = esriEditState.esriStateEditing Then
-                        CfgFI = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
+                        m_bEnabled = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
                     End If
                     mPoint = New PointClass
                     ' The editor also serves as the snap environment used in OnMouseMove.
@@ -140,7 +140,7 @@ Public NotInheritable Class ETDrawPolylineA
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return CfgFI
+            Return m_bEnabled
         End Get
     End Property
 
@@ -150,10 +150,10 @@ Public NotInheritable Class ETDrawPolylineA
     ''' </summary>
     Private Sub m_pEditorEvents_OnCurrentLayerChanged() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
-            CfgFI = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
+            m_bEnabled = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass
-            If CfgFI = True Then
+            If m_bEnabled = True Then
                 pEditLayers = CType(m_pEditor, IEditLayers)
                 ' Reads the feature class only to check that a current layer exists. If none does,
                 ' the Catch disables the tool.
@@ -166,16 +166,16 @@ Public NotInheritable Class ETDrawPolylineA
         Catch
             ' Enabled returns this flag, so any failure here greys out the tool until the next
             ' start of editing or layer change.
-            CfgFI = False
+            m_bEnabled = False
         End Try
     End Sub
 
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            CfgFI = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
+            m_bEnabled = GeoHelper.GetConfigFlag(ResourceStrings.GetString(3078))
             Dim pEditLayers As IEditLayers
             Dim pFeatureClass As IFeatureClass
-            If CfgFI = True Then
+            If m_bEnabled = True Then
                 pEditLayers = CType(m_pEditor, IEditLayers)
                 pFeatureClass = pEditLayers.CurrentLayer.FeatureClass
             End If

@@ -71,9 +71,9 @@ Public NotInheritable Class ETFlip
 
                 m_editor = Support.EditorAccess.GetActiveEditor()
                 m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
-                ' This copies the flag as it is now. Enabled reads m_Enabla_Flio directly, so
+                ' This copies the flag as it is now. Enabled reads m_bEnabled directly, so
                 ' later changes to that field still reach the UI.
-                Me.m_enabled = m_Enabla_Flio
+                Me.m_enabled = m_bEnabled
             Else
                 Me.m_enabled = False
             End If
@@ -84,16 +84,16 @@ Public NotInheritable Class ETFlip
 
     End Sub
 
-    Dim m_Enabla_Flio As Boolean
+    Dim m_bEnabled As Boolean
     ''' <summary>
     ''' Sets availability from whether the command named by resource string 3078 is registered. If
     ''' the query throws, the tool is disabled and the error is shown.
     ''' </summary>
     Private Sub Interroga_Def_Flip() Handles m_pEditorEvents.OnStartEditing
         Try
-            m_Enabla_Flio = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
+            m_bEnabled = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
         Catch
-            m_Enabla_Flio = False
+            m_bEnabled = False
             MsgBox(Support.ResourceStrings.GetString(339) & _
             Err.Number & Support.ResourceStrings.GetString(352) & Err.Description & _
             Support.ResourceStrings.GetString(357) & Err.Source & _
@@ -107,7 +107,7 @@ Public NotInheritable Class ETFlip
     ''' </summary>
     Private Sub Disabilita_Def_Flip() Handles m_pEditorEvents.OnStopEditing
         Try
-            m_Enabla_Flio = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
+            m_bEnabled = Support.GeoHelper.IsCommandRegistered(Support.ResourceStrings.GetString(3078))
         Catch
             Dim answer As MsgBoxResult = MsgBox(Support.ResourceStrings.GetString(339) & _
             Err.Number & Support.ResourceStrings.GetString(352) & Err.Description & _
@@ -335,11 +335,11 @@ Public NotInheritable Class ETFlip
     End Sub
 
     ''' <summary>
-    ''' Returns False until one of the query routines has set m_Enabla_Flio.
+    ''' Returns False until one of the query routines has set m_bEnabled.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return m_Enabla_Flio
+            Return m_bEnabled
         End Get
     End Property
 #End Region

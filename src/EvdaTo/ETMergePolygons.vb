@@ -71,7 +71,7 @@ Public NotInheritable Class ETMergePolygons
 #End Region
 #Region "Member Variables"
     Private m_pEditor As IEditor
-    Private m_paused As Boolean
+    Private m_bEnabled As Boolean
     Private m_pActiveView As IActiveView
     Private m_pDisplayTransformation As IDisplayTransformation
     Private m_pNewLineFeedback As INewLineFeedback
@@ -122,9 +122,9 @@ Public NotInheritable Class ETMergePolygons
                     MapSession.MxApplication = CType(hook, IMxApplication)
                     m_pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_pEditor, Editor)
-                    ' The enabled state follows m_paused, which starts False, so the tool stays
+                    ' The enabled state follows m_bEnabled, which starts False, so the tool stays
                     ' disabled until a start- or stop-editing handler sets it.
-                    MyBase.m_enabled = m_paused
+                    MyBase.m_enabled = m_bEnabled
                 Else
                     MyBase.m_enabled = False
                 End If
@@ -136,16 +136,16 @@ Public NotInheritable Class ETMergePolygons
 
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return m_paused
+            Return m_bEnabled
         End Get
     End Property
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            'paused
-            m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
+            'enabled
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
             ' If the flag cannot be read, the tool falls back to disabled.
-            m_paused = False
+            m_bEnabled = False
 
             MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & _
                    Err.Source & ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly)
@@ -153,8 +153,8 @@ Public NotInheritable Class ETMergePolygons
     End Sub
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            'paused
-            m_paused = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
+            'enabled
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(2053), False, False)
         Catch ex As Exception
 
             Dim Msg = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & _

@@ -41,7 +41,7 @@ Public NotInheritable Class ETMoveSharedNode
 
     Private WithEvents m_pActiveViewEvents As Map
 
-    Private success As Boolean
+    Private m_bEnabled As Boolean
     'Edit
     Private m_refreshState As String
     Private m_activeview As IActiveView
@@ -135,9 +135,9 @@ Public NotInheritable Class ETMoveSharedNode
                     m_editor = EditorAccess.GetEditor()
                     m_pEditorEvents = m_editor
 
-                    ' success still holds its default of False here, so the tool starts out
+                    ' m_bEnabled still holds its default of False here, so the tool starts out
                     ' disabled.
-                    MyBase.m_enabled = success
+                    MyBase.m_enabled = m_bEnabled
                     p_emoverPoint = New ESRI.ArcGIS.Geometry.Point
                     ' The editor also serves as the snap environment used in OnMouseMove.
                     m_SnapEnv = m_editor
@@ -153,17 +153,17 @@ Public NotInheritable Class ETMoveSharedNode
     End Sub
 
     ''' <summary>
-    ''' The tool is enabled only after the editor event handlers have set success.
+    ''' The tool is enabled only after the editor event handlers have set m_bEnabled.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return success
+            Return m_bEnabled
         End Get
 
     End Property
 
     ''' <summary>
-    ''' Re-checks the edit session and the current layer's shape type. success enables the tool and
+    ''' Re-checks the edit session and the current layer's shape type. m_bEnabled enables the tool and
     ''' PolygonNode selects the polygon or polyline path. Any error disables the tool.
     ''' </summary>
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
@@ -171,8 +171,8 @@ Public NotInheritable Class ETMoveSharedNode
         Dim fc As IFeatureClass
 
         Try
-            success = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
-            If success = True Then
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
+            If m_bEnabled = True Then
                 edit = m_editor
                 fc = edit.CurrentLayer.FeatureClass
 
@@ -184,22 +184,22 @@ Public NotInheritable Class ETMoveSharedNode
             End If
 
         Catch d As Exception
-            success = False
+            m_bEnabled = False
             Dim i As MsgBoxResult
             i = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546))
         End Try
     End Sub
     ''' <summary>
     ''' Performs the same check as m_pEditorEvents_OnStartEditing. On an error it reports the problem but leaves
-    ''' success unchanged.
+    ''' m_bEnabled unchanged.
     ''' </summary>
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Dim edit As IEditLayers
         Dim fc As IFeatureClass
 
         Try
-            success = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
-            If success = True Then
+            m_bEnabled = GeoHelper.CheckLicense(ResourceStrings.GetString(4537))
+            If m_bEnabled = True Then
                 edit = m_editor
                 fc = edit.CurrentLayer.FeatureClass
 

@@ -45,7 +45,7 @@ Public NotInheritable Class ETSmoothBezierCommand
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
 
 
-    Private mcapEnabled As Boolean
+    Private m_bEnabled As Boolean
 
     Public Sub New()
         MyBase.New()
@@ -71,7 +71,7 @@ Public NotInheritable Class ETSmoothBezierCommand
                     ' Assigning the editor to the WithEvents field is what connects
                     ' OnCurrentTaskChanged.
                     m_pEditorEvents = m_pEditor
-                    m_enabled = mcapEnabled
+                    m_enabled = m_bEnabled
                 Else : m_enabled = False
                 End If
             End If
@@ -84,15 +84,15 @@ Public NotInheritable Class ETSmoothBezierCommand
         Get
             ' This value changes when editing starts or the editor task changes, so it stays
             ' False until the first of these events.
-            Return mcapEnabled
+            Return m_bEnabled
         End Get
     End Property
 
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            mcapEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
+            m_bEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch
-            mcapEnabled = False
+            m_bEnabled = False
             MsgBox(ResourceStrings.GetString(339) & (Err.Number) & ResourceStrings.GetString(352) & (Err.Description) & ResourceStrings.GetString(357) & (Err.Source) & ResourceStrings.GetString(4546))
         End Try
     End Sub
@@ -100,7 +100,7 @@ Public NotInheritable Class ETSmoothBezierCommand
         Try
             ' On failure this handler keeps the previous enabled state, while m_pEditorEvents_OnStartEditing sets it
             ' to False.
-            mcapEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
+            m_bEnabled = GeoHelper.CheckEnabled(ResourceStrings.GetString(4537))
         Catch
             MsgBox(ResourceStrings.GetString(339) & (Err.Number) & ResourceStrings.GetString(352) & (Err.Description) & ResourceStrings.GetString(357) & (Err.Source) & ResourceStrings.GetString(4629))
         End Try

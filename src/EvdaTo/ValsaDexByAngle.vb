@@ -90,7 +90,7 @@ Public NotInheritable Class ValsaDexByAngle
     Private WithEvents m_pEditorEvents As Editor
     Private WithEvents m_pActiveViewEvents As Map
 
-    Private pEnabled As Boolean
+    Private m_bEnabled As Boolean
     Private m_refreshState As String
     Private pActiveView As IActiveView
     Private pDispTrans As IDisplayTransformation
@@ -114,8 +114,8 @@ Public NotInheritable Class ValsaDexByAngle
                     m_Editor = EditorAccess.GetEditor()
                     m_pEditorEvents = m_Editor
                     If m_Editor.EditState = esriEditState.esriStateEditing Then
-                        pEnabled = GeoHelper.CheckEditLayer(ResourceStrings.GetString(3078))
-                        MyBase.m_enabled = pEnabled
+                        m_bEnabled = GeoHelper.CheckEditLayer(ResourceStrings.GetString(3078))
+                        MyBase.m_enabled = m_bEnabled
                     End If
                 Else
                     MyBase.m_enabled = False
@@ -131,22 +131,22 @@ Public NotInheritable Class ValsaDexByAngle
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return pEnabled
+            Return m_bEnabled
         End Get
     End Property
 
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            pEnabled = GeoHelper.CheckEditLayer(ResourceStrings.GetString(3078))
+            m_bEnabled = GeoHelper.CheckEditLayer(ResourceStrings.GetString(3078))
         Catch ex As Exception
-            pEnabled = False
+            m_bEnabled = False
             Dim st As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4546), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            pEnabled = GeoHelper.CheckEditLayer(ResourceStrings.GetString(3078))
+            m_bEnabled = GeoHelper.CheckEditLayer(ResourceStrings.GetString(3078))
         Catch ex As Exception
             Dim st As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4629), MsgBoxStyle.OkOnly, Nothing)
         End Try
