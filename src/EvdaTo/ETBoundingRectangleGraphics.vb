@@ -68,11 +68,11 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
     Private m_enabled As Boolean
     Private m_refreshState As String
-    Private JJJ_Gx As IActiveView
+    Private m_pActiveView As IActiveView
     Private WithEvents m_pActiveViewEvents As Map
-    Private JJJ_TransFormation As IDisplayTransformation
-    Private JJJJJ_ScreenDisplay As IScreenDisplay
-    Private m_MoveX As Integer
+    Private m_pDisplayTransformation As IDisplayTransformation
+    Private m_pScreenDisplay As IScreenDisplay
+    Private m_MouseX As Integer
     Private m_MouseY As Integer
     Private JJJJJ_Draw As Boolean
 
@@ -183,7 +183,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
             ' A refresh is requested only while m_refreshState holds resource 94. The value is then
             ' switched to resource 101, so the draws that follow do not keep requesting refreshes.
             If m_refreshState = ResourceStrings.GetString(94) Then
-                JJJ_Gx.Refresh()
+                m_pActiveView.Refresh()
                 m_refreshState = ResourceStrings.GetString(101)
             End If
 
@@ -200,12 +200,12 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
         pApplicationEdit = MapSession.MxApplication
         pDocumentEdit = pApplicationEdit.Document
-        JJJ_Gx = pDocumentEdit.FocusMap
-        JJJ_TransFormation = JJJ_Gx.ScreenDisplay.DisplayTransformation
+        m_pActiveView = pDocumentEdit.FocusMap
+        m_pDisplayTransformation = m_pActiveView.ScreenDisplay.DisplayTransformation
         ' Assigning the WithEvents field moves the AfterDraw handler to the current focus map.
         ' Only the map from the latest click raises events here.
         m_pActiveViewEvents = pDocumentEdit.FocusMap
-        JJJJJ_ScreenDisplay = JJJ_Gx.ScreenDisplay
+        m_pScreenDisplay = m_pActiveView.ScreenDisplay
     End Sub
     ''' <summary>
     ''' 键盘
@@ -348,7 +348,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
     End Sub
     Public Overrides Sub OnMouseMove(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
         Try
-            m_MoveX = X
+            m_MouseX = X
             m_MouseY = Y
         Catch ex As Exception
             Dim i As MsgBoxResult = MsgBox(ResourceStrings.GetString(339) & Err.Number & ResourceStrings.GetString(352) & Err.Description & ResourceStrings.GetString(357) & Err.Source & ResourceStrings.GetString(4808), MsgBoxStyle.OkOnly)

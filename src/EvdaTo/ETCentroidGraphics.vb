@@ -67,7 +67,7 @@ Public NotInheritable Class ETCentroidGraphics
     Private m_bEnabled As Boolean
     Private activeView As IActiveView
     Private WithEvents m_pActiveViewEvents As Map
-    Private displayA As IDisplayTransformation
+    Private m_pDisplayTransformation As IDisplayTransformation
     Private screenDisplay As IScreenDisplay
     Private sngLastX As Integer
     Private sngLastY As Integer
@@ -177,7 +177,7 @@ Public NotInheritable Class ETCentroidGraphics
         ' The view, transformation and screen display are taken when the tool is clicked.
         ' OnMouseDown reads the focus map again on each drag.
         activeView = pMxDoc.FocusMap
-        displayA = activeView.ScreenDisplay.DisplayTransformation
+        m_pDisplayTransformation = activeView.ScreenDisplay.DisplayTransformation
         m_pActiveViewEvents = pMxDoc.FocusMap
         screenDisplay = activeView.ScreenDisplay
     End Sub

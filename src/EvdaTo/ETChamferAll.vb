@@ -61,8 +61,8 @@ Public NotInheritable Class ETChamferAll
     Private pActiveView As IActiveView
     Private pDispTrans As IDisplayTransformation
     Private pDisp As IScreenDisplay
-    Private escapeX As Integer
-    Private escapeY As Integer
+    Private m_mouseX As Integer
+    Private m_mouseY As Integer
     Private isAddLine As Boolean
 
 
@@ -170,10 +170,10 @@ Public NotInheritable Class ETChamferAll
         Try
             Dim pEnv As IEnvelope
             Dim pPoint As IPoint
-            ' escapeX and escapeY hold the last position recorded by OnMouseMove. pDispTrans is
+            ' m_mouseX and m_mouseY hold the last position recorded by OnMouseMove. pDispTrans is
             ' set only in OnClick, so a key press before the tool was clicked ends in the Catch
             ' below.
-            pPoint = pDispTrans.ToMapPoint(escapeX, escapeY)
+            pPoint = pDispTrans.ToMapPoint(m_mouseX, m_mouseY)
             pEnv = pPoint.Envelope
             pEnv.Expand(1.1, 1.1, True)
 
@@ -334,8 +334,8 @@ Public NotInheritable Class ETChamferAll
         Try
             ' The pointer position is stored only for OnKeyUp, which places the dialog's envelope
             ' there.
-            escapeX = X
-            escapeY = Y
+            m_mouseX = X
+            m_mouseY = Y
         Catch ex As Exception
             Dim str As String() = {ResourceStrings.atr(339), Err.Number, ResourceStrings.atr(352), Err.Description, ResourceStrings.atr(357), Err.Source, ResourceStrings.atr(4808)}
             MsgBox(String.Concat(str))

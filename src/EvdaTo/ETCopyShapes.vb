@@ -66,7 +66,7 @@ Namespace EvdaTo
 #Region "Class Members"
     Dim m_pEditor As ESRI.ArcGIS.Editor.IEditor
     Dim m_bEnabled As Boolean
-    Dim etDoc As ESRI.ArcGIS.Carto.IActiveView
+    Dim m_pActiveView As ESRI.ArcGIS.Carto.IActiveView
     Dim CurDisplayTrans As ESRI.ArcGIS.Display.IDisplayTransformation
     Dim etNewLine As ESRI.ArcGIS.Display.INewLineFeedback
     Dim etSD As ESRI.ArcGIS.Display.IScreenDisplay
@@ -269,7 +269,7 @@ Namespace EvdaTo
             ' draw phases skip it.
             If m_refreshState = ResourceStrings.atr(94) Then
 
-                etDoc.Refresh()
+                m_pActiveView.Refresh()
                 m_refreshState = ResourceStrings.atr(101)
 
             End If
@@ -291,21 +291,21 @@ Namespace EvdaTo
         DocumentRef = ApplicationRef.Document
 
 
-        etDoc = DocumentRef.FocusMap
+        m_pActiveView = DocumentRef.FocusMap
         ' Cached here and used by OnMouseMove to turn screen pixels into map points, so the tool
         ' must be clicked before mouse input arrives.
-        CurDisplayTrans = etDoc.ScreenDisplay.DisplayTransformation
+        CurDisplayTrans = m_pActiveView.ScreenDisplay.DisplayTransformation
 
 
         'set bk for add shapes
         m_pActiveViewEvents = DocumentRef.FocusMap
-        etSD = etDoc.ScreenDisplay
+        etSD = m_pActiveView.ScreenDisplay
         ' Cleared so the first mouse move does not invert an agent that was never drawn.
         bHasTempAgent = False
 
         m_pActiveViewEvents = DocumentRef.FocusMap
 
-        etSD = etDoc.ScreenDisplay
+        etSD = m_pActiveView.ScreenDisplay
         etNewLine = New ESRI.ArcGIS.Display.NewLineFeedback
 
     End Sub

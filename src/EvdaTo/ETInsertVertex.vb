@@ -43,8 +43,8 @@ Public NotInheritable Class ETInsertVertex
     Private m_enabled As Boolean
     Private m_refreshState As String
     Private m_activeview As IActiveView
-    Private m_ScreenDisplay As IDisplayTransformation
-    Private m_ScreenDisplay2 As IScreenDisplay
+    Private m_pDisplayTransformation As IDisplayTransformation
+    Private m_pScreenDisplay As IScreenDisplay
 
     Private m_X As Integer
     Private m_Y As Integer
@@ -169,9 +169,9 @@ Public NotInheritable Class ETInsertVertex
         mxApplication = MapSession.MxApplication
         mxDocument = mxApplication.Document
         m_activeview = CType(mxDocument.FocusMap, IActiveView)
-        m_ScreenDisplay = m_activeview.ScreenDisplay.DisplayTransformation
+        m_pDisplayTransformation = m_activeview.ScreenDisplay.DisplayTransformation
         m_pActiveViewEvents = CType(mxDocument.FocusMap, Map)
-        m_ScreenDisplay2 = m_activeview.ScreenDisplay
+        m_pScreenDisplay = m_activeview.ScreenDisplay
 
     End Sub
 
@@ -189,7 +189,7 @@ Public NotInheritable Class ETInsertVertex
             Dim m_Point As IPoint
             ' Key events carry no position, so the last mouse position stored by OnMouseMove is
             ' used.
-            m_Point = m_ScreenDisplay.ToMapPoint(m_X, m_Y)
+            m_Point = m_pDisplayTransformation.ToMapPoint(m_X, m_Y)
             Env = m_Point.Envelope
             Env.Expand(1.1, 1.1, True)
             Dim m_XY As Double

@@ -106,7 +106,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     Private m_refreshState As String
 
     Private ActiveView As IActiveView
-    Private Screen_Transformatio As IDisplayTransformation
+    Private m_pDisplayTransformation As IDisplayTransformation
     Private pScreenDisplay As IScreenDisplay
 
 #End Region
@@ -193,7 +193,7 @@ Public NotInheritable Class ETRemoveDupPolylines
         ' OnKeyUp needs the view and transformation cached here, so OnClick must run before a key
         ' is handled.
         ActiveView = Active_Mx_Document.FocusMap
-        Screen_Transformatio = ActiveView.ScreenDisplay.DisplayTransformation
+        m_pDisplayTransformation = ActiveView.ScreenDisplay.DisplayTransformation
         m_pActiveViewEvents = Active_Mx_Document.FocusMap
         pScreenDisplay = ActiveView.ScreenDisplay
 
@@ -212,7 +212,7 @@ Public NotInheritable Class ETRemoveDupPolylines
         Dim choiceDialog As New ChoiceWithOptionsDialog
         Try
             ' dataX and dataY hold the last position recorded by OnMouseMove.
-            pp = Screen_Transformatio.ToMapPoint(dataX, dataY)
+            pp = m_pDisplayTransformation.ToMapPoint(dataX, dataY)
             pEnv1 = pp.Envelope
             pEnv1.Expand(1.1, 1.1, True)
 

@@ -113,9 +113,9 @@ Public NotInheritable Class ETSmoothBSpline
     Private Enabled_BT As Boolean
 
     Dim Sinais_Desenho As String
-    Dim AAV As IActiveView
-    Dim DsT As IDisplayTransformation
-    Dim SDp As IScreenDisplay
+    Dim m_pActiveView As IActiveView
+    Dim m_pDisplayTransformation As IDisplayTransformation
+    Dim m_pScreenDisplay As IScreenDisplay
     Dim mouse_x As Integer
     Dim mouse_y As Integer
     Dim isdrawing As Boolean
@@ -181,7 +181,7 @@ Public NotInheritable Class ETSmoothBSpline
         Try
             '--------- Upadate na área do desenho, de seguida
             If Sinais_Desenho = ETMsg(94) Then 'Se os dados alteraram confirmado
-                AAV.Refresh()
+                m_pActiveView.Refresh()
                 Sinais_Desenho = ETMsg(101)
             End If
         Catch
@@ -195,12 +195,12 @@ Public NotInheritable Class ETSmoothBSpline
         Dim Doc As IMxDocument
         App = MapSession.MxApplication
         Doc = App.Document
-        AAV = Doc.FocusMap
-        ' OnKeyUp needs DsT from this method. A key press before the first click throws and ends
+        m_pActiveView = Doc.FocusMap
+        ' OnKeyUp needs m_pDisplayTransformation from this method. A key press before the first click throws and ends
         ' in the catch message.
-        DsT = AAV.ScreenDisplay.DisplayTransformation
+        m_pDisplayTransformation = m_pActiveView.ScreenDisplay.DisplayTransformation
         MapEvents = Doc.FocusMap
-        SDp = AAV.ScreenDisplay
+        m_pScreenDisplay = m_pActiveView.ScreenDisplay
     End Sub
 
     Public Overrides Sub OnKeyUp(ByVal keyCode As Integer, ByVal shift As Integer)
@@ -208,7 +208,7 @@ Public NotInheritable Class ETSmoothBSpline
 
             Dim envelope As IEnvelope
             ' The prompt is placed from the last mouse position recorded in OnMouseMove.
-            Dim pPoint As IPoint = DsT.ToMapPoint(mouse_x, mouse_y)
+            Dim pPoint As IPoint = m_pDisplayTransformation.ToMapPoint(mouse_x, mouse_y)
             envelope = pPoint.Envelope
             envelope.Expand(1.1, 1.1, True)
 
