@@ -53,15 +53,15 @@ Public NotInheritable Class ETDrawDupPoints : Inherits BaseCommand
         MxCommands.Unregister(sCLSID)
     End Sub
 
-    Private Shared gColAEOL As New List(Of WeakReference)()
+    Private Shared s_instances As New List(Of WeakReference)()
 #End Region
 
     Public Sub New()
 
         ' Weak references let instances be listed without keeping them alive. The lock guards the
         ' shared list.
-        SyncLock gColAEOL
-            gColAEOL.Add(New WeakReference(Me))
+        SyncLock s_instances
+            s_instances.Add(New WeakReference(Me))
         End SyncLock
 
         MyBase.m_category = ResourceStrings.GetString(71)

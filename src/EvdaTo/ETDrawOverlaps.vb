@@ -61,10 +61,10 @@ Public NotInheritable Class ETDrawOverlaps
     ''' Each instance is tracked through a weak reference, so the shared list does not keep tools
     ''' alive. The lock guards concurrent construction.
     ''' </summary>
-    Private Shared _list As List(Of WeakReference) = New System.Collections.Generic.List(Of WeakReference)()
+    Private Shared s_instances As List(Of WeakReference) = New System.Collections.Generic.List(Of WeakReference)()
     Public Sub New()
-        SyncLock ETDrawOverlaps._list
-            ETDrawOverlaps._list.Add(New WeakReference(Me))
+        SyncLock ETDrawOverlaps.s_instances
+            ETDrawOverlaps.s_instances.Add(New WeakReference(Me))
         End SyncLock
 
         MyBase.m_category = ResourceStrings.GetString(71)

@@ -35,7 +35,7 @@ Public NotInheritable Class ETEACircleGraphics
     ''' <summary>
     ''' Shared across all instances. Weak references let instances be collected while still listed.
     ''' </summary>
-    Private Shared m_ControlsCommandz As List(Of WeakReference) = New List(Of WeakReference)()
+    Private Shared s_instances As List(Of WeakReference) = New List(Of WeakReference)()
     Private mb_Enable As Boolean
     Private mbefw As Boolean  'Flag to see if we are in the drag operation
     Private m_refreshState As String
@@ -48,8 +48,8 @@ Public NotInheritable Class ETEACircleGraphics
     Public Sub New()
         MyBase.New()
 
-        SyncLock m_ControlsCommandz
-            m_ControlsCommandz.Add(New WeakReference(Me))
+        SyncLock s_instances
+            s_instances.Add(New WeakReference(Me))
         End SyncLock
 #Region "COM 注册项"
         MyBase.m_category = ResourceStrings.g_StringTable(71)

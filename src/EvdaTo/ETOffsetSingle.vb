@@ -28,13 +28,13 @@ Public NotInheritable Class ETOffsetSingle
     '
     ' Registry Registration
     '
-    Private Shared m_RegisteredBy As New List(Of WeakReference)
+    Private Shared s_instances As New List(Of WeakReference)
     Public Sub New()
         MyBase.New()
         ' Each instance adds itself as a weak reference, so the shared list does not keep tools
         ' alive. The lock guards against concurrent construction.
-        SyncLock m_RegisteredBy
-            m_RegisteredBy.Add(New WeakReference(Me))
+        SyncLock s_instances
+            s_instances.Add(New WeakReference(Me))
         End SyncLock
         MyBase.m_category = ResourceStrings.GetString(71)
         MyBase.m_caption = ResourceStrings.GetString(16883)

@@ -29,7 +29,7 @@ Public NotInheritable Class ETRandomPntInPgGraphic
 	Public Const InterfaceId   As String = "cdd88c85-a948-48e6-b443-1a85fd61660e"
 	Public Const EventsId  As String = "4401d2bc-87dd-4ecb-9c98-348f7ab0d773"
 
-    Private Shared ifL_geoComClasses As New List(Of WeakReference)
+    Private Shared s_instances As New List(Of WeakReference)
 
 #End Region
 
@@ -37,8 +37,8 @@ Public NotInheritable Class ETRandomPntInPgGraphic
 
         ' The list is shared by all instances, so additions are locked. Weak references let
         ' instances be collected while still listed.
-        SyncLock ETRandomPntInPgGraphic.ifL_geoComClasses
-            ETRandomPntInPgGraphic.ifL_geoComClasses.Add(New WeakReference(Me))
+        SyncLock ETRandomPntInPgGraphic.s_instances
+            ETRandomPntInPgGraphic.s_instances.Add(New WeakReference(Me))
         End SyncLock
 
 		m_category = ResourceStrings.GetString(71)

@@ -42,10 +42,10 @@ Public NotInheritable Class ValsaDex
     ''' Weak references record every tool created without keeping any of them alive. The lock guards
     ''' the shared list when tools are created on different threads.
     ''' </summary>
-    Private Shared Densify_Instance As List(Of WeakReference) = New List(Of WeakReference)
+    Private Shared s_instances As List(Of WeakReference) = New List(Of WeakReference)
     Public Sub New()
-        SyncLock Densify_Instance
-            Densify_Instance.Add(New WeakReference(Me))
+        SyncLock s_instances
+            s_instances.Add(New WeakReference(Me))
 
             MyBase.m_category = ResourceStrings.desc(71)  'localizable text 
             MyBase.m_caption = ResourceStrings.desc(12344) 'localizable text 

@@ -35,12 +35,12 @@ Public NotInheritable Class ValsaDexByAngle
     ''' Weak references list every created tool without keeping it alive. The list is shared across
     ''' instances, so adds are made under SyncLock.
     ''' </summary>
-    Private Shared tools As New List(Of WeakReference)
+    Private Shared s_instances As New List(Of WeakReference)
 
 #Region "Component Category Registration"
     Public Sub New()
-        SyncLock tools
-            tools.Add(New WeakReference(Me))
+        SyncLock s_instances
+            s_instances.Add(New WeakReference(Me))
         End SyncLock
         MyBase.m_category = ResourceStrings.GetString(71)
         MyBase.m_caption = ResourceStrings.GetString(16042)
