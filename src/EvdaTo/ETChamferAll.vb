@@ -217,7 +217,7 @@ Public NotInheritable Class ETChamferAll
         Dim pMxDoc As IMxDocument = Nothing
         Dim pInvalidArea As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pRubberBand As IRubberBand
-        Dim strAddressOver As Boolean
+        Dim bAddressOver As Boolean
         Dim app As IApplication
         Dim pFeat As IFeature
         Dim prjSR1 As ISpatialReference
@@ -280,7 +280,7 @@ Public NotInheritable Class ETChamferAll
             pInvalidArea = New InvalidAreaClass()
             pInvalidArea.Display = m_pEditor.Display
 
-            strAddressOver = SettingsAccessor.Settings.AddressOver
+            bAddressOver = SettingsAccessor.Settings.AddressOver
 
             pFeatCur = GeoHelper.GetFeatureCursor(pbSearchGeom, pFCb, pbSR, ResourceStrings.atr(266), ResourceStrings.atr(287))
             ' The first feature and the open cursor are both passed to the chamfer run.

@@ -492,8 +492,8 @@ Public NotInheritable Class ETDrawCircle
                     Dim pArc As ICircularArc
                     pArc = pConst2
 
-                    Dim lngth As Boolean
-                    lngth = CreateCircleFeature(pArc)
+                    Dim created As Boolean
+                    created = CreateCircleFeature(pArc)
 
                     accs = 3
                     m_pCircleFeedback = Nothing
@@ -573,8 +573,8 @@ Public NotInheritable Class ETDrawCircle
 
                 If Not pCurve Is Nothing Then
 
-                    Dim lngth As Boolean
-                    lngth = CreateCircleFeature(pCurve)
+                    Dim created As Boolean
+                    created = CreateCircleFeature(pCurve)
 
                 End If
 

@@ -224,7 +224,7 @@ Public NotInheritable Class ETQuickDelete
         Dim invalidArea As IInvalidArea
         Dim featureCount As Integer
         Dim displayRB As IRubberBand
-        Dim displayMessage As Boolean
+        Dim isEditing As Boolean
         Dim ArcApp As IApplication
         Dim Area As IArea
         Dim workingmode As String
@@ -242,8 +242,8 @@ Public NotInheritable Class ETQuickDelete
 
             editor1 = EditorAccess.GetEditor()
             m_isTracking = True
-            displayMessage = MapHelpers.CheckEditState(editor1)
-            If Not displayMessage Then
+            isEditing = MapHelpers.CheckEditState(editor1)
+            If Not isEditing Then
                 m_isTracking = False
                 Exit Sub
             End If
