@@ -119,7 +119,7 @@ Public NotInheritable Class ETChamferAll
         End Get
     End Property
 
-#Region "DrawReferenceBox"
+#Region "m_pEditorEvents_OnStartEditing"
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = GeoHelper.da(ResourceStrings.atr(4537))
@@ -130,7 +130,7 @@ Public NotInheritable Class ETChamferAll
         End Try
     End Sub
 #End Region
-#Region "ClearReferenceBox"
+#Region "m_pEditorEvents_OnStopEditing"
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = GeoHelper.da(ResourceStrings.atr(4537))
@@ -140,7 +140,7 @@ Public NotInheritable Class ETChamferAll
         End Try
     End Sub
 #End Region
-#Region "DrawTheBox"
+#Region "m_pActiveViewEvents_AfterDraw"
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal theDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_refreshState = ResourceStrings.atr(94) Then

@@ -250,7 +250,7 @@ Public NotInheritable Class ETDrawNodes
 
 
     ''' <summary>
-    ''' Draws the editor's current line layer's nodes when the phase draw phase is
+    ''' Draws the editor's current line layer's nodes when the draw phase is
     ''' esriViewGeography, drawing is switched on and an edit session is active; any other call
     ''' draws nothing.
     ''' </summary>
