@@ -142,7 +142,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
     Private Sub GTextCommand_OldLayerID()
         Try
             Dim ReturnA As Boolean
-            ReturnA = GeoHelper.dg(MapSession.Session)
+            ReturnA = GeoHelper.FillLayerList(MapSession.Session)
 
         Catch ex As Exception
             Dim mSG As MsgBoxResult
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
 
         Try
             Dim Returna As Boolean
-            Returna = GeoHelper.dg(MapSession.Session)
+            Returna = GeoHelper.FillLayerList(MapSession.Session)
 
         Catch ex As Exception
             Dim mSG As MsgBoxResult
@@ -165,7 +165,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
     Private Sub GTextCommand_AreaOfInterestChanged(ByVal sender As Object)
         Try
             Dim Returna As Boolean
-            Returna = GeoHelper.dg(MapSession.Session)
+            Returna = GeoHelper.FillLayerList(MapSession.Session)
 
         Catch ex As Exception
             MsgBox(Err.Description + ResourceStrings.atr(9514))
@@ -174,13 +174,13 @@ Partial Public NotInheritable Class ETGRLayerCombo
 
     ''' <summary>
     ''' Unlike the refresh and area-of-interest handlers, this one also refills the combo after
-    ''' calling dg.
+    ''' calling FillLayerList.
     ''' </summary>
     Private Sub GTextCommand_FullExtentUpdated()
         Try
 
             Dim Returna As Boolean
-            Returna = GeoHelper.dg(MapSession.Session)
+            Returna = GeoHelper.FillLayerList(MapSession.Session)
             GTextCommand_RemplirCombo()
         Catch ex As Exception
             Dim mSG As MsgBoxResult
@@ -193,7 +193,7 @@ Partial Public NotInheritable Class ETGRLayerCombo
         Try
 
             Dim Returna As Boolean
-            Returna = GeoHelper.dg(MapSession.Session)
+            Returna = GeoHelper.FillLayerList(MapSession.Session)
             GTextCommand_RemplirCombo()
         Catch ex As Exception
             Dim mSG As MsgBoxResult

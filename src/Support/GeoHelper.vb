@@ -321,7 +321,7 @@ Friend Module GeoHelper
     ''' <summary>
     ''' Fills the form's layer list with the feature layers of the focus map.
     ''' </summary>
-    Public Function dg(ByVal pForm As LayerSelectionForm2) As Boolean
+    Public Function FillLayerList(ByVal pForm As LayerSelectionForm2) As Boolean
         Dim pMxDocument As IMxDocument = CType(CType(MapSession.MxApplication, IApplication).Document, IMxDocument)
         Dim pMap As IMap = pMxDocument.FocusMap
         pForm.LayerCombo.Items.Clear()
