@@ -183,6 +183,7 @@ Public NotInheritable Class ETDrawPolygonA
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
+            m_enable = False
             If Not MapSession.LayerHandler Is Nothing Then
                 MapSession.LayerHandler.Close()
                 MapSession.LayerHandler = Nothing
@@ -222,8 +223,8 @@ Public NotInheritable Class ETDrawPolygonA
             m_pStatusBar = pApp.StatusBar
 
             ' Resetting m_started keeps the first mouse move from erasing an agent that was never
-            ' drawn.
-            m_newPolygonFeedBackStep = 0
+            ' drawn. A kept sketch keeps its count.
+            If m_newPolygonFeedback Is Nothing Then m_newPolygonFeedBackStep = 0
             m_started = False
 
             ' The form is created once and shared through MapSession. If it already exists, it is

@@ -189,6 +189,7 @@ Public NotInheritable Class ETDrawPolylineA
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
+            m_bEnabled = False
             If MapSession.LayerHandler IsNot Nothing Then
                 MapSession.LayerHandler.Close()
                 MapSession.LayerHandler = Nothing
@@ -223,9 +224,9 @@ Public NotInheritable Class ETDrawPolylineA
             m_pActiveViewEvents = CType(pMxDoc.FocusMap, ESRI.ArcGIS.Carto.Map)
             m_pScreenDisplay = m_pActiveView.ScreenDisplay
             pStatusBar = m_application.StatusBar
-            ' A new activation starts with no sketch points and no snap marker drawn. A marker
-            ' from an earlier session must not be erased again.
-            m_pContextPointCount = 0
+            ' A new activation starts with no snap marker drawn, and with no sketch points unless
+            ' a sketch was kept. A marker from an earlier session must not be erased again.
+            If m_pNewLineFeedback Is Nothing Then m_pContextPointCount = 0
             started = False
             ' The form is shared through MapSession. It is created only when no instance is open.
             If MapSession.LayerHandler Is Nothing Then

@@ -96,6 +96,21 @@ Public Class SketchTests
         Sketch(lineTool, 0, 150, 100, 150)
         lineTool.OnDblClick()
         Assert.InRange(CType(s.Features(pLines)(0).Shape, IPolyline).Length, 99, 101)
+
+        ' A sketch kept while its tool was off goes on from the points it has.
+        lineTool.OnClick()
+        Sketch(lineTool, 0, 200)
+        lineTool.OnClick()
+        Sketch(lineTool, 100, 200)
+        lineTool.OnDblClick()
+        Assert.Equal(2, s.Features(pLines).Count)
+        s.Editor.SetCurrentLayer(pPolygons, 0)
+        tool.OnClick()
+        Sketch(tool, 120, 200, 120, 250)
+        tool.OnClick()
+        Sketch(tool, 170, 250)
+        tool.OnDblClick()
+        Assert.Equal(3, s.Features(pPolygons).Count)
     End Sub
 
     <Fact>
