@@ -285,7 +285,8 @@ Public Function exportTraverse(ByVal sOutFName As String) As Boolean
                                 sDirStr = GeometryHelper.AzimuthToDirection(dLineAz, sDirType, sFDUnits, lAngPrec)
                                 sLine = ResourceStrings.GetString(67075) & Replace(sDirStr, ResourceStrings.GetString(10594), "") & ResourceStrings.GetString(10594) & pSeg.Length
                         End Select
-                        sw.WriteLine(sLine)
+                        ' A course that builds no segment writes no line.
+                        If Not pSeg Is Nothing Then sw.WriteLine(sLine)
 
                     Case ResourceStrings.GetString(21094)
                         sCur1 = Split(sDir, ResourceStrings.GetString(20923))(2)

@@ -158,6 +158,22 @@ Public Class CogoToolsTests
     End Sub
 
     <Fact>
+    Public Sub TheExportWritesNoLineForACourseThatBuildsNoSegment()
+        Dim w = OpenWindow()
+        w.LabXStart.Text = "0"
+        w.LabYStart.Text = "0"
+        w.flexiAddCourse(ResourceStrings.GetString(5673) & Sep() & ResourceStrings.GetString(67082) & Sep() & "90" & Sep() & Sep() & "10", _
+            ResourceStrings.GetString(21208) & Sep() & ResourceStrings.GetString(21321))
+        Dim sFile As String = IO.Path.GetTempFileName()
+        Try
+            Assert.True(w.exportTraverse(sFile))
+            Assert.Equal(3, IO.File.ReadAllLines(sFile).Length)
+        Finally
+            IO.File.Delete(sFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheInverseWritesDirectionAndDistanceToTheFeaturesInTheBox()
         Assert.True(New GenFunRuntime.TGTEGenFunRun().ET_AddCogoFields(lines, 2, 2))
         SettingsAccessor.Settings.cogoDirType = ResourceStrings.GetString(21273)
