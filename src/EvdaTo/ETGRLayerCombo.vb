@@ -80,10 +80,10 @@ Partial Public NotInheritable Class ETGRLayerCombo
                 If TypeOf hook Is IMxApplication Then
                     MapSession.MxApplication = CType(hook, IMxApplication)
 
+                    GTextCommand_InitLayers()
                     ' The Session object in MapSession is shared, so this document and the later
                     ' application reference are visible outside this class.
                     MapSession.Session.MapDocument = m_pDocument
-                    GTextCommand_InitLayers()
                     m_DocumentEvents = CType(m_pDocument, IDocumentEvents_Event)
                     AddHandler m_DocumentEvents.NewDocument, AddressOf GTextCommand_NewDocument
                     m_ActiveViewEvents = CType(m_map, IActiveViewEvents_Event)

@@ -166,6 +166,7 @@ Public NotInheritable Class ETGRNameCombo
           ' The hook is stored in the shared MapSession so the add-in's other commands can reach
           ' the application through it.
           MapSession.MxApplication = hook
+          mxDoc = CType(hook, ESRI.ArcGIS.Framework.IApplication).Document
           MapSession.Session.MapDocument = mxDoc
           MapSession.Session.Application = hook
 
